@@ -36,7 +36,12 @@ Public Class HID
         MyDeviceDetected = False
 
 
-        HidApiDeclarations.HidD_GetHidGuid(MyHidGuid)
+        Try
+            HidApiDeclarations.HidD_GetHidGuid(MyHidGuid)
+        Catch ex As DllNotFoundException
+            ' No Windows HID library here, so no USB meter: the search goes on to the serial ports.
+            Return False
+        End Try
 
 
         If (MyDeviceManagement.FindDeviceFromGuid(MyHidGuid, DevicePathName)) Then

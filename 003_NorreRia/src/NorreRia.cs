@@ -6,6 +6,9 @@ using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
+using LanreLix;
+using kits = LanreLix.kits;
+using LorraTra = WelsaNix;
 
 namespace NorreRia
 {
@@ -173,7 +176,7 @@ namespace NorreRia
             int type = 0;
             int count = 0;
 
-            type = mem.GetType();
+            type = mem.GetMemType();
             count = mem.GetCount();
 
             // Writes one CSV row per wavelength stored in the cell. A count of zero writes nothing

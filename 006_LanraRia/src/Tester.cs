@@ -1,7 +1,9 @@
 using System;
 using System.Windows.Forms;						// for MessageBox()
 using System.IO;                                 // for file streams
-using kits;
+using LanreLix;
+using LanreLix.kits;
+using kits = LanreLix.kits;
 
 /// <summary>
 /// Wraps the LanreLix meter object; every public call catches driver exceptions, shows them, and
@@ -162,7 +164,7 @@ public class Tester
             if (memcell == null)
                 return k;
             output = "GetType\n";
-            mt = memcell.GetType();
+            mt = memcell.GetMemType();
             // Type 0 is read as a single entry without asking the cell for a count.
             if (mt == 0) nEntries = 1;
             else
@@ -231,7 +233,7 @@ public class Tester
             if (memcell == null)
                 return 0;
             output = "GetType\n";
-            mt = memcell.GetType();
+            mt = memcell.GetMemType();
             if (mt == 0) 
                 nEntries = 1;
             else
@@ -310,7 +312,7 @@ public class Tester
             if (memcell == null)
                 return k;
             output = "GetType\n";
-            mt = memcell.GetType();
+            mt = memcell.GetMemType();
             if (mt == 0)
                 nEntries = 1;
             else
@@ -327,7 +329,7 @@ public class Tester
                 MemData[k + k1, 2] = Convert.ToString(memcell.GetTime());
                 // Reads the type again for each row; 2 gets the "Meter" label, and 5 gets a label
                 // from the count, with counts outside 1 to 4 leaving column 3 empty.
-                series = memcell.GetType();
+                series = memcell.GetMemType();
                 if (series == 2) //ki2000
                 {
                     MemData[k + k1, 3] = "Meter";
@@ -394,7 +396,7 @@ public class Tester
             if (memcell == null)
                 return 0;
             output = "GetType\n";
-            mt = memcell.GetType();
+            mt = memcell.GetMemType();
             if (mt == 0)
                 nEntries = 1;
             else

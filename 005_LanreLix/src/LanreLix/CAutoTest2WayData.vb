@@ -105,7 +105,7 @@ Public Class CAutoTest2WayData
 
     End Function
 
-    Public Function TransferATData(ByVal wavelengthNumber As Integer, ByVal bNewReading As Boolean, ByVal withORL As Boolean) As Boolean
+    Public Function TransferATData(ByVal wavelengthNumber As Integer, ByVal bNewReading As Boolean, Optional ByVal withORL As Boolean = False) As Boolean
 
 
         ' Cleared first so that any failed step leaves every getter returning False.

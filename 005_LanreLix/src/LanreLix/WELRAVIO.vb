@@ -349,7 +349,7 @@ Partial Public Module WELRAVIO
          Return Me.m_SerialNumber
       End Function
 
-      Public Function GetKISeries() As Short
+      Public Function KISeries() As Short
          ' A failed version read returns 0 and so reports 7000.
          If Me.GetFirmwareVersion() >= 2000 Then Return 2000
          Return 7000

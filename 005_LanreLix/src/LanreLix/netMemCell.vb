@@ -109,7 +109,7 @@ Namespace LanreLix
             memoryCell.fID_2 = (CUInt(buffer(9)) And &HFC) >> 2
             memoryCell.fID_3 = CByte(buffer(10) And &H3F)
             memoryCell.fID_N = CUInt((buffer(11) << 2) Or ((buffer(10) And &HC0) >> 6))
-            memoryCell.wl_1 = CUInt(buffer(12) Or (CInt(buffer(13)) << 8))
+            memoryCell.wl_1 = CUInt(buffer(12) Or (CInt(buffer(13) And &H7) << 8))
             ' Powers and references are signed little-endian values in hundredths. The getters
             ' divide by 100, so -1234 reads as -12.34.
             memoryCell.pwr_1 = CShort(buffer(15) Or (CShort(buffer(16)) << 8))
@@ -817,7 +817,7 @@ Namespace LanreLix
                 Return (&H0I)
             End If
 
-            u = CUInt(100 * (dbm + 0.005))
+            u = CUInt(Fix(100 * (dbm + 0.005)))
 
             hi = u \ 100
             lo = u Mod 100

@@ -1,6 +1,6 @@
 using System;
 
-namespace kits
+namespace LanreLix.kits
 {
     /// <summary>
     /// Front end that refreshes whichever auto-test source was attached with Init, preferring

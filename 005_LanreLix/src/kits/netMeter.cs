@@ -1,10 +1,10 @@
 using System;
-using WELRAVIO;
+using static LanreLix.WELRAVIO;
 using System.Runtime.InteropServices;
 using System.Timers;
 using System.Threading; // Mutex
 
-namespace kits
+namespace LanreLix.kits
 {
 public class  netMeter : welraVio
 {
@@ -12,6 +12,7 @@ public class  netMeter : welraVio
 // local
 
 		static int  sequenceNo;
+		static System.Timers.Timer aTimer;
 		//////////////////////////////////////////////////////////////////////
 		//
 		//
@@ -88,7 +89,7 @@ public class  netMeter : welraVio
 			// against a link being torn down.
 			TimerOn(false);
 			ExitGroup();
-			Close();
+			close();
 			mut1.ReleaseMutex();
 		}
 		[return: MarshalAs(UnmanagedType.U1)]
@@ -97,7 +98,7 @@ public class  netMeter : welraVio
 
 			bool Result;
 			mut1.WaitOne();
-			Result = Opened();
+			Result = opened();
 			mut1.ReleaseMutex();
 			return Result;
 		}
@@ -297,7 +298,7 @@ public class  netMeter : welraVio
 			double Result;
 
 			mut1.WaitOne();
-			Result = GetMemCount();
+			Result = UM_GetMemCount();
 			mut1.ReleaseMutex();
 			return Result;
 		}
@@ -307,7 +308,7 @@ public class  netMeter : welraVio
 
 			mut1.WaitOne();
 			// Casting the double index to uint drops any fractional part, so 3.9 reads cell 3.
-			cell = GetMemoryCell((uint)Index);
+			cell = UM_GetMemoryCell((uint)Index);
 			mut1.ReleaseMutex();
 			return cell;
 		}
@@ -445,10 +446,21 @@ public class  netMeter : welraVio
 			Result = aTimer.Enabled;
 			return Result;
 		}
+		/// <summary>
+		/// Each tick of the timer tells the listeners that new data can be read, with a running
+		/// count of the ticks.
+		/// </summary>
+		private static void OnTimedEvent(object source, ElapsedEventArgs e)
+		{
+			pEvents.Fire_DataReadyEvent(++sequenceNo);
+		}
+		void ev()
+		{
+			System.GC.SuppressFinalize(this);
+		}
 		public void ey()
 		{
 			System.GC.SuppressFinalize(this);
-			Finalize();
 		}
 	}
 }
