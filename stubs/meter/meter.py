@@ -367,7 +367,8 @@ class Meter:
 
     def group9(self, c, x, y):
         if c == 0x0A:
-            return one(c, *divmod(max(len(self.cells) - 1, 0), 256))
+            # A meter with no memory cells has no memory data to count: it acknowledges only.
+            return one(c, *divmod(len(self.cells) - 1, 256)) if self.cells else None
         if c == 7:
             return one(c, 0, self.cell_size)
         if self.fw < 2000:

@@ -1,4 +1,4 @@
-Namespace LorraTra
+Namespace WelsaNix
 Partial Class ctlNewReportToolbar
     Inherits System.Windows.Forms.UserControl
 

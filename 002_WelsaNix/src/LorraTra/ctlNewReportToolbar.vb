@@ -1,4 +1,4 @@
-Namespace LorraTra
+Namespace WelsaNix
 Public Class ctlNewReportToolbar
     Inherits System.Windows.Forms.UserControl
 

@@ -1,4 +1,4 @@
-Namespace LorraTra
+Namespace WelsaNix
 Public Class frmAbout
     Inherits System.Windows.Forms.Form
 

@@ -1,4 +1,4 @@
-Namespace LorraTra
+Namespace WelsaNix
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmAutotestWait
     Inherits System.Windows.Forms.Form

@@ -1,4 +1,4 @@
-Namespace LorraTra
+Namespace WelsaNix
 Public Class frmAutotestWait
 
     Public iAutotestWait As Integer

@@ -1,4 +1,4 @@
-Namespace LorraTra
+Namespace WelsaNix
 Partial Class frmConnectError
     Inherits System.Windows.Forms.Form
 

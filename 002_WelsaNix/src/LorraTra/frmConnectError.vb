@@ -1,4 +1,4 @@
-Namespace LorraTra
+Namespace WelsaNix
 Public Class frmConnectError
     Inherits System.Windows.Forms.Form
     Public Message As String

@@ -1,5 +1,5 @@
 Imports System.ComponentModel
-Namespace LorraTra
+Namespace WelsaNix
 Partial Class frmPassFailSetup
     Inherits System.Windows.Forms.Form
 

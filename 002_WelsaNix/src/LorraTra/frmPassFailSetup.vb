@@ -1,5 +1,5 @@
 Imports torbeTo
-Namespace LorraTra
+Namespace WelsaNix
 Public Class frmPassFailSetup
     Inherits System.Windows.Forms.Form
     ''' <summary>
@@ -24,6 +24,45 @@ Public Class frmPassFailSetup
     Public FibreIDStart1 As String
     Public FibreIDStart2 As String
     Public FibreIDConsecutive As Boolean
+    ''' <summary>
+    ''' Set by the add-in: True once the workbook's cable details were checked, so fibres that hold
+    ''' test data keep their length, splice and connector counts when these change.
+    ''' </summary>
+    Public bFL_NS_NC_Check As Boolean
+    Public bSimpleLimit As Boolean          'the add-in's flag for formula 2; Load reads it from SetPassfailParas
+    ''' <summary>
+    ''' Set on OK: 0 length, splices and connectors unchanged, 1 write them to every fibre, 2 only to
+    ''' fibres without test data. bChangeLengthUnit is True when the length unit was switched.
+    ''' </summary>
+    Public iChangeFL_NS_NC As Integer
+    Public bChangeLengthUnit As Boolean
+    Private dPreLength As Double, bPreUnit As Boolean, iPreSplices As Integer, iPreConnectors As Integer
+
+    ' The add-in's names for FibreLength, LengthUnit and sReferenceMethod.
+    Public Property FibreLengthPara() As Double
+        Get
+            Return FibreLength
+        End Get
+        Set(ByVal Value As Double)
+            FibreLength = Value
+        End Set
+    End Property
+    Public Property KLengthUnit() As Boolean
+        Get
+            Return LengthUnit
+        End Get
+        Set(ByVal Value As Boolean)
+            LengthUnit = Value
+        End Set
+    End Property
+    Public Property sReferenceCords() As String
+        Get
+            Return sReferenceMethod
+        End Get
+        Set(ByVal Value As String)
+            sReferenceMethod = Value
+        End Set
+    End Property
 
     Private aStandards() As LTStandards
     Private StandardCnt1 As Integer
@@ -713,7 +752,15 @@ Public Class frmPassFailSetup
     ''' The dialog stays open when validation fails. cmdOK carries no DialogResult of its own.
     ''' </summary>
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
-        If SaveAndVerify(True) Then Me.DialogResult = System.Windows.Forms.DialogResult.OK
+        If SaveAndVerify(True) Then
+            bChangeLengthUnit = (LengthUnit <> bPreUnit)
+            If FibreLength = dPreLength And SpliceCount = iPreSplices And ConnectorCount = iPreConnectors Then
+                iChangeFL_NS_NC = 0
+            Else
+                iChangeFL_NS_NC = IIf(bFL_NS_NC_Check, 2, 1)
+            End If
+            Me.DialogResult = System.Windows.Forms.DialogResult.OK
+        End If
     End Sub
 
 
@@ -1558,7 +1605,11 @@ Public Class frmPassFailSetup
     ''' <summary>
     ''' The Prev button is shown only when DoDlgSetup is set. The dialog is always modal.
     ''' </summary>
-    Public Sub Show(ByVal iTab As Integer)
+    Public Overloads Sub Show()
+        dPreLength = FibreLength : bPreUnit = LengthUnit : iPreSplices = SpliceCount : iPreConnectors = ConnectorCount
+        Show(0)
+    End Sub
+    Public Overloads Sub Show(ByVal iTab As Integer)
         If DoDlgSetup Then
             Me.cmdPrev.Visible = True
         End If

@@ -319,11 +319,33 @@ End Class
 ''' Numbering starts at 1, so a CsvType variable left at its default 0 matches no named value.
 ''' </summary>
 Public Enum CsvType
+    None = 0
     KITS2X00 = 1
     KITS415
     KITSCSV2X00
     KITSCSV7000
     KITSNBN
+    KI2X00
+    SaveCsvKI2X00
+    SaveCsvKIMeter
+    KOA
+    PM_KI
+    PiControl
+    OldPiC
+    OldIron
+    JIRpt
+    KiTestSystem
+    KiTestMeter
+    KiTestSource
+    PowerMeter
+    Day_to_month
+    Detail_to_detail
+    Standard_live
+    Day_detail
+    cSummary
+    cRem3
+    cRem4
+    cIndividual
 End Enum
 
 Public Structure CableDetailSettings

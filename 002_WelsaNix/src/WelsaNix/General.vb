@@ -5,6 +5,7 @@ Namespace WelsaNix
 Public Module General
 
     Public KITSMsg As ResourceManager
+    Public ZalriLix As New ResourceManager(GetType(ctlSollemexToolbar))  ' ctlSollemexToolbar's string table
     Public DoDlgSetup As Boolean        ' True: Open setup dialog, False: Skip setup dialog
 
     Public UIFormProgress As MIVETORFormProgress

@@ -1,0 +1,206 @@
+Imports System.Windows.Forms
+Imports WelsaNix
+Imports Xunit
+
+' The dialogs of the add-in, driven through their own Show, fields and buttons under Xvfb.
+Public Class WelsaNixForms
+    Shared Sub New()
+        General.UIFormProgress = New MIVETORFormProgress()
+    End Sub
+
+    ' Runs act once the modal form is up; the form is closed afterwards if act left it open.
+    Private Shared Sub OnShown(ByVal f As Form, ByVal act As Action)
+        AddHandler f.Shown, Sub()
+                                act()
+                                If f.Visible Then f.Close()
+                            End Sub
+    End Sub
+
+    Private Shared Function Ctl(Of T As Control)(ByVal f As Form, ByVal name As String) As T
+        Return CType(f.Controls.Find(name, True)(0), T)
+    End Function
+
+    <Fact>
+    Public Sub DlgNewScansAndHandsBackModes()
+        Dim f As New frmDlgNew
+        Dim setups As Integer = 0
+        AddHandler f.MeterScan, Sub() f.iMeterPort = 100
+        AddHandler f.StartupSetups, Sub(ByRef r As DialogResult)
+                                        setups += 1
+                                        r = DialogResult.OK
+                                    End Sub
+        OnShown(f, Sub()
+                       Ctl(Of Button)(f, "cmdScan").PerformClick()
+                       Assert.Equal("Meter found on USB", Ctl(Of Label)(f, "lblPort").Text)
+                       Ctl(Of CheckBox)(f, "chkMeterDump").Checked = True
+                       Ctl(Of CheckBox)(f, "chkSecureData").Checked = True
+                       Ctl(Of Button)(f, "cmdOK").PerformClick()
+                   End Sub)
+        f.Show()
+        Assert.Equal(DialogResult.OK, f.DialogResult)
+        Assert.Equal(1, setups)
+        Assert.True(f.LossTesting And f.MeterDump And f.bSecureData)
+        Assert.False(f.bSecureTag)
+    End Sub
+
+    <Fact>
+    Public Sub DlgNewStaysOpenWhenSetupsAreCancelled()
+        Dim f As New frmDlgNew
+        AddHandler f.StartupSetups, Sub(ByRef r As DialogResult) r = DialogResult.Cancel
+        OnShown(f, Sub()
+                       Ctl(Of Button)(f, "cmdOK").PerformClick()
+                       Assert.True(f.Visible)
+                   End Sub)
+        f.Show()
+        Assert.NotEqual(DialogResult.OK, f.DialogResult)
+    End Sub
+
+    <Fact>
+    Public Sub TestSetupReturnsSortedWavelengthsFromCaptions()
+        Dim f As New frmTestSetup
+        Dim ts As New TestSetupSettings
+        ts.Wavelength(0) = 1550 : ts.Wavelength(1) = 1310
+        f.TestDirections = 1 : f.ConnectedMeter = 2 : f.RefLocation = 1
+        AddHandler f.ValidateMeter, Sub(e As Integer, ByRef ok As Boolean) ok = True
+        f.SetSourceWavelength(2, ts)
+        f.SetMeterWavelength(1, New Double() {850})
+        f.SetSheetWavelength(2, New Integer() {1310, 1550, 0, 0, 0})
+        General.DoDlgSetup = True
+        Try
+            OnShown(f, Sub() Ctl(Of Button)(f, "cmdNext").PerformClick())
+            f.Show()
+        Finally
+            General.DoDlgSetup = False
+        End Try
+        Dim outSet As New TestSetupSettings, n As Integer
+        f.GetWavelengthSet(outSet, n)
+        Assert.Equal(DialogResult.OK, f.DialogResult)
+        Assert.Equal(2, n)
+        Assert.Equal(New Integer() {1310, 1550}, outSet.Wavelength.Take(2).ToArray())
+        Assert.False(f.WavelengthsChanged)
+        Assert.Equal(1, f.TestDirections)
+    End Sub
+
+    <Fact>
+    Public Sub TestSetupRejectsTwoWayLossWithManualReference()
+        Dim f As New frmTestSetup
+        Dim ts As New TestSetupSettings
+        ts.Wavelength(0) = 1310
+        f.TestDirections = 3 : f.ConnectedMeter = 1 : f.RefLocation = 0
+        f.SetSourceWavelength(1, ts)
+        f.SetMeterWavelength(0, New Double() {})
+        ' Two-way loss disables Manual, so no reference is chosen and OK must not close the form.
+        General.DoDlgSetup = True
+        Try
+            OnShown(f, Sub()
+                           Assert.False(Ctl(Of RadioButton)(f, "optRefManual").Enabled)
+                           Ctl(Of RadioButton)(f, "optRefRemote").Checked = True
+                           Ctl(Of Button)(f, "cmdNext").PerformClick()
+                       End Sub)
+            f.Show()
+        Finally
+            General.DoDlgSetup = False
+        End Try
+        Assert.Equal(DialogResult.OK, f.DialogResult)
+        Assert.Equal(2, f.RefLocation)
+        Assert.True(f.UseLossReading And f.UseReference)
+    End Sub
+
+    <Fact>
+    Public Sub MemoryDownloadHandsBackRangeWavelengthsAndOverwrite()
+        Dim f As New frmMemoryDownload
+        Dim lt As New LossTestingSettings
+        lt.NumOfWavelength = 2 : lt.Wavelength(0) = 1310 : lt.Wavelength(1) = 1550
+        f.MemoryCount = 50 : f.DefaultFibreCount = 80 : f.FibreStartIndex = 3 : f.FirmwareVersion = "2000"
+        AddHandler f.MemConvertToNo, Sub(i As Long) f.MemoryStartText = "Cell " & (i + 1)
+        f.SetWavelengthSet(lt)
+        OnShown(f, Sub()
+                       Assert.Equal("1550 nm", Ctl(Of TextBox)(f, "txtLambda2").Text)
+                       Assert.True(Ctl(Of GroupBox)(f, "fraOverwrite").Visible)
+                       Ctl(Of CheckBox)(f, "chkSelect2").Checked = False
+                       Ctl(Of RadioButton)(f, "optOverwrite").Checked = True
+                       Ctl(Of Button)(f, "cmdOK").PerformClick()
+                   End Sub)
+        f.Show()
+        Dim dl As New DownloadSettings
+        f.GetWavelengthSet(dl)
+        Assert.Equal(DialogResult.OK, f.DialogResult)
+        Assert.Equal(50, f.FibreCount)      ' the default 80 is cut to the memory count
+        Assert.True(f.FieldOverwrite)
+        Assert.True(dl.Download(0))
+        Assert.False(dl.Download(1))
+    End Sub
+
+    <Fact>
+    Public Sub ReferenceHandsBackTypedValueForChosenWavelength()
+        Dim f As New frmReference
+        Dim rs As New ReferenceSetupSettings
+        rs.Wavelength(0) = 1310 : rs.Wavelength(1) = 1550 : rs.Reading(1) = -7.5
+        f.SetReferenceSet(2, rs)
+        OnShown(f, Sub()
+                       Ctl(Of ComboBox)(f, "cboLambda").SelectedIndex = 1
+                       Assert.Equal("-7.5", Ctl(Of TextBox)(f, "txtReading").Text)
+                       Ctl(Of TextBox)(f, "txtRef").Text = "-3.25"
+                       Ctl(Of Button)(f, "cmdDefineRef").PerformClick()
+                   End Sub)
+        f.Show()
+        Assert.Equal(DialogResult.Yes, f.DialogResult)
+        Assert.Equal(1550, f.Lambda)
+        Assert.Equal(-3.25, f.Reference)
+    End Sub
+
+    <Fact>
+    Public Sub TerminalIdNamesHandsBackNames()
+        Dim f As New frmTerminalIdNames
+        f.TerminalAName = "A1" : f.NumCharDisplay = 6
+        OnShown(f, Sub()
+                       Ctl(Of TextBox)(f, "txtLocationBName").Text = "B2"
+                       Ctl(Of Button)(f, "cmdOK").PerformClick()
+                   End Sub)
+        f.Show()
+        Assert.Equal(DialogResult.OK, f.DialogResult)
+        Assert.Equal("B2", f.TerminalBName)
+        Assert.Equal(6, f.NumCharDisplay)
+    End Sub
+
+    <Fact>
+    Public Sub PrintOneLabelHandsBackChosenLabel()
+        Dim f As New frmPrintOneLabel
+        f.ActiveLabel = 4
+        OnShown(f, Sub()
+                       Ctl(Of NumericUpDown)(f, "numLabel").Value = 9
+                       Ctl(Of Button)(f, "cmdPrintIt").PerformClick()
+                   End Sub)
+        f.Show()
+        Assert.Equal(DialogResult.OK, f.DialogResult)
+        Assert.Equal(9, f.ActiveLabel)
+    End Sub
+
+    <Fact>
+    Public Sub OnHoldClearHandsBackTick()
+        Dim f As New frmOnHold
+        OnShown(f, Sub()
+                       Ctl(Of CheckBox)(f, "chkEnableRemoteHold").Checked = True
+                       Ctl(Of Button)(f, "cmdClearHold").PerformClick()
+                   End Sub)
+        f.Show()
+        Assert.True(f.EnableRemoteHold)
+    End Sub
+
+    <Fact>
+    Public Sub ProgressShowsAWorkingBar()
+        Dim f As New frmProgress
+        f.Show()
+        f.Maximum = 4
+        f.Value = 3
+        Dim bar = CType(f.Controls(0), ProgressBar)
+        Assert.True(bar.Visible And bar.Enabled And bar.Width > 0)
+        Assert.Equal(3, f.Value)
+        f.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub LengthUnitsComeFromTheSollemexTable()
+        Assert.False(String.IsNullOrEmpty(General.ZalriLix.GetString("xlPASS.Text")))
+    End Sub
+End Class
