@@ -20,6 +20,23 @@ Public Class WelsaNixForms
         Return CType(f.Controls.Find(name, True)(0), T)
     End Function
 
+
+    ' Answers each message box that opens while the dialog runs; the list collects their texts.
+    Private Shared Reply As DialogResult, Boxes As List(Of String), Boxer As Timer
+    Private Shared Function Answer(ByVal r As DialogResult) As List(Of String)
+        Reply = r : Boxes = New List(Of String)
+        If Boxer Is Nothing Then
+            Boxer = New Timer With {.Interval = 200}
+            AddHandler Boxer.Tick, Sub()
+                                       For Each b As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                           If b.GetType().Name = "MessageBoxForm" Then Boxes.Add(CStr(b.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(b))) : b.DialogResult = Reply
+                                       Next
+                                   End Sub
+            Boxer.Start()
+        End If
+        Return Boxes
+    End Function
+
     <Fact>
     Public Sub DlgNewScansAndHandsBackModes()
         Dim f As New frmDlgNew
@@ -202,5 +219,144 @@ Public Class WelsaNixForms
     <Fact>
     Public Sub LengthUnitsComeFromTheSollemexTable()
         Assert.False(String.IsNullOrEmpty(General.ZalriLix.GetString("xlPASS.Text")))
+    End Sub
+    <Fact>
+    Public Sub NewReportHandsBackRowLayoutAndWavelengths()
+        Dim f As New frmNewReport
+        Dim nr As New NRConfigData
+        nr.iDataLayout = -1 : nr.WLSelected = New Boolean() {True, True}
+        f.SetParas(nr, 2, New Integer() {1310, 1550})
+        f.SetShtNames(New String() {"Report1"}, 1)
+        OnShown(f, Sub()
+                       Assert.Equal("1550 nm", Ctl(Of CheckBox)(f, "chkWavelength2").Text)
+                       Ctl(Of TextBox)(f, "txtSheetName").Text = "Report2"
+                       Ctl(Of RadioButton)(f, "optTestDataLayoutB").Checked = True
+                       Ctl(Of CheckBox)(f, "chkWavelength2").Checked = False
+                       Ctl(Of Button)(f, "cmdOK").PerformClick()
+                   End Sub)
+        f.Show()
+        f.GetParas(nr)
+        Assert.Equal(DialogResult.OK, f.DialogResult)
+        Assert.Equal("Report2", nr.sShtName)
+        Assert.Equal(1, nr.iDataLayout)
+        Assert.True(nr.WLSelected(0) And Not nr.WLSelected(1))
+    End Sub
+
+    <Fact>
+    Public Sub NewReportRefusesATakenSheetName()
+        Dim f As New frmNewReport
+        Dim nr As New NRConfigData
+        nr.sShtName = "Report1" : nr.WLSelected = New Boolean() {True}
+        f.SetParas(nr, 1, New Integer() {1310})
+        f.SetShtNames(New String() {"Report1"}, 1)
+        Dim boxes = Answer(DialogResult.OK)
+        OnShown(f, Sub()
+                       Ctl(Of Button)(f, "cmdOK").PerformClick()
+                       Assert.True(f.Visible)
+                   End Sub)
+        f.Show()
+        Assert.NotEqual(DialogResult.OK, f.DialogResult)
+        Assert.Contains(boxes, Function(b) b.Contains("exists already"))
+    End Sub
+
+    Private Shared Function PassFail(ByVal formula As Integer) As frmPassFailSetup
+        Dim std As New LTStandards
+        std.WavelengLoss = New WavelengthLossData(4) {}
+        std.WavelengLoss(0).Wavelength = 1310 : std.WavelengLoss(0).LossPerKm = 0.4
+        std.WavelengLoss(1).Wavelength = 1550 : std.WavelengLoss(1).LossPerKm = 0.3
+        std.StandardName = "Std" : std.SpliceLoss = 0.1 : std.ConnectorLoss1 = 0.75 : std.AllowedRefConfig = "1,3"
+        Dim lt As New LossTestingSettings
+        lt.NumOfWavelength = 2 : lt.Wavelength(0) = 1310 : lt.Wavelength(1) = 1550
+        lt.PassFail.WL = New PassFailSettingWLData(4) {}
+        lt.PassFail.PassFailFormula = formula : lt.PassFail.SL = 9
+        Dim f As New frmPassFailSetup
+        f.SetStandards(New LTStandards() {std}, 1, 1, 0)
+        f.SetPassfailParas(lt)
+        f.FibreCount = 12 : f.bMetric = True
+        Return f
+    End Function
+
+    <Fact>
+    Public Sub PassFailSavesTheChosenStandard()
+        Dim f = PassFail(0)
+        OnShown(f, Sub() Ctl(Of Button)(f, "cmdOK").PerformClick())
+        f.Show()
+        Dim lt As New LossTestingSettings
+        f.SavePassfailParas(lt)
+        Assert.Equal(DialogResult.OK, f.DialogResult)
+        Assert.Equal(0, lt.PassFail.PassFailFormula)
+        Assert.Equal(0.75, lt.PassFail.CT)
+        Assert.Equal("1 Cord", f.sReferenceMethod)
+    End Sub
+
+    <Fact>
+    Public Sub PassFailSimpleLimitKeepsTheSharedLosses()
+        Dim f = PassFail(2)
+        OnShown(f, Sub()
+                       Assert.False(Ctl(Of TextBox)(f, "txtSplices").Enabled)
+                       Ctl(Of Button)(f, "cmdOK").PerformClick()
+                   End Sub)
+        f.Show()
+        Dim lt As New LossTestingSettings
+        f.SavePassfailParas(lt)
+        Assert.Equal(2, lt.PassFail.PassFailFormula)
+        Assert.Equal(9.0, lt.PassFail.SL)
+    End Sub
+
+    <Fact>
+    Public Sub PassFailRefusesAReferenceMethodTheStandardForbids()
+        Dim f = PassFail(0)
+        Dim boxes = Answer(DialogResult.OK)
+        OnShown(f, Sub()
+                       Ctl(Of TextBox)(f, "txtRefMethod").Text = "2"
+                       Ctl(Of Button)(f, "cmdOK").PerformClick()
+                   End Sub)
+        f.Show()
+        Assert.Contains(boxes, Function(b) b.Contains("1,3 Cord"))
+    End Sub
+
+    <Fact>
+    Public Sub CsvLoadCodesDirectionsAndReturnLoss()
+        Dim f As New frmCsvLoad
+        Dim lt As New LossTestingSettings
+        lt.NumOfWavelength = 1 : lt.Wavelength(0) = 1310
+        f.SetWavelengthSet(lt)
+        f.CsvDataCount = 10 : f.DefaultFibreCount = 10 : f.CsvFileType = CsvType.KITS415
+        OnShown(f, Sub()
+                       Ctl(Of CheckBox)(f, "chkSelectA2B").Checked = False
+                       Ctl(Of CheckBox)(f, "chkORLatB").Checked = True
+                       Ctl(Of Button)(f, "cmdOK").PerformClick()
+                   End Sub)
+        f.Show()
+        Assert.Equal(DialogResult.OK, f.DialogResult)
+        Assert.Equal(2, f.LoadDataSelection)
+        Assert.Equal(2, f.LoadORLSelection)
+    End Sub
+
+    <Fact>
+    Public Sub CsvLoadCancelOnTheOverwriteQuestionKeepsTheDialogOpen()
+        Dim f As New frmCsvLoad
+        f.SetWavelengthSet(New LossTestingSettings)
+        f.CsvDataCount = 10 : f.DefaultFibreCount = 10 : f.CsvFileType = CsvType.KITS415
+        AddHandler f.DownloadOverwrite, Sub(ByRef st As Integer, a As Integer, b As Integer, c As Integer, w As DownloadSettings) st = 21
+        Dim boxes = Answer(DialogResult.Cancel)
+        OnShown(f, Sub()
+                       Ctl(Of Button)(f, "cmdOK").PerformClick()
+                   End Sub)
+        f.Show()
+        Assert.Contains(boxes, Function(b) b.Contains(" 2 ") And b.Contains("manual entries"))
+    End Sub
+
+    <Fact>
+    Public Sub MeterPortFindSelectsTheFoundPort()
+        Dim f As New frmMeterPort
+        f.iSerialPort = 100
+        AddHandler f.FindComPort, Sub(p As Short) f.UpdateComFind(3)
+        OnShown(f, Sub()
+                       Ctl(Of Button)(f, "cmdFindPort").PerformClick()
+                       Ctl(Of Button)(f, "cmdOK").PerformClick()
+                   End Sub)
+        f.Show()
+        Assert.Equal(2S, f.iSerialPort)
     End Sub
 End Class

@@ -316,7 +316,7 @@ Public Class EnvString
 End Class
 
 ''' <summary>
-''' Numbering starts at 1, so a CsvType variable left at its default 0 matches no named value.
+''' Named file types start at 1; a default 0 reads as None.
 ''' </summary>
 Public Enum CsvType
     None = 0
