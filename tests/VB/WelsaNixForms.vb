@@ -359,4 +359,43 @@ Public Class WelsaNixForms
         f.Show()
         Assert.Equal(2S, f.iSerialPort)
     End Sub
+
+    ' Types the password into each frmSecurity prompt that opens, and presses its OK.
+    Private Shared Password As String, Typist As Timer
+    Private Shared Sub TypePassword(ByVal typed As String)
+        Password = typed
+        If Typist IsNot Nothing Then Return
+        Typist = New Timer With {.Interval = 200}
+        AddHandler Typist.Tick, Sub()
+                                    For Each p As frmSecurity In Application.OpenForms.OfType(Of frmSecurity).ToList()
+                                        Ctl(Of TextBox)(p, "txtPassword").Text = Password
+                                        Ctl(Of Button)(p, "cmdOK").PerformClick()
+                                    Next
+                                End Sub
+        Typist.Start()
+    End Sub
+
+    ' Mono raises CheckStateChanged when CheckState is set, as a click does, not when Checked is.
+    <Fact>
+    Public Sub ManualEntryProtectionKeepsThePassword()
+        Dim f As New frmManualEntry
+        Dim stillProtected As Boolean
+        TypePassword("fibre")
+        OnShown(f, Sub()
+                       Ctl(Of CheckBox)(f, "chkProtectManualEntry").CheckState = CheckState.Checked
+                       Ctl(Of Button)(f, "cmdOK").PerformClick()
+                   End Sub)
+        f.Show()
+        Assert.Equal("fibre", f.oSettings.ManualEntryPassword)
+        Assert.True(f.oSettings.ProtectManualEntry)
+        ' A wrong password leaves the protection on.
+        TypePassword("wrong")
+        Dim again As New frmManualEntry With {.oSettings = f.oSettings}
+        OnShown(again, Sub()
+                           Ctl(Of CheckBox)(again, "chkProtectManualEntry").CheckState = CheckState.Unchecked
+                           stillProtected = Ctl(Of CheckBox)(again, "chkProtectManualEntry").Checked
+                       End Sub)
+        again.Show()
+        Assert.True(stillProtected)
+    End Sub
 End Class
