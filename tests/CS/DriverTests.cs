@@ -67,7 +67,7 @@ public class DriverTests
     public void AutotestBuffersAreTransferred()
     {
         using (new MeterStandIn(@"{""instrument_type"": 4, ""firmware"": 1040, ""wavelengths"": [1310, 1550],
-            ""autotest_one_way"": true, ""autotest_two_way"": true,
+            ""autotest_one_way"": true, ""autotest_two_way"": true, ""return_loss_supported"": true,
             ""one_way"": [{""wavelength"": 1310, ""remote_serial"": 7456, ""source_power"": -5.02, ""reading"": -7.81, ""reference"": -5.1}],
             ""two_way"": [{""wavelength"": 1550,
               ""local"": {""source_power"": -4.9, ""reference"": -5.05, ""rl_offset"": 0.35, ""reading"": -7.62, ""return_loss"": 42.1},
@@ -77,11 +77,21 @@ public class DriverTests
             meter.FindMeter();
             Assert.True(meter.AutoTestMode());
             Assert.True(meter.AutoTestTwoWayMode());
-            Assert.True(meter.AutoTestData().GetCurrent());
-            Assert.True(meter.AutoTest2WayInfo(1).GetCurrent());
+            netATData oneWay = meter.AutoTestData();
+            Assert.Equal(1310, oneWay.Wavelength());
+            Assert.Equal(-7.81, oneWay.PowerReading(), 2);
+            Assert.Equal(-5.02, oneWay.SourcePower(), 2);
+            Assert.Equal(7456, oneWay.RemoteSerialNo());
+            netATData info = meter.AutoTest2WayInfo(1);
+            Assert.Equal(1550, info.Wavelength());
+            Assert.Equal(-5.05, info.Reference(), 2);
+            Assert.Equal(-5.2, info.RemoteReference(), 2);
             netATData data = meter.AutoTest2WayData(1);
             Assert.Equal(1, data.WavelengthNumber());
-            Assert.True(data.GetCurrent());
+            Assert.True(data.GetCurrent(true));
+            Assert.Equal(-7.62, data.PowerReading(), 2);
+            Assert.Equal(-7.7, data.RemotePowerReading(), 2);
+            Assert.Equal(42.1, data.LocalReturnLoss(), 2);
             // Device 2 has no two-way entry, so its info block is refused.
             Assert.False(meter.AutoTest2WayInfo(2).GetCurrent());
             meter.Unlink();

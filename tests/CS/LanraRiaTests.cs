@@ -19,6 +19,8 @@ public class LanraRiaTests
         using (new DialogDriver(csv))
             SaveCsv();
         string[] lines = File.ReadAllLines(csv);
+        // The add-in's check accepts the trailer.
+        Assert.Equal(1, new TaltaDor.SecureData().FileAuthenticate(csv));
         File.Delete(csv);
         Assert.Matches(new Regex("^ \\{xcheck: [0-9a-f]{10}\\}$"), lines[lines.Length - 2]);
         return lines;

@@ -43,6 +43,15 @@ Public Enum LossTestType
     OtherTest
     LinkTest
     ChannelTest
+    ' The add-in's names: LinkLoss and Channel are the link and channel tests; the others are
+    ' further test modes, and the modes a report's channel/link field records.
+    LinkLoss = LinkTest
+    Channel = ChannelTest
+    CHErrTest
+    AddXtalk
+    ChanLinkFieldTxMode
+    ChanLinkFieldRxMode
+    LifeDataPwrRefMeasurement
 End Enum
 
 ''' <summary>

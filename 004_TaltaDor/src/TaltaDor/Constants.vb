@@ -2,9 +2,10 @@ Imports Microsoft.Office.Interop
 
 Namespace TaltaDor
 ''' <summary>
-''' Values start at 1, so an uninitialised LTCell holds 0, which matches no member.
+''' Values start at 1; an uninitialised LTCell holds 0, None.
 ''' </summary>
 Public Enum LTCell
+    None = 0
     PassFailPara1 = 1
     PassFailPara2 = 2
     JobDetailCell = 3
@@ -20,6 +21,8 @@ Public Enum LDcmd
 End Enum
 
 Public Enum LDCell
+    None = 0
+    NotLDParaCell = None
     ReferenceA = 1
     ReferenceB = 2
     PowerA = 3
@@ -36,6 +39,47 @@ Public Enum LDCell
     FibreLength = 11
     NumSplices = 12
     NumConnectors = 13
+End Enum
+
+''' <summary>
+''' PassFailFormula codes: 0 standard, 1 customer specification, 2 simple limit.
+''' </summary>
+Public Enum LimitType
+    LimitStandard = 0
+    LimitCustomer = 1
+    LimitSimple = 2
+End Enum
+
+''' <summary>
+''' A formula that depends on the test direction, set apart from the codes of LimitType.
+''' </summary>
+Public Enum PassFailFormulaType
+    pfBiDirectionDependent = 3
+End Enum
+
+''' <summary>
+''' The ends of the link as the settings number them (ConnectedMeter, RefLocation): A is 1, B is 2.
+''' </summary>
+Public Enum MeterLocation
+    MeterA = 1
+    MeterB = 2
+End Enum
+
+Public Enum TerminalLocation
+    trmA = 1
+    trmB = 2
+End Enum
+
+Public Enum TerminalType
+    TerminalA = 1
+    TerminalB = 2
+End Enum
+
+''' <summary>
+''' File formats of SaveReport.
+''' </summary>
+Public Enum IOFormat
+    RLG = 1
 End Enum
 
 ''' <summary>

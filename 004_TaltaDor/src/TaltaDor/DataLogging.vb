@@ -445,6 +445,68 @@ Partial Public Class DataLogging      ' Attached to WorkSheet called "DataLoggin
 
     End Sub
 
+    ''' <summary>
+    ''' Loads a log file written by DoSaveToFile back into the sheet: the header values go to their
+    ''' cells, and each point's number, time and power to the log rows.
+    ''' </summary>
+    Private Sub DoRestoreFromFile()
+        Dim VaR_Result As Object
+        Dim streamIn As StreamReader = Nothing
+        Dim sLine As String, sTag As String, sValue As String
+        Dim item As DataLogItem
+        Dim nRow As Integer = LogFirstRow
+
+        If VerifyLogon() Then Exit Sub
+        VaR_Result = KitsApplication.GetOpenFilename("Log Files (*.log),*.log", 0, ctlToolbar.GetString("DataLogMsg3.Text"))
+        If VarType(VaR_Result) <> vbString Then Exit Sub
+
+        Try
+            streamIn = New StreamReader(CStr(VaR_Result), System.Text.Encoding.Unicode)
+            cmdClearLog_Click()
+            Do While streamIn.Peek() >= 0
+                sLine = streamIn.ReadLine()
+                If InStr(sLine, vbTab) > 0 Then
+                    ' A point: number, time and power, as LogDataFields reads them.
+                    item = LogDataFields(sLine)
+                    If item.iNum < 0 Then Exit Do
+                    mysheet.Range(LogPointNoCol & nRow).Value = item.iNum
+                    mysheet.Range(LogTimeCol & nRow).Value = item.tTime.ToString("HH:mm:ss")
+                    mysheet.Range(LogPointDataCol & nRow).Value = item.dPower
+                    mysheet.Range(LinPointDataCol & nRow).Formula = "=" & ThisWorkbook.f(ThisWorkbook.FX.m_10pow) & "(" & _
+                        ThisWorkbook.f(ThisWorkbook.FX.m_Ln) & "(10)*(" & LogPointDataCol & nRow & "+" & LogRefCell & ")/10)"
+                    nRow += 1
+                ElseIf InStr(sLine, " = ") > 0 Then
+                    ' A header line: tag = value.
+                    sTag = Left(sLine, InStr(sLine, " = ") - 1)
+                    sValue = Mid(sLine, InStr(sLine, " = ") + 3)
+                    Select Case sTag
+                        Case ctlToolbar.GetString("LogFileTag2.Text")
+                            mysheet.Range(LogDateCell).Value = sValue
+                        Case ctlToolbar.GetString("LogFileTag3.Text")
+                            mysheet.Range(LambdaCell).Value = sValue
+                        Case ctlToolbar.GetString("LogFileTag8.Text")
+                            mysheet.Range(LogIntervalCell).Value = sValue
+                        Case ctlToolbar.GetString("LogFileTag5.Text")
+                            chkRelativeMode.Value = (sValue = "Yes")
+                        Case ctlToolbar.GetString("LogFileTag6.Text")
+                            mysheet.Range(LogRefCell).Value = sValue
+                        Case ctlToolbar.GetString("LogFileTag7.Text")
+                            mysheet.Range(LogDescCell).Value = sValue
+                    End Select
+                End If
+            Loop
+            mysheet.Range(LogIndexCell).Value = nRow - LogFirstRow
+            m_CurrentLogFile = CStr(VaR_Result)
+            mysheet.Range(LogFileCell).Value = m_CurrentLogFile
+            UpdateStatistics()
+            UpdateChart()
+        Catch ex As Exception
+            GerrorMessenger(ModNum, 48, ex.Message)
+        Finally
+            If streamIn IsNot Nothing Then streamIn.Close()
+        End Try
+    End Sub
+
     Private Sub cmdSaveReadings_Click()
         Dim VaR_Result As Object
 
@@ -747,6 +809,37 @@ Partial Public Class DataLogging      ' Attached to WorkSheet called "DataLoggin
             End With
 
         Catch Ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Fills the wavelength list with the meter's wavelengths (ids 1 to n) and selects the one it is
+    ''' set to; DLWavelenMap keeps each entry's wavelength id for the two-way auto test.
+    ''' </summary>
+    Private Sub UpdateWavelengthList()
+        Dim i As Integer
+        Dim dWavelength As Double, dCurrent As Double
+
+        If Not ThisWorkbook.m_tester.netMeter.LinkState() Then
+            Exit Sub
+        End If
+
+        ' Filling the list must not retune the meter through cboWavelength_Change.
+        bUpdataWaveLenList = True
+        Try
+            cboWavelength.Clear()
+            dCurrent = ThisWorkbook.m_tester.netMeter.Wavelength()
+            For i = 1 To System.Math.Min(CInt(ThisWorkbook.m_tester.netMeter.NumberOfWavelengths()), DLWavelenMap.Length)
+                dWavelength = ThisWorkbook.m_tester.netMeter.Wavelength(CByte(i))
+                cboWavelength.AddItem(CStr(dWavelength))
+                DLWavelenMap(i - 1) = i
+                If dWavelength = dCurrent Then cboWavelength.ListIndex = i - 1
+            Next i
+            mysheet.Range(LambdaCell).Value() = dCurrent
+        Catch ex As Exception
+            GerrorMessenger(ModNum, 49, ex.Message)
+        Finally
+            bUpdataWaveLenList = False
         End Try
     End Sub
 

@@ -758,6 +758,69 @@ Module General
     End Function
 
     ''' <summary>
+    ''' Records the standards of an XML-mapped sheet: each field is the list mapped to ns and the
+    ''' field's element, whose last cell is the list's empty insert row, so iStdCount cells hold
+    ''' iStdCount - 1 standards. Returns that number; the field being read is named on an error.
+    ''' </summary>
+    Private Function CheckInStdRecordXML(ByVal ws As Worksheet, ByRef aStandardSet() As LTStandards, ByVal iStdCount As Integer, ByVal iBaseCount As Integer, ByVal ns As String, ByVal sStdFile As String) As Integer
+        Dim sError As String = ""
+        Dim i As Integer, w As Integer
+
+        Try
+            For i = 0 To iStdCount - 2
+                With aStandardSet(iBaseCount + i)
+                    sError = "Num (" & CStr(i) & "), "
+                    .Num = StdField(ws, ns, "Num", i)
+                    sError = "Standard_x0020_Name (" & CStr(i) & "), "
+                    .StandardName = StdField(ws, ns, "Standard_x0020_Name", i)
+                    sError = "Issue_x0020_No (" & CStr(i) & "), "
+                    .IssueNo = StdField(ws, ns, "Issue_x0020_No", i)
+                    sError = "Pass_x002F_Fail_x0020_IL (" & CStr(i) & "), "
+                    .AvePassFailIL = (UCase(Left(CStr(StdField(ws, ns, "Pass_x002F_Fail_x0020_IL", i)), 1)) = "A")
+                    sError = "Allowed_x0020_Ref_x0020_Config (" & CStr(i) & "), "
+                    .AllowedRefConfig = StdField(ws, ns, "Allowed_x0020_Ref_x0020_Config", i)
+                    sError = "Reference_x0020_Loss (" & CStr(i) & "), "
+                    .ReferenceLoss = StdField(ws, ns, "Reference_x0020_Loss", i)
+                    sError = "Connector_x0020_Loss (" & CStr(i) & "), "
+                    .ConnectorLoss1 = StdField(ws, ns, "Connector_x0020_Loss", i)
+                    sError = "Connector_x0020_Other_x0020_Loss (" & CStr(i) & "), "
+                    .ConnectorLossOther = StdField(ws, ns, "Connector_x0020_Other_x0020_Loss", i)
+                    sError = "Splice_x0020_Loss (" & CStr(i) & "), "
+                    .SpliceLoss = StdField(ws, ns, "Splice_x0020_Loss", i)
+                    sError = "ORL_x0020_Loss (" & CStr(i) & "), "
+                    .ORLLoss = StdField(ws, ns, "ORL_x0020_Loss", i)
+                    sError = "Uncertainty (" & CStr(i) & "), "
+                    .Uncertainty = StdField(ws, ns, "Uncertainty", i)
+                    sError = "Max_x0020_Length (" & CStr(i) & "), "
+                    .MaxLength = StdField(ws, ns, "Max_x0020_Length", i)
+                    sError = "Propagation_x0020_Delay (" & CStr(i) & "), "
+                    .PropagationDelay = StdField(ws, ns, "Propagation_x0020_Delay", i)
+                    ReDim .WavelengLoss(4)
+                    For w = 0 To 3
+                        sError = "Wavelength_x0020_" & CStr(w + 1) & " (" & CStr(i) & "), "
+                        .WavelengLoss(w).Wavelength = StdField(ws, ns, "Wavelength_x0020_" & CStr(w + 1), i)
+                        sError = "LossPerKm_x0020_" & CStr(w + 1) & " (" & CStr(i) & "), "
+                        .WavelengLoss(w).LossPerKm = StdField(ws, ns, "LossPerKm_x0020_" & CStr(w + 1), i)
+                        sError = "Max_x0020_Loss_x0020_" & CStr(w + 1) & " (" & CStr(i) & "), "
+                        .WavelengLoss(w).MaxLoss = StdField(ws, ns, "Max_x0020_Loss_x0020_" & CStr(w + 1), i)
+                    Next w
+                End With
+            Next i
+        Catch ex As Exception
+            sError = KITSMsg.GetString("UIManagerMsg1.Text") & sStdFile & vbLf & KITSMsg.GetString("UIManagerMsg18.Text") & " " & sError
+            GerrorMessenger(ModNum, 7, ex.Message & vbLf & vbLf & sError)
+        End Try
+        CheckInStdRecordXML = iStdCount - 1
+    End Function
+
+    ''' <summary>
+    ''' The value of standard i (from 0) in the list mapped to ns and sElement.
+    ''' </summary>
+    Private Function StdField(ByVal ws As Worksheet, ByVal ns As String, ByVal sElement As String, ByVal i As Integer) As Object
+        Return ws.XmlMapQuery(ns & sElement).Cells(i + 1, 1).Value
+    End Function
+
+    ''' <summary>
     ''' Reads a sheet with no XML map by finding a header row whose column A contains "No" within
     ''' rows 1 to 200. The data rows are the numeric column A cells directly below that header.
     ''' </summary>

@@ -292,7 +292,7 @@ Public Class Hidden
             ' or never runs, leaves i non-zero.
             For i = i1 + 1 To Len(sLine)
                 If Not IsNumeric(Right(Left(sLine, i), 1)) Then
-                    TaltaDor.ThisWorkbook.m_International.xlArgDelim = Right(Left(sLine, i), 1)
+                    TaltaDor.ThisWorkbook.f.xlArgDelim = Right(Left(sLine, i), 1)
                     i1 = i + 1
                     i = 0
                     Exit For
@@ -301,7 +301,7 @@ Public Class Hidden
             If i <> 0 Then sFnString &= "List Separator, "
             For i = i1 + 1 To Len(sLine)
                 If Not IsNumeric(Right(Left(sLine, i), 1)) Then
-                    TaltaDor.ThisWorkbook.m_International.xlDecimal = Right(Left(sLine, i), 1)
+                    TaltaDor.ThisWorkbook.f.xlDecimal = Right(Left(sLine, i), 1)
                     i = 0
                     Exit For
                 End If

@@ -356,7 +356,7 @@ Public Class LabelPrinting
             ' A failure to register this sheet is reported but does not stop the buttons from
             ' being built.
             Try
-                ThisWorkbook.m_tbMan.AddDalviRens(shtIdx)
+                ThisWorkbook.m_tbMan.AddSollemexBars(shtIdx)
             Catch ex As ArgumentOutOfRangeException
                 GerrorMessenger(ModNum, 9, ex.Message)
             End Try
@@ -366,7 +366,7 @@ Public Class LabelPrinting
             If oKingBar Is Nothing Then Exit Sub
 
             ' Existing buttons are cleared first, because this runs on every activation.
-            ThisWorkbook.m_tbMan.ClearDalviren()
+            ThisWorkbook.m_tbMan.ClearSollemexbar()
             ThisWorkbook.m_tbMan.GetConnectNameTip(strCaption, strTooltip)
             ThisWorkbook.m_tbMan.AddButtonToBar(oKingBar, strCaption, 5, strTooltip, 16, shtIdx)
 

@@ -110,19 +110,19 @@ Partial Public Class LiveData
     ''' </summary>
     Private Sub SetLiveDataCellsRegions()
 
-        With ThisWorkbook
-            .LDSheetRegions.JobDetailsCol1 = JobDetailsCol1
-            .LDSheetRegions.JobDetailsCol2 = JobDetailsCol2
-            .LDSheetRegions.JobDetailsCol3 = JobDetailsCol3
-            .LDSheetRegions.TerminalCell = TerminalCell
-            .LDSheetRegions.CableDetailsCol1 = CableDetailsCol1
-            .LDSheetRegions.CableDetailsCol2 = CableDetailsCol2
-            .LDSheetRegions.PassFailFormulaCell = PassFailFormulaCell
-            .LDSheetRegions.LengthUnitCell = LengthUnitCell
-            .LDSheetRegions.StatAnalysisCol = StatAnalysisCol
-            .LDSheetRegions.StatAnalysisRow = StatAnalysisRow
-            .LDSheetRegions.TestDataCell = TestDataCell
-            .LDSheetRegions.m_MeasRow = m_MeasRow
+        With ThisWorkbook.LDSheetRegions
+            .JobDetailsCol1 = JobDetailsCol1
+            .JobDetailsCol2 = JobDetailsCol2
+            .JobDetailsCol3 = JobDetailsCol3
+            .TerminalCell = TerminalCell
+            .CableDetailsCol1 = CableDetailsCol1
+            .CableDetailsCol2 = CableDetailsCol2
+            .PassFailFormulaCell = PassFailFormulaCell
+            .LengthUnitCell = LengthUnitCell
+            .StatAnalysisCol = StatAnalysisCol
+            .StatAnalysisRow = StatAnalysisRow
+            .TestDataCell = TestDataCell
+            .m_MeasRow = m_MeasRow
         End With
 
     End Sub

@@ -291,7 +291,7 @@ Partial Public Class LiveDatacells
         ParseTestData = False
 
         'Strip out enclosing "", if any
-        If (Left$(sStr, 1) = Chr$(&H22) And Right$(sStr, 1) = Chr$(&H22)) Then
+        If (Left$(sStr, 1) = Chr(&H22) And Right$(sStr, 1) = Chr(&H22)) Then
             sStr = Mid$(sStr, 2, Len(sStr) - 2)
         End If
 

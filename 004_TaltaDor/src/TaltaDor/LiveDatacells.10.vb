@@ -163,7 +163,7 @@ Restart:
             ' closes the same number again.
             If ThisWorkbook.m_SecureData.bSecureData And ThisWorkbook.m_SecureData.bDataIsSecure Then
                 FileClose(iLogFile)
-                bAbort = ThisWorkbook.m_SecureData.SaveAuthenticFile(filename)
+                ThisWorkbook.m_SecureData.SaveAuthenticFile(filename)
             End If
 
 

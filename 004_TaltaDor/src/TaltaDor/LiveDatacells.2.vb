@@ -3,7 +3,6 @@ Imports Microsoft.Office.Interop
 
 Namespace TaltaDor
 Partial Public Class LiveDatacells
-    Const ModNum As Int32 = 59
 
 
     ''' <summary>

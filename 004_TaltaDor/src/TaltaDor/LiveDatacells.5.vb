@@ -52,7 +52,7 @@ Partial Public Class LiveDatacells
             k1 = (k - 1) * ThisWorkbook.m_Settings.NumOfWavelength + 1
 
             'Open the specified memory cell
-            MemCell = ThisWorkbook.m_tester.netMeter.MemLoc(CDouble(m))
+            MemCell = ThisWorkbook.m_tester.netMeter.MemLoc(CDbl(m))
 
             'Get the sort of data in this cell - NOTE: Will be the same as that stored for the file that was read in - Yea, right ... !
             n = MemCell.GetMemType

@@ -1,3 +1,4 @@
+Imports WelsaNix.General
 Namespace TaltaDor
 Public Class SecureData
 

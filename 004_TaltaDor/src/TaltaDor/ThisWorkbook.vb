@@ -54,6 +54,21 @@ Module ThisWorkbook
 
     Public f As GlobalSupport
 
+    ''' <summary>
+    ''' Indexes of the worksheet function names in KITSSpellings, as GetSpellings fills them; f(FX.x)
+    ''' gives the name in the workbook's language. m_10pow is EXP, used as EXP(LN(10)*x).
+    ''' </summary>
+    Public Enum FX
+        m_if = 1
+        m_Log10 = 3
+        m_min = 5
+        m_max = 6
+        m_average = 7
+        m_stdev = 8
+        m_10pow = 9
+        m_Ln = 10
+    End Enum
+
     Private m_losstesting As LossTesting
     Private m_livedata As LiveData
     Private m_datalogging As DataLogging
@@ -103,7 +118,7 @@ Module ThisWorkbook
                     m_newreport(m_currentreport).ReloadSollemexbar()
                 Case KitsSheet.SheetId.LabelPrinting
                     sDiag1 = sDiag1 & "LabelPrinting"
-                    m_labelprinting.ReloadSollemexbar()
+                    m_labelprinting.ReloadDalviren()
             End Select
         Catch iex As System.Exception
             WelsaNix.General.GerrorMessenger(ModNum, 5, sDiag1 & vbCrLf & iex.Message)
