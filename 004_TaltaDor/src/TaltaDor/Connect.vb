@@ -112,20 +112,20 @@ Namespace TaltaDor
     End Sub
 
 
-    Private Sub app_WorkbookBeforeClose(ByVal Wb As Microsoft.Office.Interop.Excel.Workbook, ByRef Cancel As Boolean)
+    Private Sub app_WorkbookBeforeClose(ByVal Wb As Microsoft.Office.Interop.Excel.Workbook, ByRef Cancel As Boolean) Handles app.WorkbookBeforeClose
         If m_hidden Is Nothing Then Exit Sub
         If m_hidden.CheckWorkbookVersion() = False Then Exit Sub
 
     End Sub
 
 
-    Private Sub app_WorkbookBeforePrint(ByVal Wb As Microsoft.Office.Interop.Excel.Workbook, ByRef Cancel As Boolean)
+    Private Sub app_WorkbookBeforePrint(ByVal Wb As Microsoft.Office.Interop.Excel.Workbook, ByRef Cancel As Boolean) Handles app.WorkbookBeforePrint
         If IsKits(Wb) = True Then
             Workbook_BeforePrint(Cancel)
         End If
     End Sub
 
-    Private Sub app_WorkbookBeforeSave(ByVal Wb As Microsoft.Office.Interop.Excel.Workbook, ByVal SaveAsUI As Boolean, ByRef Cancel As Boolean)
+    Private Sub app_WorkbookBeforeSave(ByVal Wb As Microsoft.Office.Interop.Excel.Workbook, ByVal SaveAsUI As Boolean, ByRef Cancel As Boolean) Handles app.WorkbookBeforeSave
         If bOpenKitsTemplate Then Exit Sub
         If m_hidden.CheckWorkbookVersion() = False Then Exit Sub
 
