@@ -398,4 +398,35 @@ Public Class WelsaNixForms
         again.Show()
         Assert.True(stillProtected)
     End Sub
+
+    ' The label settings pass through the host as hidden-sheet variables: each request is answered
+    ' from this table and handed back to the matching step, as the add-in's LabelPrinting does.
+    <Fact>
+    Public Sub LabelSetupReadsAndStoresItsVariablesThroughTheHost()
+        Dim vars As New Dictionary(Of String, String) From {
+            {"Label Layout Letter", "Numbers=3;Top=1.25;Side=0.5;"},
+            {"Label Format Loss Type", ""}, {"Label Format User Item 1", ""}, {"Label Format User Item 2", ""}}
+        Dim f As New frmLabelSetup With {.LayoutNames = "A4;Letter;", .LabelPaperFormat = "A4"}
+        AddHandler f.LabelGetVarHidden, Sub(name As String, i As Integer)
+                                            f.VarStringUpdate = If(vars.ContainsKey(name), vars(name), "")
+                                            Select Case i
+                                                Case 2 : f.cboPaperTypes_Rest()
+                                                Case 6 : f.UpdateLabelParas_2()
+                                                Case 7 : f.UpdateLabelParas_3()
+                                                Case 8 : f.UpdateLabelParas_4()
+                                            End Select
+                                        End Sub
+        AddHandler f.SetVarHidden, Sub(name As String, value As String) vars(name) = value
+        Dim topMargin As Decimal
+        OnShown(f, Sub()
+                       Ctl(Of ComboBox)(f, "cboPaperTypes").SelectedIndex = 1
+                       topMargin = Ctl(Of NumericUpDown)(f, "numTopMargin").Value
+                       Ctl(Of TextBox)(f, "txtCompanyLogo").Text = "Acme"
+                       Ctl(Of Button)(f, "cmdApply").PerformClick()
+                   End Sub)
+        f.Show()
+        Assert.Equal(125D, topMargin)
+        Assert.Equal("Letter", vars("Label Paper Format"))
+        Assert.Equal("Default=Acme;", vars("Label Format User Item 1"))
+    End Sub
 End Class
