@@ -110,6 +110,10 @@ Namespace Microsoft.Vbe.Interop.Forms
             If pvargIndex Is Nothing Then m_List.Add(CStr(pvargItem)) Else m_List.Insert(CInt(pvargIndex), CStr(pvargItem))
         End Sub
 
+        Public Sub RemoveItem(pvargIndex As Object)
+            m_List.RemoveAt(CInt(pvargIndex))
+        End Sub
+
         Public Sub Clear()
             m_List.Clear()
             Text = ""
@@ -206,9 +210,17 @@ Namespace Microsoft.Vbe.Interop.Forms
 
     Public Class MultiPage
         Inherits Control
+        ''' <summary>The page shown.</summary>
+        Public Property SelectedItem As Page
+    End Class
+
+    Public Class Page
+        Inherits Control
     End Class
 
     Public Class UserForm
         Inherits Control
+        ''' <summary>The controls on the form, in order.</summary>
+        Public ReadOnly Property Controls As New List(Of Control)
     End Class
 End Namespace

@@ -38,17 +38,17 @@ Public Class Hidden
         End If
     End Function
 
-    Sub DeleteVariable(ByVal strName As String)
+    Sub DeleteVariable(ByVal strName As String, Optional ByVal bIgnoreStatus As Boolean = False)
         ' try to find variable name in column A in range first_row to Last_Row
         ' + delete --if it exists
         Dim Loc As Integer = FindVar(strName)
         If Loc >= 1 Then
             mysheet.Range("A" & Loc & ":B" & Loc).Delete()
-            General.m_HC_Data_Changed = True
+            If Not bIgnoreStatus Then General.m_HC_Data_Changed = True
         End If
     End Sub
 
-    Sub SetVariable(ByVal strName As String, ByVal strValue As String)
+    Sub SetVariable(ByVal strName As String, ByVal strValue As String, Optional ByVal bIgnoreStatus As Boolean = False)
         ' try to find variable name in column A in range first_row to Last_Row
         ' + set the value of the adjacent cell in column B=strvalue
         Dim Loc As Integer = FindVar(strName)
@@ -64,7 +64,7 @@ Public Class Hidden
 
         mysheet.Range("B" & Loc).Value2 = CStr(strValue)
 
-        If UCase(strValue) <> UCase(strCurrentValue) Then General.m_HC_Data_Changed = True
+        If Not bIgnoreStatus And UCase(strValue) <> UCase(strCurrentValue) Then General.m_HC_Data_Changed = True
     End Sub
 
     Private Function FindVar(ByVal strName As String) As Integer

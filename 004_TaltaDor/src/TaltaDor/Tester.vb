@@ -1,3 +1,4 @@
+Imports KiDrv2Lib
 Imports LanreLix
 Imports LanreLix.kits
 Imports WelsaNix
@@ -529,6 +530,24 @@ Bad:
                 Case 2 : Return KITSMsg.GetString("TestDirectionMsg3.Text")
                 Case Else : Return ""
             End Select
+        End Function
+
+        Public Function LegacyError(ByVal nMsgCat As Integer, ByVal nCode As Integer) As String
+            Dim s As String
+            Dim m_ErrMsgs As New ErrMsgs
+
+            m_ErrMsgs.GetMessage(nMsgCat)
+            If nCode > m_ErrMsgs.PartCount Then
+                'what???
+                Debug.Assert(False, "Legacy Error code not found")
+                GoTo NoMessage
+            End If
+
+            ' nCode is 1-based against the zero-based parts. A code past PartCount returns Nothing.
+            s = m_ErrMsgs.Part(nCode - 1)
+NoMessage:
+            m_ErrMsgs = Nothing
+            LegacyError = s
         End Function
 
         ''' <summary>

@@ -73,7 +73,7 @@ Module ThisWorkbook
     Private m_livedata As LiveData
     Private m_datalogging As DataLogging
     Private m_meterreading As MeterReading
-    Private m_labelprinting As LabelPrinting
+    Friend m_labelprinting As LabelPrinting
     Private m_meterdump As MeterDump
 
     Public sKitsBlankFile As String

@@ -1,5 +1,6 @@
 Imports Interop
 Imports Interop.MIDRIVESLib
+Imports WelsaNix
 
 Namespace TaltaDor
 Public Class frmLabelSetup
@@ -164,13 +165,13 @@ Public Class frmLabelSetup
     Private Sub cmdClose_Click()
         ' The form reference is dropped before the DestroyForm call for this ModNum.
         Me.frmThis = Nothing
-        Application.Run("DestroyForm", ModNum)
+        KitsApplication.Run("DestroyForm", ModNum)
     End Sub
 
     Private Sub spbLabelsPerRow_Change()
         ' Copies the spinner's value into the text box through the default properties of both
         ' controls.
-        Me.txtLabelsPerRow = spbLabelsPerRow
+        Me.txtLabelsPerRow.Value = spbLabelsPerRow.Value
     End Sub
 
     ''' <summary>
@@ -198,8 +199,8 @@ Public Class frmLabelSetup
                 Names = Left(Names, iPos - 1) & Mid(Names, iPos + Len(Entry))
                 m_Hidden.SetVariable("Label Layout Names", Names, True)
             Else
-                GtextMessenger(7, 7, m_tester.LegacyError(1007071, 1) & _
-                    Paper & m_tester.LegacyError(1007071, 2), "")
+                GerrorMessenger(7, 7, m_tester.LegacyError(1007071, 1) & _
+                    Paper & m_tester.LegacyError(1007071, 2))
                 Exit Sub
             End If
             m_Hidden.DeleteVariable("Label Layout " & Paper, True)
@@ -210,7 +211,7 @@ Public Class frmLabelSetup
                 End If
             Next
             ' Saves only after the list, the variable and the combo have all been updated.
-            m_Hidden.SaveToFile("Label Layout")
+            m_labelprinting.SaveToExtFile("Label Layout")
         Catch ex As Exception
 
         End Try
@@ -232,43 +233,43 @@ Public Class frmLabelSetup
                 Name = CStr(Me.frmThis.Controls.Item(i - 1).Name)
                 Select Case Name
                     Case "cmdClose"
-                        cmdClose = Application.Run("FormButton", ModNum, Name)
+                        cmdClose = KitsApplication.Run("FormButton", ModNum, Name)
                     Case "cmdChangeFont"
-                        cmdChangeFont = Application.Run("FormButton", ModNum, Name)
+                        cmdChangeFont = KitsApplication.Run("FormButton", ModNum, Name)
                     Case "cmdApply"
-                        cmdApply = Application.Run("FormButton", ModNum, Name)
+                        cmdApply = KitsApplication.Run("FormButton", ModNum, Name)
                     Case "cmdDelete"
-                        cmdDelete = Application.Run("FormButton", ModNum, Name)
+                        cmdDelete = KitsApplication.Run("FormButton", ModNum, Name)
                     Case "cmdNew"
-                        cmdNew = Application.Run("FormButton", ModNum, Name)
+                        cmdNew = KitsApplication.Run("FormButton", ModNum, Name)
                     Case "cboItemNames"
-                        cboItemNames = Application.Run("FormCombo", ModNum, Name)
+                        cboItemNames = KitsApplication.Run("FormCombo", ModNum, Name)
                     Case "cboLossTypes"
-                        cboLossTypes = Application.Run("FormCombo", ModNum, Name)
+                        cboLossTypes = KitsApplication.Run("FormCombo", ModNum, Name)
                     Case "cboPaperTypes"
-                        cboPaperTypes = Application.Run("FormCombo", ModNum, Name)
+                        cboPaperTypes = KitsApplication.Run("FormCombo", ModNum, Name)
                     Case "chkFineTuning"
-                        chkFineTuning = Application.Run("FormCheckbox", ModNum, Name)
+                        chkFineTuning = KitsApplication.Run("FormCheckbox", ModNum, Name)
                     Case "chkFineTuning2"
-                        chkFineTuning2 = Application.Run("FormCheckbox", ModNum, Name)
+                        chkFineTuning2 = KitsApplication.Run("FormCheckbox", ModNum, Name)
                     Case "chkNewLine"
-                        chkNewLine = Application.Run("FormCheckbox", ModNum, Name)
+                        chkNewLine = KitsApplication.Run("FormCheckbox", ModNum, Name)
                     Case "chkPrintable"
-                        chkPrintable = Application.Run("FormCheckbox", ModNum, Name)
+                        chkPrintable = KitsApplication.Run("FormCheckbox", ModNum, Name)
                     Case "spbWidth"
-                        spbWidth = Application.Run("FormSpinButton", ModNum, Name)
+                        spbWidth = KitsApplication.Run("FormSpinButton", ModNum, Name)
                     Case "spbSideMargin"
-                        spbSideMargin = Application.Run("FormSpinButton", ModNum, Name)
+                        spbSideMargin = KitsApplication.Run("FormSpinButton", ModNum, Name)
                     Case "spbTopMargin"
-                        spbTopMargin = Application.Run("FormSpinButton", ModNum, Name)
+                        spbTopMargin = KitsApplication.Run("FormSpinButton", ModNum, Name)
                     Case "spbPitchV"
-                        spbPitchV = Application.Run("FormSpinButton", ModNum, Name)
+                        spbPitchV = KitsApplication.Run("FormSpinButton", ModNum, Name)
                     Case "spbPitchH"
-                        spbPitchH = Application.Run("FormSpinButton", ModNum, Name)
+                        spbPitchH = KitsApplication.Run("FormSpinButton", ModNum, Name)
                     Case "spbHeight"
-                        spbHeight = Application.Run("FormSpinButton", ModNum, Name)
+                        spbHeight = KitsApplication.Run("FormSpinButton", ModNum, Name)
                     Case "spbLabelsPerRow"
-                        spbLabelsPerRow = Application.Run("FormSpinButton", ModNum, Name)
+                        spbLabelsPerRow = KitsApplication.Run("FormSpinButton", ModNum, Name)
                     Case "Label1"
                         Label1 = Me.frmThis.Controls.Item(i - 1)
                     Case "Label2"
@@ -294,29 +295,29 @@ Public Class frmLabelSetup
                     Case "Label13"
                         Label13 = Me.frmThis.Controls.Item(i - 1)
                     Case "txtCompanyLogo"
-                        txtCompanyLogo = Application.Run("FormTextbox", ModNum, Name)
+                        txtCompanyLogo = KitsApplication.Run("FormTextbox", ModNum, Name)
                     Case "txtBatchNumber"
-                        txtBatchNumber = Application.Run("FormTextbox", ModNum, Name)
+                        txtBatchNumber = KitsApplication.Run("FormTextbox", ModNum, Name)
                     Case "txtLabelsPerRow"
-                        txtLabelsPerRow = Application.Run("FormTextbox", ModNum, Name)
+                        txtLabelsPerRow = KitsApplication.Run("FormTextbox", ModNum, Name)
                     Case "txtTopMargin"
-                        txtTopMargin = Application.Run("FormTextbox", ModNum, Name)
+                        txtTopMargin = KitsApplication.Run("FormTextbox", ModNum, Name)
                     Case "txtSideMargin"
-                        txtSideMargin = Application.Run("FormTextbox", ModNum, Name)
+                        txtSideMargin = KitsApplication.Run("FormTextbox", ModNum, Name)
                     Case "txtPitchH"
-                        txtPitchH = Application.Run("FormTextbox", ModNum, Name)
+                        txtPitchH = KitsApplication.Run("FormTextbox", ModNum, Name)
                     Case "txtPitchV"
-                        txtPitchV = Application.Run("FormTextbox", ModNum, Name)
+                        txtPitchV = KitsApplication.Run("FormTextbox", ModNum, Name)
                     Case "txtWidth"
-                        txtWidth = Application.Run("FormTextbox", ModNum, Name)
+                        txtWidth = KitsApplication.Run("FormTextbox", ModNum, Name)
                     Case "txtHeight"
-                        txtHeight = Application.Run("FormTextbox", ModNum, Name)
+                        txtHeight = KitsApplication.Run("FormTextbox", ModNum, Name)
                     Case "txtFontName"
-                        txtFontName = Application.Run("FormTextbox", ModNum, Name)
+                        txtFontName = KitsApplication.Run("FormTextbox", ModNum, Name)
                     Case "txtFontStyle"
-                        txtFontStyle = Application.Run("FormTextbox", ModNum, Name)
+                        txtFontStyle = KitsApplication.Run("FormTextbox", ModNum, Name)
                     Case "txtFontSize"
-                        txtFontSize = Application.Run("FormTextbox", ModNum, Name)
+                        txtFontSize = KitsApplication.Run("FormTextbox", ModNum, Name)
                     Case "Frame4"
                         Frame4 = Me.frmThis.Controls.Item(i - 1)
 
@@ -337,12 +338,12 @@ Public Class frmLabelSetup
     ''' </summary>
     Public Sub Show()
         ConnectHandler()
-        Application.Run("ShowForm", ModNum)
+        KitsApplication.Run("ShowForm", ModNum)
     End Sub
 
     Sub New(ByVal h As Hidden)
         m_Hidden = h
-        Me.frmThis = Application.Run("NewForm", ModNum)
+        Me.frmThis = KitsApplication.Run("NewForm", ModNum)
     End Sub
 End Class
 End Namespace

@@ -94,7 +94,7 @@ Public Class frmMemorySetup
         frmThis = Nothing
         ' The local reference is dropped before the macro destroys the form; no result field is
         ' changed.
-        General.Application.Run("DestroyForm", ModNum)
+        General.KitsApplication.Run("DestroyForm", ModNum)
     End Sub
     '------------------------------------------------------------------------------------------------
     '------------------------------------------------------------------------------------------------
@@ -106,7 +106,7 @@ Public Class frmMemorySetup
         DownloadNow = True
         ' Same order as Cancel and Dispose: drop the reference, then destroy the form.
         frmThis = Nothing
-        General.Application.Run("DestroyForm", ModNum)
+        General.KitsApplication.Run("DestroyForm", ModNum)
     End Sub
     '------------------------------------------------------------------------------------------------
     '------------------------------------------------------------------------------------------------
@@ -127,7 +127,7 @@ Public Class frmMemorySetup
             If chkMatch1.Value Then LC += 1
             If chkMatch2.Value Then LC += 1
             If (LC <= 0) Then
-                Call GtextMessenger(8, 5, m_tester.LegacyError(1028051, 1), "")
+                Call WelsaNix.General.GerrorMessenger(8, 5, m_tester.LegacyError(1028051, 1))
                 Exit Sub
             End If
             '---------------------------------------------------
@@ -146,7 +146,7 @@ Public Class frmMemorySetup
             LastIndex = CInt(MemoryStartIndex + N - 1)
             ' The highest usable index is MemoryCount - 1 because indices count from zero.
             If (LastIndex > (MemoryCount - 1)) Then         'last index exceeds memory size 
-                Call GtextMessenger(8, 5, m_tester.LegacyError(1028051, 2), "")
+                Call WelsaNix.General.GerrorMessenger(8, 5, m_tester.LegacyError(1028051, 2))
                 Exit Sub
             End If
             '--------------------------------------------------- 
@@ -173,39 +173,39 @@ Public Class frmMemorySetup
                     Case "cmdOK"
                         ' Fetched through a macro and stored in a WithEvents field; assigning a
                         ' new object to such a field moves its event handlers to that object.
-                        cmdOK = General.Application.Run("FormButton", ModNum, ID)
+                        cmdOK = General.KitsApplication.Run("FormButton", ModNum, ID)
                     Case "cmdCancel"
-                        cmdCancel = General.Application.Run("FormButton", ModNum, ID)
+                        cmdCancel = General.KitsApplication.Run("FormButton", ModNum, ID)
                     Case "cmdApply"
-                        cmdApply = General.Application.Run("FormButton", ModNum, ID)
+                        cmdApply = General.KitsApplication.Run("FormButton", ModNum, ID)
                     Case "cboOrganisation"
-                        cboOrganisation = General.Application.Run("FormCombo", ModNum, ID)
+                        cboOrganisation = General.KitsApplication.Run("FormCombo", ModNum, ID)
                     Case "spbMemoryStart"
-                        spbMemoryStart = General.Application.Run("FormSpinButton", ModNum, ID)
+                        spbMemoryStart = General.KitsApplication.Run("FormSpinButton", ModNum, ID)
                     Case "spbFibreStart"
-                        spbFibreStart = General.Application.Run("FormSpinButton", ModNum, ID)
+                        spbFibreStart = General.KitsApplication.Run("FormSpinButton", ModNum, ID)
                     Case "spbTestedFibres"
-                        spbTestedFibres = General.Application.Run("FormSpinButton", ModNum, ID)
+                        spbTestedFibres = General.KitsApplication.Run("FormSpinButton", ModNum, ID)
                     Case "chkFastSpin"
-                        chkFastSpin = General.Application.Run("FormCheckbox", ModNum, ID)
+                        chkFastSpin = General.KitsApplication.Run("FormCheckbox", ModNum, ID)
                     Case "chkMatch1"
-                        chkMatch1 = General.Application.Run("FormCheckbox", ModNum, ID)
+                        chkMatch1 = General.KitsApplication.Run("FormCheckbox", ModNum, ID)
                     Case "chkMatch2"
-                        chkMatch2 = General.Application.Run("FormCheckbox", ModNum, ID)
+                        chkMatch2 = General.KitsApplication.Run("FormCheckbox", ModNum, ID)
                     Case "chkDownloadNow"
-                        chkDownloadNow = General.Application.Run("FormCheckbox", ModNum, ID)
+                        chkDownloadNow = General.KitsApplication.Run("FormCheckbox", ModNum, ID)
                     Case "txtMemoryStart"
-                        txtMemoryStart = General.Application.Run("FormTextbox", ModNum, ID)
+                        txtMemoryStart = General.KitsApplication.Run("FormTextbox", ModNum, ID)
                     Case "txtOrganisation"
-                        txtOrganisation = General.Application.Run("FormTextbox", ModNum, ID)
+                        txtOrganisation = General.KitsApplication.Run("FormTextbox", ModNum, ID)
                     Case "txtLambda1"
-                        txtLambda1 = General.Application.Run("FormTextbox", ModNum, ID)
+                        txtLambda1 = General.KitsApplication.Run("FormTextbox", ModNum, ID)
                     Case "txtLambda2"
-                        txtLambda2 = General.Application.Run("FormTextbox", ModNum, ID)
+                        txtLambda2 = General.KitsApplication.Run("FormTextbox", ModNum, ID)
                     Case "txtFibreStart"
-                        txtFibreStart = General.Application.Run("FormTextbox", ModNum, ID)
+                        txtFibreStart = General.KitsApplication.Run("FormTextbox", ModNum, ID)
                     Case "txtFibresTested"
-                        txtFibresTested = General.Application.Run("FormTextbox", ModNum, ID)
+                        txtFibresTested = General.KitsApplication.Run("FormTextbox", ModNum, ID)
                     Case "mpgSections"
                         ' Not declared WithEvents, so the collection item is stored directly.
                         mpgSections = frmThis.Controls.Item(I - 1)
@@ -239,7 +239,7 @@ Public Class frmMemorySetup
         ' Fields are wired before ShowForm so events raised while the form is shown reach this
         ' class.
         ConnectHandler()                                    'Connect to module and class handlers
-        General.Application.Run("ShowForm", ModNum)
+        General.KitsApplication.Run("ShowForm", ModNum)
     End Sub
 
 #End Region
@@ -255,7 +255,7 @@ Public Class frmMemorySetup
         MyBase.New()
 
         '--------------------
-        frmThis = General.Application.Run("NewForm", ModNum)
+        frmThis = General.KitsApplication.Run("NewForm", ModNum)
     End Sub
     Public Sub Dispose() Implements IDisposable.Dispose
         Dispose(True)
@@ -298,7 +298,7 @@ Public Class frmMemorySetup
                 frmThis = Nothing
 
                 ' This can run a second time after OK or Cancel has already called DestroyForm.
-                General.Application.Run("DestroyForm", ModNum)
+                General.KitsApplication.Run("DestroyForm", ModNum)
             Catch ex As Exception
 
                 'Exception - Possible Explanation:  A control may be missing on the MS Form  
