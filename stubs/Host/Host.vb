@@ -1,0 +1,171 @@
+' Stands in for Excel as the add-in's host: it loads the add-in by its ProgId, opens workbooks
+' raising Excel's events, and lets a user act as in Excel, one command a line on standard input:
+'   click CAPTION     clicks the menu item or toolbar button of that caption, in any bar or popup
+'   press NAME        clicks the button (OLE object) of that name or caption on the active sheet
+'   sheet NAME        activates the sheet of the active workbook
+'   select A1         selects the cell or range of the active sheet (SelectionChange)
+'   dbl A1            double-clicks the cell (BeforeDoubleClick)
+'   change A1 VALUE   enters VALUE into the cell (its value is set, then Change)
+'   open FILE         opens a workbook (WorkbookOpen, then the activation events)
+'   save FILE         saves the active workbook as FILE (SaveAs: WorkbookBeforeSave)
+'   print             prints the active sheet (WorkbookBeforePrint; there is no printer)
+'   close             closes the active workbook (WorkbookBeforeClose)
+'   quit              ends Excel (OnBeginShutdown, OnDisconnection); so does the end of the input
+' After each command it shows the active workbook and sheet, the sheet's cells and the command bars.
+' Usage: Host.exe [WORKBOOK]
+Imports Microsoft.Office.Core
+Imports Excel = Microsoft.Office.Interop.Excel
+Imports MSForms = Microsoft.Vbe.Interop.Forms
+
+Module Host
+    ' Excel has a used range; the stand-in has none, so this part of the sheet is shown.
+    Private Const Shown As String = "A1:AZ1000"
+    Private app As Excel.Application
+    Private ReadOnly input As New Concurrent.BlockingCollection(Of String)
+
+    <STAThread>
+    Sub Main(args As String())
+        app = New Excel.Application()
+        ' Excel finds the add-in's assembly through the registry; here it lies beside this program.
+        Reflection.Assembly.Load("TaltaDor")
+        Dim addIn = CType(CreateObject("TaltaDor.Connect"), Extensibility.IDTExtensibility2)
+        Dim custom As Array = New Object() {}
+        addIn.OnConnection(app, Extensibility.ext_ConnectMode.ext_cm_Startup, Nothing, custom)
+        addIn.OnStartupComplete(custom)
+        Run(Sub() If args.Length > 0 Then app.Workbooks.Open(args(0)) Else app.Workbooks.Add())
+        Show()
+
+        ' Standard input is read aside, so that the add-in's windows and timers go on as in Excel.
+        Dim reader As New Threading.Thread(
+            Sub()
+                Dim l = Console.ReadLine()
+                While l IsNot Nothing
+                    input.Add(l)
+                    l = Console.ReadLine()
+                End While
+                input.CompleteAdding()
+            End Sub) With {.IsBackground = True}
+        reader.Start()
+        Dim line = NextLine()
+        While line IsNot Nothing
+            Dim words = line.Trim().Split(New Char() {" "c}, 3, StringSplitOptions.RemoveEmptyEntries)
+            If words.Length > 0 Then
+                Console.WriteLine("> " & line.Trim())
+                Dim verb = words(0).ToLowerInvariant()
+                If verb = "quit" Then Exit While
+                Dim arg = If(words.Length > 1, line.Trim().Substring(words(0).Length).Trim(), "")
+                Run(Sub() Command(verb, arg, words))
+                Show()
+            End If
+            line = NextLine()
+        End While
+
+        addIn.OnBeginShutdown(custom)
+        addIn.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, custom)
+    End Sub
+
+    ''' <summary>The next command line, pumping window messages while waiting; Nothing at the end of the input.</summary>
+    Private Function NextLine() As String
+        Dim line As String = Nothing
+        While Not input.IsCompleted
+            If input.TryTake(line, 50) Then Return line
+            Windows.Forms.Application.DoEvents()
+        End While
+        Return Nothing
+    End Function
+
+    Private Sub Command(verb As String, arg As String, words As String())
+        Dim ws = app.ActiveSheet
+        Select Case verb
+            Case "click"
+                Dim c = FindControl(app.CommandBars.Cast(Of CommandBar)().SelectMany(Function(b) b.Controls.Cast(Of CommandBarControl)()), arg)
+                If c Is Nothing Then Console.WriteLine("no menu item or button """ & arg & """") Else c.Execute()
+            Case "press"
+                Dim b = ws.OLEObjects.Cast(Of Excel.OLEObject)().Select(Function(o) TryCast(o.Object, MSForms.CommandButton)).FirstOrDefault(Function(x) x IsNot Nothing AndAlso x.Visible AndAlso (Same(x.Name, arg) OrElse Same(x.Caption, arg)))
+                If b Is Nothing Then Console.WriteLine("no button """ & arg & """") Else b.RaiseClick()
+            Case "sheet"
+                app.ActiveWorkbook.Sheets(arg).Activate()
+            Case "select"
+                ws.Range(arg).Select()
+            Case "dbl"
+                If CType(ws, Excel.WorksheetClass).RaiseBeforeDoubleClick(ws.Range(arg)) Then Console.WriteLine("(double-click cancelled)")
+            Case "change"
+                ' Setting the value raises Change, as a user's entry does.
+                ws.Range(words(1)).Value = If(words.Length > 2, words(2), "")
+            Case "open"
+                app.Workbooks.Open(arg)
+            Case "save"
+                app.ActiveWorkbook.SaveAs(arg)
+            Case "print"
+                ws.PrintOut()
+            Case "close"
+                app.ActiveWorkbook.Close()
+            Case Else
+                Console.WriteLine("unknown command: " & verb)
+        End Select
+    End Sub
+
+    ''' <summary>Runs what the user did; a fault is shown, as Excel shows a failed action, and the host goes on.</summary>
+    Private Sub Run(action As Action)
+        Try
+            action()
+        Catch ex As Exception
+            Console.WriteLine("error: " & ex.GetType().Name & ": " & ex.Message)
+        End Try
+    End Sub
+
+    Private Function Same(a As String, b As String) As Boolean
+        Return String.Equals(a.Replace("&", ""), b.Replace("&", ""), StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    ''' <summary>The first visible control of that caption among these controls and their popups.</summary>
+    Private Function FindControl(controls As IEnumerable(Of CommandBarControl), caption As String) As CommandBarControl
+        For Each c In controls
+            If Not c.Visible Then Continue For
+            If Same(c.Caption, caption) Then Return c
+            If TypeOf c Is CommandBarPopup Then
+                Dim found = FindControl(CType(c, CommandBarPopup).Controls.Cast(Of CommandBarControl)(), caption)
+                If found IsNot Nothing Then Return found
+            End If
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>The active workbook and sheet, the sheet's cells and buttons, and the command bars.</summary>
+    Private Sub Show()
+        Dim wb = app.ActiveWorkbook
+        Dim ws = app.ActiveSheet
+        Console.WriteLine("workbook: " & If(wb Is Nothing, "(none)", wb.Name) & "  sheet: " & If(ws Is Nothing, "(none)", ws.Name))
+        If ws IsNot Nothing Then
+            Dim area = ws.Range(Shown)
+            Dim values = CType(area.Value, Object(,))
+            For r = 1 To values.GetUpperBound(0)
+                For c = 1 To values.GetUpperBound(1)
+                    Dim v = values(r, c)
+                    If v IsNot Nothing AndAlso CStr(v) <> "" Then Console.WriteLine("  " & area(r, c).Address(False, False) & " = " & CStr(v))
+                Next
+            Next
+            For Each o As Excel.OLEObject In ws.OLEObjects
+                Dim btn = TryCast(o.Object, MSForms.CommandButton)
+                If btn IsNot Nothing Then Console.WriteLine("  button " & o.Name & ": " & btn.Caption & Marks(btn.Enabled, o.Visible))
+            Next
+        End If
+        For Each b As CommandBar In app.CommandBars
+            If b.Controls.Count = 0 Then Continue For
+            Console.WriteLine("bar " & b.Name & Marks(b.Enabled, b.Visible OrElse b.Position = MsoBarPosition.msoBarMenuBar))
+            ShowControls(b.Controls, "  ")
+        Next
+        Console.WriteLine()
+    End Sub
+
+    Private Sub ShowControls(controls As CommandBarControls, indent As String)
+        For Each c As CommandBarControl In controls
+            Console.WriteLine(indent & c.Caption & If(TypeOf c Is CommandBarPopup, " >", "") & Marks(c.Enabled, c.Visible))
+            If TypeOf c Is CommandBarPopup Then ShowControls(CType(c, CommandBarPopup).Controls, indent & "  ")
+        Next
+    End Sub
+
+    Private Function Marks(enabled As Boolean, visible As Boolean) As String
+        Return If(enabled, "", " [disabled]") & If(visible, "", " [hidden]")
+    End Function
+End Module
