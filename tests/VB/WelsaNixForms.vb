@@ -23,7 +23,7 @@ Public Class WelsaNixForms
 
     ' Answers each message box that opens while the dialog runs; the list collects their texts.
     Private Shared Reply As DialogResult, Boxes As List(Of String), Boxer As Timer
-    Private Shared Function Answer(ByVal r As DialogResult) As List(Of String)
+    Friend Shared Function Answer(ByVal r As DialogResult) As List(Of String)
         Reply = r : Boxes = New List(Of String)
         If Boxer Is Nothing Then
             Boxer = New Timer With {.Interval = 200}
