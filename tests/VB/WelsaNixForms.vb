@@ -429,4 +429,40 @@ Public Class WelsaNixForms
         Assert.Equal("Letter", vars("Label Paper Format"))
         Assert.Equal("Default=Acme;", vars("Label Format User Item 1"))
     End Sub
+
+    <Fact>
+    Public Sub SelectWLKeepsOneRealWavelength()
+        Dim settings As New LossTestingSettings With {.NumOfWavelength = 2}
+        settings.Wavelength(0) = 1310 : settings.Wavelength(1) = 1550
+        Dim f As New frmSelectWL With {.Wavelength1 = 0, .Wavelength2 = 1}
+        f.SetWavelengths(settings)
+        Dim okAfterFirst, okAfterBoth As Boolean
+        OnShown(f, Sub()
+                       Ctl(Of ComboBox)(f, "cboWavelength2").SelectedIndex = 2
+                       okAfterFirst = Ctl(Of Button)(f, "cmdOK").Enabled
+                       ' "----" in both boxes is refused.
+                       Ctl(Of ComboBox)(f, "cboWavelength1").SelectedIndex = 2
+                       okAfterBoth = Ctl(Of Button)(f, "cmdOK").Enabled
+                   End Sub)
+        f.Show()
+        Assert.True(okAfterFirst)
+        Assert.False(okAfterBoth)
+        Assert.Equal(2, f.Wavelength2)
+    End Sub
+
+    <Fact>
+    Public Sub ReportMergeHandsBackCodesAndKeepsTheTestedDirection()
+        ' Tested A to B only (1), ORL at B (20).
+        Dim f As New frmReportMerge With {.TestDirections = 21}
+        Dim boxes = Answer(DialogResult.OK)
+        OnShown(f, Sub()
+                       Ctl(Of CheckBox)(f, "chkSelectA2B").Checked = False
+                       Ctl(Of CheckBox)(f, "chkORLatA").Checked = True
+                       Ctl(Of Button)(f, "cmdOK").PerformClick()
+                   End Sub)
+        f.Show()
+        Assert.Single(boxes)
+        Assert.Equal(1, f.MergeDataSelection)
+        Assert.Equal(3, f.MergeORLSelection)
+    End Sub
 End Class
