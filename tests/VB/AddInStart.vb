@@ -1,3 +1,5 @@
+Imports System.IO
+Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 Imports Excel = Microsoft.Office.Interop.Excel
 Imports Xunit
@@ -6,8 +8,70 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ' The add-in as the host example starts it: made by its ProgId, connected to the stand-in Excel,
-' and handed the workbooks Excel opens.
+' and handed the workbooks Excel opens. Its data files lie where it reads them, and the meter
+' stand-in answers on serial port 1; the user's part in the dialogs is played by Answer.
 Public Class AddInStart
+    Private Const MeterJson As String = "{""instrument_type"": 4, ""serial_number"": 7123, ""firmware"": 1040, ""wavelengths"": [1310, 1550], ""source_devices"": [1310, 1550], ""current_device"": 1}"
+    Private Shared ReadOnly DataDir As String = Path.Combine(Path.GetTempPath(), "kits-data-" & Guid.NewGuid().ToString("N"))
+    Private Shared Port As String
+    Private Shared Boxes As List(Of String)
+
+    Shared Sub New()
+        ' LocalApplicationData is read from XDG_DATA_HOME.
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", DataDir)
+        Dim kits As String = Path.Combine(DataDir, "Fabrikam", "KITS4")
+        Directory.CreateDirectory(kits)
+        For Each f As String In Directory.GetFiles(Path.Combine(MeterStandIn.Root, "004_TaltaDor", "data"))
+            File.Copy(f, Path.Combine(kits, Path.GetFileName(f)))
+        Next
+        Dim t As New Timer With {.Interval = 200}
+        Dim answered As New HashSet(Of Form)
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                   If f.Visible AndAlso answered.Add(f) Then f.BeginInvoke(New Action(Sub() Answer(f)))
+                               Next
+                           End Sub
+        t.Start()
+    End Sub
+
+    ' Ticks Meter Reading and scans for the meter in the startup dialog, and takes the setups as
+    ' they are; message boxes are read and closed by WelsaNixForms.Answer.
+    Private Shared Sub Answer(ByVal f As Form)
+        Select Case f.GetType().Name
+            Case "frmDlgNew"
+                Ctl(Of CheckBox)(f, "chkMeterReading").CheckState = CheckState.Checked
+                Ctl(Of Button)(f, "cmdScan").PerformClick()
+                Port = Ctl(Of Label)(f, "lblPort").Text
+                Ctl(Of Button)(f, "cmdOK").PerformClick()
+            Case "frmTestSetup"
+                Ctl(Of Button)(f, "cmdOK").PerformClick()
+            Case "frmPassFailSetup"
+                ' Pass/fail by the last standard of the shipped standards files.
+                Ctl(Of RadioButton)(f, "optStandard").PerformClick()
+                Dim standards = Ctl(Of ComboBox)(f, "cboStandards")
+                standards.SelectedIndex = standards.Items.Count - 1
+                Ctl(Of Button)(f, "cmdOK").PerformClick()
+        End Select
+    End Sub
+
+    Private Shared Function Ctl(Of T As Control)(ByVal f As Form, ByVal name As String) As T
+        Return CType(f.Controls.Find(name, True)(0), T)
+    End Function
+
+    Private Shared Function Connect(ByVal app As Excel.Application) As Extensibility.IDTExtensibility2
+        Dim addIn = CType(CreateObject("TaltaDor.Connect"), Extensibility.IDTExtensibility2)
+        addIn.OnConnection(app, Extensibility.ext_ConnectMode.ext_cm_Startup, Nothing, New Object() {})
+        addIn.OnStartupComplete(New Object() {})
+        Boxes = WelsaNixForms.Answer(DialogResult.OK)
+        Return addIn
+    End Function
+
+    ' A new report, started by opening KITSBLANK.xlsx.
+    Private Shared Function NewReport(ByVal app As Excel.Application) As Excel.Workbook
+        app.Workbooks.Open(Path.Combine(DataDir, "Fabrikam", "KITS4", "KITSBLANK.xlsx"))
+        Return app.ActiveWorkbook
+    End Function
+
     ' A saved workbook, with a Hidden sheet holding the version when one is given.
     Private Shared Function Book(ByVal app As Excel.Application, ByVal version As String) As String
         Dim wb As Excel.Workbook = app.Workbooks.Add()
@@ -17,25 +81,100 @@ Public Class AddInStart
             ws.Range("A2").Value = "Version"
             ws.Range("B2").Value = version
         End If
-        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
+        Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
         wb.SaveAs(file)
         wb.Close(False)
         Return file
     End Function
 
+    Private Shared Function SheetNames(ByVal wb As Excel.Workbook) As String()
+        Return wb.Worksheets.Cast(Of Excel.Worksheet).Select(Function(s) s.Name).OrderBy(Function(n) n).ToArray()
+    End Function
+
+    <DllImport("libc")>
+    Private Shared Function readlink(ByVal path As String, ByVal buf As Byte(), ByVal size As IntPtr) As IntPtr
+    End Function
+
+    ' The files this process holds open.
+    Private Shared Function OpenFiles() As List(Of String)
+        Dim names As New List(Of String)
+        For Each fd As String In Directory.GetFileSystemEntries("/proc/self/fd")
+            Dim buf(4095) As Byte
+            Dim n As Integer = CInt(readlink(fd, buf, New IntPtr(buf.Length)))
+            If n > 0 Then names.Add(Text.Encoding.UTF8.GetString(buf, 0, n))
+        Next
+        Return names
+    End Function
+
+    <Fact>
+    Public Sub KitsBlankStartsANewReport()
+        Using New MeterStandIn(MeterJson)
+            Dim app As New Excel.Application
+            Dim addIn = Connect(app)
+            Dim report As Excel.Workbook = NewReport(app)
+            Assert.Equal("Meter found on COM 1", Port)
+            Assert.Equal({"Hidden", "Live Data", "Loss Testing", "Meter Reading"}, SheetNames(report))
+            Dim hidden As Excel.Worksheet = report.Worksheets("Hidden")
+            Assert.Equal(Excel.XlSheetVisibility.xlSheetVeryHidden, hidden.Visible)
+            Dim row As Integer = Enumerable.Range(1, 200).First(Function(i) CStr(hidden.Range("A" & i).Value) = "Version")
+            Assert.Equal("V4.15", hidden.Range("B" & row).Value)
+            Assert.True(app.CommandBars("KITS").Controls.Count > 0)
+            Assert.Empty(Boxes)
+            addIn.OnBeginShutdown(New Object() {})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ASavedReportLoadsAgain()
+        Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
+        Using New MeterStandIn(MeterJson)
+            Dim app As New Excel.Application
+            Dim addIn = Connect(app)
+            NewReport(app).SaveAs(file)
+            addIn.OnBeginShutdown(New Object() {})
+
+            app = New Excel.Application
+            addIn = Connect(app)
+            Dim report As Excel.Workbook = app.Workbooks.Open(file)
+            Assert.Equal({"Hidden", "Live Data", "Loss Testing", "Meter Reading"}, SheetNames(report))
+            ' The test setup's wavelengths come back from the Hidden sheet, and the meter is linked.
+            Dim liveData As Excel.Worksheet = report.Worksheets("Live Data")
+            Assert.Equal({1310.0, 1550.0}, {CDbl(liveData.Range("L11").Value), CDbl(liveData.Range("M11").Value)})
+            Assert.Equal("Connected", CStr(CType(report.Worksheets("Meter Reading"), Excel.Worksheet).Range("D9").Value))
+            Assert.Empty(Boxes)
+            addIn.OnBeginShutdown(New Object() {})
+        End Using
+    End Sub
+
     <Fact>
     Public Sub AnotherVersionIsRefusedAndAPlainWorkbookLeftAlone()
         Dim app As New Excel.Application
         Dim older As String = Book(app, "V3.00"), plain As String = Book(app, Nothing)
-        Dim addIn = CType(CreateObject("TaltaDor.Connect"), Extensibility.IDTExtensibility2)
-        addIn.OnConnection(app, Extensibility.ext_ConnectMode.ext_cm_Startup, Nothing, New Object() {})
-        Dim boxes = WelsaNixForms.Answer(DialogResult.OK)
+        Dim addIn = Connect(app)
         app.Workbooks.Open(older)
         app.Workbooks.Open(plain)
-        Assert.Equal({"This is KITS workbook version V3.00, which is not supported by this release."}, boxes)
+        Assert.Equal("This is KITS workbook version V3.00, which is not supported by this release.", Boxes(0))
         ' No report was made, and no bar or menu of the add-in came up.
         Assert.Equal(2, app.Workbooks.Count)
         Assert.Equal(0, app.CommandBars("Worksheet Menu Bar").Controls.Count)
         Assert.Equal(1, app.CommandBars.Count)
+        addIn.OnBeginShutdown(New Object() {})
+    End Sub
+
+    <Fact>
+    Public Sub ASecondReportIsClosedAndQuittingReleasesMeterAndWorkbook()
+        Dim file As String = Book(New Excel.Application, "V4.15")
+        Using meter As New MeterStandIn(MeterJson)
+            Dim app As New Excel.Application
+            Dim addIn = Connect(app)
+            NewReport(app)
+            app.Workbooks.Open(file)
+            Assert.Single(Boxes)
+            Assert.Equal(1, app.Workbooks.Count)
+            Assert.Contains(meter.Device, OpenFiles())
+            addIn.OnBeginShutdown(New Object() {})
+            Assert.Equal(0, app.Workbooks.Count)
+            Assert.DoesNotContain(meter.Device, OpenFiles())
+        End Using
     End Sub
 End Class

@@ -4,7 +4,7 @@ Imports Xunit
 
 ' The dialogs of the add-in, driven through their own Show, fields and buttons under Xvfb.
 Public Class WelsaNixForms
-    Shared Sub New()
+    Sub New()
         General.UIFormProgress = New MIVETORFormProgress()
     End Sub
 

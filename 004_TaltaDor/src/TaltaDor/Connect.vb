@@ -46,11 +46,11 @@ Namespace TaltaDor
 
             WelsaNix.General.UIFormProgress = Nothing
 
-            ' Release com object
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(General.KitsWorkbook, Object))
+            ' Release com object; without COM (as under Mono) there is none to release.
+            If Marshal.IsComObject(General.KitsWorkbook) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(General.KitsWorkbook, Object))
             General.KitsWorkbook = Nothing
             General.KitsApplication.Quit()
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(General.KitsApplication, Object))
+            If Marshal.IsComObject(General.KitsApplication) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(General.KitsApplication, Object))
             General.KitsApplication = Nothing
             GC.Collect()
         Catch ex As Exception

@@ -1733,15 +1733,14 @@ Partial Public Class DataLogging      ' Attached to WorkSheet called "DataLoggin
         Try
             ' COM references held for the sheet controls and the sheet are released before
             ' collection.
-            Runtime.InteropServices.Marshal.ReleaseComObject(cmdNewReading)
-            Runtime.InteropServices.Marshal.ReleaseComObject(cmdUndo)
-            Runtime.InteropServices.Marshal.ReleaseComObject(cmdSaveReadings)
-            Runtime.InteropServices.Marshal.ReleaseComObject(cmdStartAutoLog)
-            Runtime.InteropServices.Marshal.ReleaseComObject(cmdStopAutoLog)
-            Runtime.InteropServices.Marshal.ReleaseComObject(chkRelativeMode)
-            Runtime.InteropServices.Marshal.ReleaseComObject(cboWavelength)
-            Runtime.InteropServices.Marshal.ReleaseComObject(mysheet)
-
+            If System.Runtime.InteropServices.Marshal.IsComObject(cmdNewReading) Then Runtime.InteropServices.Marshal.ReleaseComObject(cmdNewReading)
+            If System.Runtime.InteropServices.Marshal.IsComObject(cmdUndo) Then Runtime.InteropServices.Marshal.ReleaseComObject(cmdUndo)
+            If System.Runtime.InteropServices.Marshal.IsComObject(cmdSaveReadings) Then Runtime.InteropServices.Marshal.ReleaseComObject(cmdSaveReadings)
+            If System.Runtime.InteropServices.Marshal.IsComObject(cmdStartAutoLog) Then Runtime.InteropServices.Marshal.ReleaseComObject(cmdStartAutoLog)
+            If System.Runtime.InteropServices.Marshal.IsComObject(cmdStopAutoLog) Then Runtime.InteropServices.Marshal.ReleaseComObject(cmdStopAutoLog)
+            If System.Runtime.InteropServices.Marshal.IsComObject(chkRelativeMode) Then Runtime.InteropServices.Marshal.ReleaseComObject(chkRelativeMode)
+            If System.Runtime.InteropServices.Marshal.IsComObject(cboWavelength) Then Runtime.InteropServices.Marshal.ReleaseComObject(cboWavelength)
+            If System.Runtime.InteropServices.Marshal.IsComObject(mysheet) Then Runtime.InteropServices.Marshal.ReleaseComObject(mysheet)
             GC.Collect()
         Catch ex As Exception
             GerrorMessenger(ModNum, 47, ex.Message)

@@ -660,7 +660,7 @@ Public Class Hidden
     Overridable Sub Dispose()
         ' After release the sheet reference must not be used again. GC.Collect lets the runtime
         ' wrapper be finalised so that Excel can let go of the sheet.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(mysheet)
+        If System.Runtime.InteropServices.Marshal.IsComObject(mysheet) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(mysheet)
         GC.Collect()
     End Sub
 

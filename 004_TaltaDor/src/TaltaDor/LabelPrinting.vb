@@ -910,7 +910,7 @@ Public Class LabelPrinting
         ctlToolbar = Nothing
         ' The worksheet COM reference is released before collecting, so Excel's object can be
         ' freed.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(mysheet)
+        If System.Runtime.InteropServices.Marshal.IsComObject(mysheet) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(mysheet)
         GC.Collect()
 
     End Sub

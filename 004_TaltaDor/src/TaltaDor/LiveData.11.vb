@@ -322,7 +322,7 @@ Partial Public Class LiveData
         ctlToolbar = Nothing
         m_LiveDataCells = Nothing
         ' Releases the COM reference held for the sheet.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(mysheet)
+        If System.Runtime.InteropServices.Marshal.IsComObject(mysheet) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(mysheet)
         GC.Collect()
     End Sub
 

@@ -492,7 +492,7 @@ Public Class LossTesting
         m_LossTestingCells = Nothing
         ' Releases this instance's COM reference to the worksheet. The instance is not usable
         ' afterwards.
-        Marshal.ReleaseComObject(mysheet)
+        If System.Runtime.InteropServices.Marshal.IsComObject(mysheet) Then Marshal.ReleaseComObject(mysheet)
         GC.Collect()
     End Sub
 

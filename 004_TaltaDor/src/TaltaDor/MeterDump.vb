@@ -696,7 +696,7 @@ Public Class MeterDump
         ctlToolbar = Nothing
 
         ' mysheet must not be used after this. GC.Collect then reclaims the released wrapper.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(mysheet)
+        If System.Runtime.InteropServices.Marshal.IsComObject(mysheet) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(mysheet)
         GC.Collect()
     End Sub
 

@@ -1206,16 +1206,15 @@ Public Class MeterReading
 
         ctlToolbar = Nothing
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(cmdHold, Object))
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(cmdConnect, Object))
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(cmdRelative, Object))
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(cmdReturnLoss, Object))
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(cmdSetRef, Object))
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(cmdDefineRef, Object))
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(spbUpDown, Object))
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(txtRefValue, Object))
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(mysheet, Object))
-
+        If System.Runtime.InteropServices.Marshal.IsComObject(CType(cmdHold, Object)) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(cmdHold, Object))
+        If System.Runtime.InteropServices.Marshal.IsComObject(CType(cmdConnect, Object)) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(cmdConnect, Object))
+        If System.Runtime.InteropServices.Marshal.IsComObject(CType(cmdRelative, Object)) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(cmdRelative, Object))
+        If System.Runtime.InteropServices.Marshal.IsComObject(CType(cmdReturnLoss, Object)) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(cmdReturnLoss, Object))
+        If System.Runtime.InteropServices.Marshal.IsComObject(CType(cmdSetRef, Object)) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(cmdSetRef, Object))
+        If System.Runtime.InteropServices.Marshal.IsComObject(CType(cmdDefineRef, Object)) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(cmdDefineRef, Object))
+        If System.Runtime.InteropServices.Marshal.IsComObject(CType(spbUpDown, Object)) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(spbUpDown, Object))
+        If System.Runtime.InteropServices.Marshal.IsComObject(CType(txtRefValue, Object)) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(txtRefValue, Object))
+        If System.Runtime.InteropServices.Marshal.IsComObject(CType(mysheet, Object)) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(mysheet, Object))
         GC.Collect()
     End Sub
 

@@ -1539,7 +1539,7 @@ Public Class NewReport
         ctlToolbar = Nothing
         ' This releases this instance's COM reference to the worksheet. GC.Collect lets the
         ' runtime wrapper be finalised now rather than later.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(mysheet)
+        If System.Runtime.InteropServices.Marshal.IsComObject(mysheet) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(mysheet)
         GC.Collect()
     End Sub
 
