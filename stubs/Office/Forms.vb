@@ -100,11 +100,10 @@ Namespace Microsoft.Vbe.Interop.Forms
         End Property
     End Class
 
+    ''' <summary>A text box with a list to choose its text from.</summary>
     Public Class ComboBox
-        Inherits Control
+        Inherits TextBox
         Private ReadOnly m_List As New List(Of String)
-        Private m_Text As String = ""
-        Public Event Change()
 
         Public Sub AddItem(pvargItem As Object, Optional pvargIndex As Object = Nothing)
             If pvargIndex Is Nothing Then m_List.Add(CStr(pvargItem)) Else m_List.Insert(CInt(pvargIndex), CStr(pvargItem))
@@ -138,31 +137,10 @@ Namespace Microsoft.Vbe.Interop.Forms
         ''' <summary>Index of the text in the list, -1 when not in it.</summary>
         Public Property ListIndex As Integer
             Get
-                Return m_List.IndexOf(m_Text)
+                Return m_List.IndexOf(Text)
             End Get
             Set(value As Integer)
                 Text = If(value < 0, "", m_List(value))
-            End Set
-        End Property
-
-        Public Property Text As String
-            Get
-                Return m_Text
-            End Get
-            Set(value As String)
-                If value Is Nothing Then value = ""
-                If value = m_Text Then Return
-                m_Text = value
-                RaiseEvent Change()
-            End Set
-        End Property
-
-        Public Property Value As Object
-            Get
-                Return Text
-            End Get
-            Set(value As Object)
-                Text = CStr(value)
             End Set
         End Property
     End Class
