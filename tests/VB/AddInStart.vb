@@ -11,10 +11,14 @@ Imports Xunit
 ' and handed the workbooks Excel opens. Its data files lie where it reads them, and the meter
 ' stand-in answers on serial port 1; the user's part in the dialogs is played by Answer.
 Public Class AddInStart
-    Private Const MeterJson As String = "{""instrument_type"": 4, ""serial_number"": 7123, ""firmware"": 1040, ""wavelengths"": [1310, 1550], ""source_devices"": [1310, 1550], ""current_device"": 1}"
-    Private Shared ReadOnly DataDir As String = Path.Combine(Path.GetTempPath(), "kits-data-" & Guid.NewGuid().ToString("N"))
+    Friend Const MeterJson As String = "{""instrument_type"": 4, ""serial_number"": 7123, ""firmware"": 1040, ""wavelengths"": [1310, 1550], ""source_devices"": [1310, 1550], ""current_device"": 1}"
+    Friend Shared ReadOnly DataDir As String = Path.Combine(Path.GetTempPath(), "kits-data-" & Guid.NewGuid().ToString("N"))
     Private Shared Port As String
-    Private Shared Boxes As List(Of String)
+    ' The message boxes answered since the add-in was connected.
+    Friend Shared Boxes As List(Of String)
+    ' The work modes ticked in the startup dialog, and a test's own answers to the add-in's forms (by type name).
+    Friend Shared Modes As String() = {"chkMeterReading"}
+    Friend Shared ReadOnly Answers As New Dictionary(Of String, Action(Of Form))
 
     Shared Sub New()
         ' LocalApplicationData is read from XDG_DATA_HOME.
@@ -37,9 +41,12 @@ Public Class AddInStart
     ' Ticks Meter Reading and scans for the meter in the startup dialog, and takes the setups as
     ' they are; message boxes are read and closed by WelsaNixForms.Answer.
     Private Shared Sub Answer(ByVal f As Form)
+        If Answers.ContainsKey(f.GetType().Name) Then Answers(f.GetType().Name)(f) : Return
         Select Case f.GetType().Name
             Case "frmDlgNew"
-                Ctl(Of CheckBox)(f, "chkMeterReading").CheckState = CheckState.Checked
+                For Each m As String In Modes
+                    Ctl(Of CheckBox)(f, m).CheckState = CheckState.Checked
+                Next
                 Ctl(Of Button)(f, "cmdScan").PerformClick()
                 Port = Ctl(Of Label)(f, "lblPort").Text
                 Ctl(Of Button)(f, "cmdOK").PerformClick()
@@ -54,11 +61,11 @@ Public Class AddInStart
         End Select
     End Sub
 
-    Private Shared Function Ctl(Of T As Control)(ByVal f As Form, ByVal name As String) As T
+    Friend Shared Function Ctl(Of T As Control)(ByVal f As Form, ByVal name As String) As T
         Return CType(f.Controls.Find(name, True)(0), T)
     End Function
 
-    Private Shared Function Connect(ByVal app As Excel.Application) As Extensibility.IDTExtensibility2
+    Friend Shared Function Connect(ByVal app As Excel.Application) As Extensibility.IDTExtensibility2
         Dim addIn = CType(CreateObject("TaltaDor.Connect"), Extensibility.IDTExtensibility2)
         addIn.OnConnection(app, Extensibility.ext_ConnectMode.ext_cm_Startup, Nothing, New Object() {})
         addIn.OnStartupComplete(New Object() {})
@@ -67,7 +74,7 @@ Public Class AddInStart
     End Function
 
     ' A new report, started by opening KITSBLANK.xlsx.
-    Private Shared Function NewReport(ByVal app As Excel.Application) As Excel.Workbook
+    Friend Shared Function NewReport(ByVal app As Excel.Application) As Excel.Workbook
         app.Workbooks.Open(Path.Combine(DataDir, "Fabrikam", "KITS4", "KITSBLANK.xlsx"))
         Return app.ActiveWorkbook
     End Function
