@@ -125,7 +125,7 @@ Public Class AddInStart
             Assert.Equal(Excel.XlSheetVisibility.xlSheetVeryHidden, hidden.Visible)
             Dim row As Integer = Enumerable.Range(1, 200).First(Function(i) CStr(hidden.Range("A" & i).Value) = "Version")
             Assert.Equal("V4.15", hidden.Range("B" & row).Value)
-            Assert.True(app.CommandBars("KITS").Controls.Count > 0)
+            Assert.True(app.CommandBars("Sollemex").Controls.Count > 0)
             Assert.Empty(Boxes)
             addIn.OnBeginShutdown(New Object() {})
         End Using
