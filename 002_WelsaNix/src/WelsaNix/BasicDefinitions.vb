@@ -334,27 +334,27 @@ Public Enum CsvType
     KITSCSV2X00
     KITSCSV7000
     KITSNBN
-    KI2X00
-    SaveCsvKI2X00
+    KI2X00 = KITS2X00
+    SaveCsvKI2X00 = KITSCSV2X00
     SaveCsvKIMeter
-    KOA
+    KOA = KITS415
     PM_KI
-    PiControl
+    PiControl = KITS415
     OldPiC
     OldIron
     JIRpt
-    KiTestSystem
+    KiTestSystem = KITS415
     KiTestMeter
     KiTestSource
-    PowerMeter
+    PowerMeter = KITS2X00
     Day_to_month
     Detail_to_detail
     Standard_live
     Day_detail
-    cSummary
-    cRem3
+    cSummary = KITS2X00
+    cRem3 = KITSCSV2X00
     cRem4
-    cIndividual
+    cIndividual = KITS415
 End Enum
 
 Public Structure CableDetailSettings

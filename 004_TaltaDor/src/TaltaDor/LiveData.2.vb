@@ -286,6 +286,7 @@ Partial Public Class LiveData
             End Try
             Try
                 bText = ctlToolbar.GetString("TestDataMenuItem5.Text")
+                ThisWorkbook.m_tbMan.AddItemToMenu(popMenu, bText, 26, 0, sheetId, False)
             Catch ex As Exception
                 WelsaNix.General.GerrorMessenger(ModNum, 19, ex.Message)
             End Try
@@ -315,6 +316,7 @@ Partial Public Class LiveData
             End Try
             Try
                 bText = ctlToolbar.GetString("TestDataMenuItem9.Text")
+                ThisWorkbook.m_tbMan.AddItemToMenu(popMenu, bText, 30, 0, sheetId, False)
             Catch ex As Exception
                 WelsaNix.General.GerrorMessenger(ModNum, 46, ex.Message)
             End Try

@@ -10,7 +10,7 @@ Partial Public Class LiveData
   Private Const TerminalIDCells As String = "P5:Q6"
   Private Const WavelengthsCells As String = "L11:O11"
   Private Const ReferenceEndCell As String = "D17"
-  Private Const TestDirectionCell As String = "H17"
+  Private Const TestDirectionCell As String = "H16"
   Private Const CableParametersCells As String = "D12:H16"
   Private Const PassFailFormulaCells As String = "L12:O20"
 
@@ -203,6 +203,8 @@ Partial Public Class LiveData
         SetLoadCsvReport(True)
       Case ctlToolbar.GetString("TestDataMenuItem9.Text")
         SetLoadCsvReport(False)
+      Case ctlToolbar.GetString("TestDataMenuItem5.Text")
+        SetManualEntry()
       Case ctlToolbar.GetString("TestDataMenuItem6.Text")
         SetMemoryDownload()
       Case ctlToolbar.GetString("ClearMenuItem1.Text")

@@ -25,7 +25,7 @@ Partial Public Class LiveData
     Private TestWavelengthCount As Integer
     Private ReportLogParas As General.ReportLogParaData
 
-    Private Sub mysheet_Activate()
+    Private Sub mysheet_Activate() Handles mysheet.Activate
         If Not ThisWorkbook.m_hidden.CheckWorkbookVersion() Then
             Exit Sub
         End If
@@ -114,7 +114,7 @@ Partial Public Class LiveData
         End If
     End Sub
 
-    Private Sub mysheet_Deactivate()
+    Private Sub mysheet_Deactivate() Handles mysheet.Deactivate
         If ThisWorkbook.bSheetExclusive Then
             Exit Sub
         End If
@@ -131,7 +131,7 @@ Partial Public Class LiveData
         ThisWorkbook.UpdateSheetName(mysheet.Name, ThisWorkbook.KitsSheet.SheetId.LiveData)
     End Sub
 
-    Private Sub mysheet_BeforeDoubleClick(ByVal Target As Excel.Range, ByRef Cancel As Boolean)
+    Private Sub mysheet_BeforeDoubleClick(ByVal Target As Excel.Range, ByRef Cancel As Boolean) Handles mysheet.BeforeDoubleClick
 
     End Sub
 
@@ -139,7 +139,7 @@ Partial Public Class LiveData
     ''' DoNotRespond2 blocks re-entry while the dispatch is running, so cells written during the
     ''' dispatch do not raise this handler again.
     ''' </summary>
-    Private Sub mysheet_Change(ByVal Target As Excel.Range)
+    Private Sub mysheet_Change(ByVal Target As Excel.Range) Handles mysheet.Change
         If DoNotRespond2 Then
             Exit Sub
         End If
@@ -157,7 +157,7 @@ Partial Public Class LiveData
         DoNotRespond2 = False
     End Sub
 
-    Private Sub mysheet_SelectionChange(ByVal Target As Excel.Range)
+    Private Sub mysheet_SelectionChange(ByVal Target As Excel.Range) Handles mysheet.SelectionChange
         If Not ThisWorkbook.m_hidden.CheckWorkbookVersion() Then
             Exit Sub
         End If

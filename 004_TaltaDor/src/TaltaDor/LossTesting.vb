@@ -145,7 +145,10 @@ Public Class LossTesting
     Private Sub mysheet_BeforeDoubleClick(ByVal Target As Microsoft.Office.Interop.Excel.Range, ByRef Cancel As Boolean) Handles mysheet.BeforeDoubleClick
         If Not ThisWorkbook.m_hidden.CheckWorkbookVersion Then Return
 
+        ' As in SelectionChange: the cells Dispatch writes raise no further dispatch.
+        DoNotRespond = True
         Dispatch(Target)
+        DoNotRespond = False
 
         ' Stops Excel from entering in-cell edit mode after a double-click.
         Cancel = True
@@ -157,7 +160,9 @@ Public Class LossTesting
         ' Dispatch needs m_MeasRow and the cell map, which are set only by InitialiseMe.
         If Not m_Initialised Then Return
 
+        DoNotRespond = True
         Dispatch(Target)
+        DoNotRespond = False
     End Sub
 
     Private Sub mysheet_Deactivate() Handles mysheet.Deactivate
