@@ -325,7 +325,8 @@ Public Class EnvString
 End Class
 
 ''' <summary>
-''' Named file types start at 1; a default 0 reads as None.
+''' Named file types start at 1; a default 0 reads as None. The reader's, the checker's and the
+''' fillers' names of one file type share its value.
 ''' </summary>
 Public Enum CsvType
     None = 0
