@@ -2,16 +2,22 @@
 ' raising Excel's events, and lets a user act as in Excel, one command a line on standard input:
 '   click CAPTION     clicks the menu item or toolbar button of that caption, in any bar or popup
 '   press NAME        clicks the button (OLE object) of that name or caption on the active sheet
+'   check NAME        clicks the check box of that name or caption (its value toggles, Click)
+'   choose NAME ITEM  chooses the item of the combo box's list (its text is set, Change)
+'   spin NAME up      clicks the spin button's up (or down) arrow (SpinUp or SpinDown)
+'   type NAME TEXT    types TEXT into the text box (its text is set, Change)
 '   sheet NAME        activates the sheet of the active workbook
 '   select A1         selects the cell or range of the active sheet (SelectionChange)
 '   dbl A1            double-clicks the cell (BeforeDoubleClick)
-'   change A1 VALUE   enters VALUE into the cell (its value is set, then Change)
+'   change A1 VALUE   enters VALUE into the cell (its value is set, then Change); refused, as in Excel,
+'                     where a protected sheet locks the cell
 '   open FILE         opens a workbook (WorkbookOpen, then the activation events)
 '   save FILE         saves the active workbook as FILE (SaveAs: WorkbookBeforeSave)
 '   print             prints the active sheet (WorkbookBeforePrint; there is no printer)
 '   close             closes the active workbook (WorkbookBeforeClose)
 '   quit              ends Excel (OnBeginShutdown, OnDisconnection); so does the end of the input
-' After each command it shows the active workbook and sheet, the sheet's cells and the command bars.
+' After each command it shows the active workbook and sheet, the sheet's cells, controls and charts
+' (each series with its ranges) and the command bars.
 ' Usage: Host.exe [WORKBOOK]
 Imports Microsoft.Office.Core
 Imports Excel = Microsoft.Office.Interop.Excel
@@ -81,8 +87,33 @@ Module Host
                 Dim c = FindControl(app.CommandBars.Cast(Of CommandBar)().SelectMany(Function(b) b.Controls.Cast(Of CommandBarControl)()), arg)
                 If c Is Nothing Then Console.WriteLine("no menu item or button """ & arg & """") Else c.Execute()
             Case "press"
-                Dim b = ws.OLEObjects.Cast(Of Excel.OLEObject)().Select(Function(o) TryCast(o.Object, MSForms.CommandButton)).FirstOrDefault(Function(x) x IsNot Nothing AndAlso x.Visible AndAlso (Same(x.Name, arg) OrElse Same(x.Caption, arg)))
+                Dim b = Find(Of MSForms.CommandButton)(ws, arg)
                 If b Is Nothing Then Console.WriteLine("no button """ & arg & """") Else b.RaiseClick()
+            Case "check"
+                Dim c = Find(Of MSForms.CheckBox)(ws, arg)
+                If c Is Nothing Then Console.WriteLine("no check box """ & arg & """") Else If c.Enabled AndAlso Not c.Locked Then c.Value = Not CBool(c.Value)
+            Case "choose"
+                Dim c = Find(Of MSForms.ComboBox)(ws, words(1))
+                Dim item = If(words.Length > 2, words(2), "")
+                If c Is Nothing Then
+                    Console.WriteLine("no combo box """ & words(1) & """")
+                ElseIf Not CType(c.List, String()).Contains(item) Then
+                    Console.WriteLine("no item """ & item & """ in " & c.Name)
+                ElseIf c.Enabled AndAlso Not c.Locked Then
+                    c.Text = item
+                End If
+            Case "spin"
+                Dim c = Find(Of MSForms.SpinButton)(ws, words(1))
+                If c Is Nothing Then
+                    Console.WriteLine("no spin button """ & words(1) & """")
+                ElseIf words.Length > 2 AndAlso Same(words(2), "up") Then
+                    c.RaiseSpinUp()
+                Else
+                    c.RaiseSpinDown()
+                End If
+            Case "type"
+                Dim c = Find(Of MSForms.TextBox)(ws, words(1))
+                If c Is Nothing Then Console.WriteLine("no text box """ & words(1) & """") Else If c.Enabled AndAlso Not c.Locked Then c.Text = If(words.Length > 2, words(2), "")
             Case "sheet"
                 app.ActiveWorkbook.Sheets(arg).Activate()
             Case "select"
@@ -90,8 +121,13 @@ Module Host
             Case "dbl"
                 If CType(ws, Excel.WorksheetClass).RaiseBeforeDoubleClick(ws.Range(arg)) Then Console.WriteLine("(double-click cancelled)")
             Case "change"
-                ' Setting the value raises Change, as a user's entry does.
-                ws.Range(words(1)).Value = If(words.Length > 2, words(2), "")
+                ' Setting the value raises Change, as a user's entry does; a protected sheet's locked cells refuse it.
+                Dim target = ws.Range(words(1))
+                If ws.ProtectContents AndAlso target.Cast(Of Excel.Range)().Any(Function(c) CBool(c.Locked)) Then
+                    Console.WriteLine("refused: The cell or chart you're trying to change is on a protected sheet. To make a change, unprotect the sheet.")
+                Else
+                    target.Value = If(words.Length > 2, words(2), "")
+                End If
             Case "open"
                 app.Workbooks.Open(arg)
             Case "save"
@@ -116,6 +152,11 @@ Module Host
 
     Private Function Same(a As String, b As String) As Boolean
         Return String.Equals(a.Replace("&", ""), b.Replace("&", ""), StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    ''' <summary>The visible MSForms control of that kind and name or caption on the sheet.</summary>
+    Private Function Find(Of T As MSForms.Control)(ws As Excel.Worksheet, name As String) As T
+        Return ws.OLEObjects.Cast(Of Excel.OLEObject)().Select(Function(o) TryCast(o.Object, T)).FirstOrDefault(Function(x) x IsNot Nothing AndAlso x.Visible AndAlso (Same(x.Name, name) OrElse Same(x.Caption, name)))
     End Function
 
     ''' <summary>The first visible control of that caption among these controls and their popups.</summary>
@@ -146,8 +187,19 @@ Module Host
                 Next
             Next
             For Each o As Excel.OLEObject In ws.OLEObjects
-                Dim btn = TryCast(o.Object, MSForms.CommandButton)
-                If btn IsNot Nothing Then Console.WriteLine("  button " & o.Name & ": " & btn.Caption & Marks(btn.Enabled, o.Visible))
+                Dim ctl = CType(o.Object, MSForms.Control), shown As String = Nothing
+                If TypeOf ctl Is MSForms.CommandButton Then shown = "button " & o.Name & ": " & ctl.Caption
+                If TypeOf ctl Is MSForms.CheckBox Then shown = "check box " & o.Name & ": " & If(CBool(CType(ctl, MSForms.CheckBox).Value), "[x] ", "[ ] ") & ctl.Caption
+                If TypeOf ctl Is MSForms.ComboBox Then shown = "combo box " & o.Name & ": """ & CType(ctl, MSForms.ComboBox).Text & """ of (" & String.Join(", ", CType(CType(ctl, MSForms.ComboBox).List, String())) & ")"
+                If TypeOf ctl Is MSForms.TextBox AndAlso shown Is Nothing Then shown = "text box " & o.Name & ": """ & CType(ctl, MSForms.TextBox).Text & """"
+                If TypeOf ctl Is MSForms.SpinButton Then shown = "spin button " & o.Name & ": " & CType(ctl, MSForms.SpinButton).Value
+                If shown IsNot Nothing Then Console.WriteLine("  " & shown & Marks(ctl.Enabled, o.Visible))
+            Next
+            For Each co As Excel.ChartObject In ws.ChartObjects
+                Console.WriteLine("  chart " & co.Name & Marks(True, co.Visible))
+                For Each sr As Excel.Series In CType(co.Chart.SeriesCollection(), Excel.SeriesCollection)
+                    Console.WriteLine("    series " & sr.Name & ": values " & Source(sr.Values) & If(sr.XValues Is Nothing, "", ", x values " & Source(sr.XValues)))
+                Next
             Next
         End If
         For Each b As CommandBar In app.CommandBars
@@ -157,6 +209,13 @@ Module Host
         Next
         Console.WriteLine()
     End Sub
+
+    ''' <summary>A series' source: its range (with its sheet), or its values.</summary>
+    Private Function Source(v As Object) As String
+        If TypeOf v Is Excel.Range Then Return CType(v, Excel.Range).Worksheet.Name & "!" & CType(v, Excel.Range).Address(False, False)
+        If TypeOf v Is Array Then Return "{" & String.Join(", ", CType(v, Array).Cast(Of Object)()) & "}"
+        Return If(v Is Nothing, "(none)", CStr(v))
+    End Function
 
     Private Sub ShowControls(controls As CommandBarControls, indent As String)
         For Each c As CommandBarControl In controls

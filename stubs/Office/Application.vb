@@ -47,6 +47,15 @@ Namespace Microsoft.Office.Interop.Excel
         Public ReadOnly Property Name As String = "Microsoft Excel"
         Public ReadOnly Property ArbitraryXMLSupportAvailable As Boolean = True
 
+        ''' <summary>Excel's menu bar holds its File menu, whose Print... prints the active sheet.</summary>
+        Public Sub New()
+            Dim file = CType(CommandBars("Worksheet Menu Bar").Controls.Add(MsoControlType.msoControlPopup), CommandBarPopup)
+            file.Caption = "&File"
+            Dim print = file.Controls.Add(MsoControlType.msoControlButton)
+            print.Caption = "&Print..."
+            print.BuiltIn = Sub() ActiveSheet?.PrintOut()
+        End Sub
+
         Public ReadOnly Property Workbooks As Workbooks
             Get
                 Return New Workbooks(Me)

@@ -75,9 +75,10 @@ Namespace Microsoft.Office.Core
         Public Property Position As MsoBarPosition = MsoBarPosition.msoBarTop
         Public ReadOnly Property Controls As New CommandBarControls(Me)
 
+        ''' <summary>The bar's accessible children: its controls, and after them the bar's options button.</summary>
         Public ReadOnly Property accChildCount As Integer
             Get
-                Return Controls.Count
+                Return Controls.Count + 1
             End Get
         End Property
 
@@ -153,6 +154,8 @@ Namespace Microsoft.Office.Core
         Public Property BeginGroup As Boolean
         Public Property Tag As String = ""
         Public Property Parameter As String = ""
+        ' What a built-in control of Excel does when executed.
+        Friend BuiltIn As Action
 
         Public ReadOnly Property Parent As Object
             Get
@@ -181,6 +184,7 @@ Namespace Microsoft.Office.Core
             If Not Enabled Then Return
             Dim cancel As Boolean = False
             RaiseEvent Click(Me, cancel)
+            If Not cancel AndAlso BuiltIn IsNot Nothing Then BuiltIn()
         End Sub
     End Class
 

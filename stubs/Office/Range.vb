@@ -657,7 +657,8 @@ Namespace Microsoft.Office.Interop.Excel
         End Function
 
         Public Function PrintOut(Optional From As Object = Nothing, Optional [To] As Object = Nothing, Optional Copies As Object = Nothing, Optional Preview As Object = Nothing) As Object
-            Return Ws.PrintOut(From, [To], Copies, Preview)
+            Ws.Print(Address(False, False))
+            Return True
         End Function
 
         ''' <summary>The XPath this range is bound to in an XML map.</summary>

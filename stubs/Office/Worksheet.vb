@@ -265,11 +265,15 @@ Namespace Microsoft.Office.Interop.Excel
             Return New Range(Me, areas)
         End Function
 
-        ''' <summary>Raises WorkbookBeforePrint; there is no printer behind the stand-in.</summary>
         Public Function PrintOut(Optional From As Object = Nothing, Optional [To] As Object = Nothing, Optional Copies As Object = Nothing, Optional Preview As Object = Nothing) As Object Implements _Worksheet.PrintOut
-            Book.Application.BeforePrint(Book)
+            Print(PageSetup.PrintArea)
             Return True
         End Function
+
+        ''' <summary>Raises WorkbookBeforePrint; there is no printer behind the stand-in, so what is printed is said on standard output.</summary>
+        Friend Sub Print(area As String)
+            If Book.Application.BeforePrint(Book) Then Console.WriteLine("printed (no printer): " & Book.Name & " sheet " & Name & ", print area " & If(area = "", "(none: the whole sheet)", area))
+        End Sub
 
         ' ---- cell access used by Range ----
 

@@ -161,9 +161,9 @@ Public Class AddInStart
         app.Workbooks.Open(older)
         app.Workbooks.Open(plain)
         Assert.Equal("This is KITS workbook version V3.00, which is not supported by this release.", Boxes(0))
-        ' No report was made, and no bar or menu of the add-in came up.
+        ' No report was made, and no bar or menu of the add-in came up (Excel's menu bar holds its File menu alone).
         Assert.Equal(2, app.Workbooks.Count)
-        Assert.Equal(0, app.CommandBars("Worksheet Menu Bar").Controls.Count)
+        Assert.Equal(1, app.CommandBars("Worksheet Menu Bar").Controls.Count)
         Assert.Equal(1, app.CommandBars.Count)
         addIn.OnBeginShutdown(New Object() {})
     End Sub
