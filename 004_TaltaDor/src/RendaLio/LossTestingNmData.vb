@@ -14,10 +14,10 @@ Public Class LossTestingDataColumn
         ' Define a column of data
         Dim Cell1 As Excel.Range
 
-        Cell1 = General.Application.Range(strCol & strTopRow)
+        Cell1 = TaltaDor.General.KitsApplication.Range(strCol & strTopRow)
         ' The column runs down from the top cell for Rows cells. For example, "C", "5" and 10 give
         ' C5:C14.
-        [Column] = General.Application.Range(Cell1, Cell1.Offset(Rows - 1, 0))
+        [Column] = TaltaDor.General.KitsApplication.Range(Cell1, Cell1.Offset(Rows - 1, 0))
     End Function
 
     Dim m_Range As Excel.Range
@@ -151,7 +151,7 @@ Public Class LossTestingNmData
                     ' Passing Nothing rebuilds the range as the union of all nine data columns, so
                     ' each column's Range must be set first. If Union raises an ArgumentException,
                     ' m_Range keeps its previous value.
-                    m_Range = General.Application.Union(ReferenceA.Range, ReferenceB.Range, PowerA.Range, PowerB.Range, LinkLossAtoB.Range, LinkLossBtoA.Range, LinkLossAverage.Range, _
+                    m_Range = TaltaDor.General.KitsApplication.Union(ReferenceA.Range, ReferenceB.Range, PowerA.Range, PowerB.Range, LinkLossAtoB.Range, LinkLossBtoA.Range, LinkLossAverage.Range, _
                         ReturnLossA.Range, ReturnLossB.Range)
                 Else
                     m_Range = Value
@@ -191,23 +191,23 @@ Public Class LossTestingNmData
         Try
             Dim Intersection As Excel.Range
             ' Bail if unexpected data passed in
-            Intersection = General.Application.Intersect(Target, Me.ReferenceA.Range)
+            Intersection = TaltaDor.General.KitsApplication.Intersect(Target, Me.ReferenceA.Range)
             If Not Intersection Is Nothing Then ReferenceA.Dispatch(Intersection)
-            Intersection = General.Application.Intersect(Target, Me.ReferenceB.Range)
+            Intersection = TaltaDor.General.KitsApplication.Intersect(Target, Me.ReferenceB.Range)
             If Not Intersection Is Nothing Then ReferenceB.Dispatch(Intersection)
-            Intersection = General.Application.Intersect(Target, Me.PowerA.Range)
+            Intersection = TaltaDor.General.KitsApplication.Intersect(Target, Me.PowerA.Range)
             If Not Intersection Is Nothing Then PowerA.Dispatch(Intersection)
-            Intersection = General.Application.Intersect(Target, Me.PowerB.Range)
+            Intersection = TaltaDor.General.KitsApplication.Intersect(Target, Me.PowerB.Range)
             If Not Intersection Is Nothing Then PowerB.Dispatch(Intersection)
-            Intersection = General.Application.Intersect(Target, Me.LinkLossAtoB.Range)
+            Intersection = TaltaDor.General.KitsApplication.Intersect(Target, Me.LinkLossAtoB.Range)
             If Not Intersection Is Nothing Then LinkLossAtoB.Dispatch(Intersection)
-            Intersection = General.Application.Intersect(Target, Me.LinkLossBtoA.Range)
+            Intersection = TaltaDor.General.KitsApplication.Intersect(Target, Me.LinkLossBtoA.Range)
             If Not Intersection Is Nothing Then LinkLossBtoA.Dispatch(Intersection)
-            Intersection = General.Application.Intersect(Target, Me.LinkLossAverage.Range)
+            Intersection = TaltaDor.General.KitsApplication.Intersect(Target, Me.LinkLossAverage.Range)
             If Not Intersection Is Nothing Then LinkLossAverage.Dispatch(Intersection)
-            Intersection = General.Application.Intersect(Target, Me.ReturnLossA.Range)
+            Intersection = TaltaDor.General.KitsApplication.Intersect(Target, Me.ReturnLossA.Range)
             If Not Intersection Is Nothing Then ReturnLossA.Dispatch(Intersection)
-            Intersection = General.Application.Intersect(Target, Me.ReturnLossB.Range)
+            Intersection = TaltaDor.General.KitsApplication.Intersect(Target, Me.ReturnLossB.Range)
             If Not Intersection Is Nothing Then ReturnLossB.Dispatch(Intersection)
         Catch ArgEx As System.ArgumentException
             Debug.WriteLine("LossTestingNmData Dispatch: " & ArgEx.Message)
@@ -221,20 +221,20 @@ Public Class LossTestingNmData
     ''' </summary>
     Sub Dispatch(ByVal CtrlName As String) Implements LossTestingNm.ILossTestingNmData.Dispatch
         Select Case CtrlName
-            Case General.m_tester.LegacyError(1002243, 28)
+            Case TaltaDor.ThisWorkbook.m_tester.LegacyError(1002243, 28)
                 ' Clears whatever m_Range holds, which is the full data block only after Range was
                 ' last set to Nothing.
                 Me.m_Range.ClearContents
-            Case General.m_tester.LegacyError(1002243, 30)
+            Case TaltaDor.ThisWorkbook.m_tester.LegacyError(1002243, 30)
                 Me.m_Range.ClearContents
-            Case General.m_tester.LegacyError(1002243, 31)
+            Case TaltaDor.ThisWorkbook.m_tester.LegacyError(1002243, 31)
                 ' Clearing side A removes its power and reference readings and both return-loss
                 ' columns. The link-loss and average columns are left as they are.
                 Me.PowerA.Range.ClearContents
                 Me.ReferenceA.Range.ClearContents
                 Me.ReturnLossA.Range.ClearContents
                 Me.ReturnLossB.Range.ClearContents
-            Case General.m_tester.LegacyError(1002243, 32)
+            Case TaltaDor.ThisWorkbook.m_tester.LegacyError(1002243, 32)
                 ' Same as side A but for the B readings. Both return-loss columns are cleared here
                 ' as well.
                 Me.PowerB.Range.ClearContents

@@ -258,18 +258,18 @@ Public Class FileLogger
             ' then returns 0.
             If (Val(m_StartRec.Count) <= 0 Or Trim(m_StartRec.Version) <> "KI-Log 2.0") Then
                 FileClose(m_File)
-                General.GtextMessenger(13, 4, General.m_tester.LegacyError(1013041, 1), "")
+                WelsaNix.General.GerrorMessenger(13, 4, TaltaDor.ThisWorkbook.m_tester.LegacyError(1013041, 1))
                 Exit Function
             End If
             ' Style 1 shows OK and Cancel, and 1 is the OK result. Cancel returns 0 and leaves the
             ' public fields unchanged.
-            lngNumber = MsgBox(Trim(Left(m_StartRec.Description, 78)) & vbCrLf & General.m_tester.LegacyError(1013041, 2) & m_StartRec.LogDate & General.m_tester.LegacyError(1013041, 3) & m_StartRec.Count, 1, General.m_tester.LegacyError(1013041, 4) & strFile)
+            lngNumber = MsgBox(Trim(Left(m_StartRec.Description, 78)) & vbCrLf & TaltaDor.ThisWorkbook.m_tester.LegacyError(1013041, 2) & m_StartRec.LogDate & TaltaDor.ThisWorkbook.m_tester.LegacyError(1013041, 3) & m_StartRec.Count, 1, TaltaDor.ThisWorkbook.m_tester.LegacyError(1013041, 4) & strFile)
             If lngNumber <> 1 Then Exit Function
 
             WaveLength = CType(Val(m_StartRec.Lambda), Integer)
             LogDate = Trim(m_StartRec.LogDate)
             Description = Trim(m_StartRec.Description)
-            ReferencePower = DVal(m_StartRec.Reference)
+            ReferencePower = WelsaNix.General.DVal(m_StartRec.Reference)
             RelativeMode = Trim(m_StartRec.Relative) = "Yes"
             ReOpenLog = CType(Val(m_StartRec.Count), Long)
             ' After the header read, the position is at the first point. GetLogPoint reads points
@@ -297,7 +297,7 @@ Public Class FileLogger
         Try
             m_Point.FileGet(m_File)
             strTime = m_Point.LogTime
-            dblPoint = DVal(m_Point.LogData)
+            dblPoint = WelsaNix.General.DVal(m_Point.LogData)
             GetLogPoint = True
         Catch ex As Exception
 
