@@ -118,7 +118,7 @@ Partial Public Class DataLogging      ' Attached to WorkSheet called "DataLoggin
 
 #Region " Control change events:"
 
-    Private Sub chkRelativeMode_Click()
+    Private Sub chkRelativeMode_Click() Handles chkRelativeMode.Click
         ' Control class: MSForms.CheckBox
         ' Contains: The relative mode switch state
         ' Writes to: The meter's relative mode state
@@ -151,7 +151,7 @@ Partial Public Class DataLogging      ' Attached to WorkSheet called "DataLoggin
 
 #Region " Command Button functions:"
 
-    Private Sub cmdClearLog_Click()
+    Private Sub cmdClearLog_Click() Handles cmdClearLog.Click
         ' Clear the log except the re-display the wavelength
 
         Try
@@ -181,7 +181,7 @@ Partial Public Class DataLogging      ' Attached to WorkSheet called "DataLoggin
 
     End Sub
 
-    Private Sub cmdNewReading_Click()
+    Private Sub cmdNewReading_Click() Handles cmdNewReading.Click
         ' Read a new data item from the meter unit, putting NO into
         ' the MeasNoCol and adding data to next empty row with new 
         ' data in RawDataCol.
@@ -507,7 +507,7 @@ Partial Public Class DataLogging      ' Attached to WorkSheet called "DataLoggin
         End Try
     End Sub
 
-    Private Sub cmdSaveReadings_Click()
+    Private Sub cmdSaveReadings_Click() Handles cmdSaveReadings.Click
         Dim VaR_Result As Object
 
         ' Ask which file to save to and save if Ok file to file:
@@ -524,7 +524,7 @@ Partial Public Class DataLogging      ' Attached to WorkSheet called "DataLoggin
 
     End Sub
 
-    Private Sub cmdStartAutoLog_Click()
+    Private Sub cmdStartAutoLog_Click() Handles cmdStartAutoLog.Click
         ' Set up Autolog and return if Ok.
         Dim ItemCount As Long
         Dim VaR_Result As Object
@@ -637,7 +637,7 @@ Partial Public Class DataLogging      ' Attached to WorkSheet called "DataLoggin
 
     End Sub
 
-    Private Sub cmdStopAutoLog_Click()
+    Private Sub cmdStopAutoLog_Click() Handles cmdStopAutoLog.Click
         ' Stops the current Autolog session
         Try
             ' The first press while running pauses the log, which can then be continued. A press
@@ -679,7 +679,7 @@ Partial Public Class DataLogging      ' Attached to WorkSheet called "DataLoggin
     End Sub
 
 
-    Private Sub cmdUndo_Click()
+    Private Sub cmdUndo_Click() Handles cmdUndo.Click
         Dim Row As Integer                      ' active cell row
         Dim lastItemNum As Integer            ' Last item in buffer
         Dim nRow As Integer                     ' for loop index
@@ -928,7 +928,7 @@ Partial Public Class DataLogging      ' Attached to WorkSheet called "DataLoggin
     End Sub
 
 
-    Private Sub cboWavelength_Change()
+    Private Sub cboWavelength_Change() Handles cboWavelength.Change
         ' Update the meter if it exists.
 
         If bUpdataWaveLenList Then
@@ -1261,7 +1261,7 @@ Partial Public Class DataLogging      ' Attached to WorkSheet called "DataLoggin
 
 #Region " Worksheet Activate/Deactivate events:"
 
-    Private Sub mysheet_Activate()
+    Private Sub mysheet_Activate() Handles mysheet.Activate
 
         If Not ThisWorkbook.m_hidden.CheckWorkbookVersion() Then
             Exit Sub
@@ -1328,7 +1328,7 @@ Partial Public Class DataLogging      ' Attached to WorkSheet called "DataLoggin
 
     End Sub
 
-    Private Sub mysheet_Deactivate()
+    Private Sub mysheet_Deactivate() Handles mysheet.Deactivate
         ' Turn off events
 
         If ThisWorkbook.bSheetExclusive Then Exit Sub
@@ -1527,8 +1527,8 @@ Partial Public Class DataLogging      ' Attached to WorkSheet called "DataLoggin
         End Try
 
         Try
-            ' The WithEvents fields are bound by control name. The names given above must match
-            ' both this loop and ShowButtons.
+            ' The WithEvents fields are set by control name, and their Handles clauses join the
+            ' controls' events. The names given above must match both this loop and ShowButtons.
             For oneitem = 1 To mysheet.OLEObjects.count()
 
                 ctlThis = mysheet.OLEObjects(oneitem)

@@ -54,7 +54,7 @@ Public Class MeterReading
 
     Private WithEvents GetUpdate As LanreLix.kits.CEvents
 
-    Private Sub cmdHold_Click()
+    Private Sub cmdHold_Click() Handles cmdHold.Click
         'Change the Hold state of the meter
 
         If m_tester.netMeter.LinkState() = False Then
@@ -88,7 +88,7 @@ Public Class MeterReading
         End Try
 
     End Sub
-    Private Sub cmdConnect_Click()
+    Private Sub cmdConnect_Click() Handles cmdConnect.Click
         'Open and close the connection to the customer meter
         m_tester.netMeter.TimerOn(False) 'Disable the timer
 
@@ -126,7 +126,7 @@ Public Class MeterReading
 
     End Sub
 
-    Private Sub cmdDefineRef_Click()
+    Private Sub cmdDefineRef_Click() Handles cmdDefineRef.Click
         If m_tester.netMeter.LinkState() = False Then
             Exit Sub
         End If
@@ -154,7 +154,7 @@ Public Class MeterReading
         End Try
 
     End Sub
-    Private Sub cmdRelative_Click()
+    Private Sub cmdRelative_Click() Handles cmdRelative.Click
         'Set or Clear the RelativeMode
         'These are off by default at meter powerup
         If m_tester.netMeter.LinkState() = False Then
@@ -183,7 +183,7 @@ Public Class MeterReading
 
     End Sub
 
-    Private Sub cmdReturnLoss_Click()
+    Private Sub cmdReturnLoss_Click() Handles cmdReturnLoss.Click
         'Set or Clear the ReturnLossMode
         'These are off by default at meter powerup
 
@@ -213,7 +213,7 @@ Public Class MeterReading
 
 
     End Sub
-    Private Sub cmdSetRef_Click()
+    Private Sub cmdSetRef_Click() Handles cmdSetRef.Click
         If m_tester.netMeter.LinkState() = False Then
             Exit Sub
         End If
@@ -449,7 +449,7 @@ Public Class MeterReading
         End Try
 
     End Sub
-    Private Sub spbUpDown_SpinDown()
+    Private Sub spbUpDown_SpinDown() Handles spbUpDown.SpinDown
         'Decrement the Wavelength
         If m_tester.netMeter.LinkState() = False Then
             Exit Sub
@@ -472,7 +472,7 @@ Public Class MeterReading
         End Try
 
     End Sub
-    Private Sub spbUpDown_SpinUp()
+    Private Sub spbUpDown_SpinUp() Handles spbUpDown.SpinUp
         'Increment the Wavelength
         If m_tester.netMeter.LinkState() = False Then
             Exit Sub
@@ -774,7 +774,7 @@ Public Class MeterReading
             ' is.
             If m_tester.netMeter.ReturnLossMode Then
                 PRW = m_tester.netMeter.ReturnLoss
-                mysheet.Range(DisplayCell).Value = SetDisplayCell(CType(PRW, String))
+                mysheet.Range(DisplayCell).Value = Format(PRW, "#0.00")
 
             Else
                 PRW = m_tester.netMeter.Power
@@ -1056,8 +1056,8 @@ Public Class MeterReading
         End Try
 
         Try
-            ' The fields are bound by control name over all OLE objects, so controls already saved
-            ' on the sheet are picked up as well as new ones.
+            ' The fields are set by control name over all OLE objects, so controls already saved
+            ' on the sheet are picked up as well as new ones; their Handles clauses join the events.
             For cntr = 1 To mysheet.OLEObjects.count
                 KITSObj = mysheet.OLEObjects(cntr)
                 Select Case CStr(KITSObj.Object.Name)
