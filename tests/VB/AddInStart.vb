@@ -51,7 +51,7 @@ Public Class AddInStart
                 Port = Ctl(Of Label)(f, "lblPort").Text
                 Ctl(Of Button)(f, "cmdOK").PerformClick()
             Case "frmTestSetup"
-                Ctl(Of Button)(f, "cmdOK").PerformClick()
+                Ctl(Of Button)(f, If(Ctl(Of Button)(f, "cmdNext").Visible, "cmdNext", "cmdOK")).PerformClick()
             Case "frmPassFailSetup"
                 ' Pass/fail by the last standard of the shipped standards files.
                 Ctl(Of RadioButton)(f, "optStandard").PerformClick()
@@ -103,7 +103,7 @@ Public Class AddInStart
     End Function
 
     ' The files this process holds open.
-    Private Shared Function OpenFiles() As List(Of String)
+    Friend Shared Function OpenFiles() As List(Of String)
         Dim names As New List(Of String)
         For Each fd As String In Directory.GetFileSystemEntries("/proc/self/fd")
             Dim buf(4095) As Byte

@@ -64,7 +64,9 @@ Public Class frmDlgNew
         bSecureData = chkSecureData.Checked
         If chkSecureDefault.Checked Then bSecureTag = chkSecureData.Checked
 
+        DoDlgSetup = True
         If LossTesting Then RaiseEvent StartupSetups(Result)
+        DoDlgSetup = False
         If Result <> System.Windows.Forms.DialogResult.Cancel Then
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
         End If
