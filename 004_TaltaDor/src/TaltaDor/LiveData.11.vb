@@ -199,9 +199,9 @@ Partial Public Class LiveData
         Dim DataChecksum As String
         Dim iResult As Integer
 
-        TestDataHead = ThisWorkbook.m_hidden.GetVariable("Test Data Head")
-        ' Secure state is read back from the status text inside the stored heading, not from the
-        ' sheet cell.
+        TestDataHead = mysheet.Range(conTestDataHead).Value
+        ' Secure state is read back from the status text SetSecureStatus put after the heading on
+        ' the sheet; the heading kept in Hidden is the bare one.
         If InStr(TestDataHead, " (Data Is Secure)") > 0 Then
             ThisWorkbook.m_SecureData.bSecureData = True
             ' The checksum is recomputed over the current test data. Any change since
