@@ -1450,6 +1450,7 @@ Module ThisWorkbook
             m_Settings = Nothing
             m_tbMan = Nothing
             m_uimanager = Nothing
+            If m_tester IsNot Nothing AndAlso m_tester.netMeter IsNot Nothing Then m_tester.DisposenetMeter()
             m_tester = Nothing
             LDxmlMap = Nothing
             JobDetailInfo = Nothing
