@@ -23,7 +23,7 @@ Public Class SecureData
     Public Function FileAuthenticate(ByVal fname As String) As Integer
         Dim fo As IO.StreamReader
         Dim currFileData As String
-        Dim crcStartAddress As UShort
+        Dim crcStartAddress As Integer
         Dim compCrcStr As String = ""
         Dim retVal As Integer = 0 ' default = Invalid
         ' Validate for empty file name to prevent unhandled file exceptions
