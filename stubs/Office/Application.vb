@@ -195,10 +195,24 @@ Namespace Microsoft.Office.Interop.Excel
 
         ' ---- workbooks and the events they raise ----
 
+        ''' <summary>A new workbook becomes the active one. An opened one is active already while WorkbookOpen runs, and
+        ''' the switch is told after it, unless a handler moved to another workbook: WindowDeactivate for the old
+        ''' window (even when a handler closed the opened workbook again), then WorkbookActivate and WindowActivate.</summary>
         Friend Function AddWorkbook(wb As Workbook, opened As Boolean) As Workbook
             m_Books.Add(wb)
-            If opened AndAlso EnableEvents Then RaiseEvent WorkbookOpen(wb)
-            If m_Books.Contains(wb) Then ActivateWorkbook(wb)
+            If Not opened Then ActivateWorkbook(wb) : Return wb
+            Dim old = m_Active
+            m_Active = wb
+            If EnableEvents Then RaiseEvent WorkbookOpen(wb)
+            If Not EnableEvents OrElse (m_Books.Contains(wb) AndAlso m_Active IsNot wb) Then Return wb
+            If old IsNot Nothing AndAlso m_Books.Contains(old) Then
+                RaiseEvent WindowDeactivate(old, old.Window)
+                RaiseEvent WorkbookDeactivate(old)
+            End If
+            If m_Active Is wb Then
+                RaiseEvent WorkbookActivate(wb)
+                RaiseEvent WindowActivate(wb, wb.Window)
+            End If
             Return wb
         End Function
 
@@ -242,21 +256,30 @@ Namespace Microsoft.Office.Interop.Excel
         ''' <summary>Raises WorkbookBeforeSave; False when a handler cancelled.</summary>
         Friend Function BeforeSave(wb As Workbook, saveAsUI As Boolean) As Boolean
             Dim cancel = False
-            If EnableEvents Then RaiseEvent WorkbookBeforeSave(wb, saveAsUI, cancel)
+            If EnableEvents Then Raise(Sub() RaiseEvent WorkbookBeforeSave(wb, saveAsUI, cancel))
             Return Not cancel
         End Function
 
         Friend Function BeforeClose(wb As Workbook) As Boolean
             Dim cancel = False
-            If EnableEvents Then RaiseEvent WorkbookBeforeClose(wb, cancel)
+            If EnableEvents Then Raise(Sub() RaiseEvent WorkbookBeforeClose(wb, cancel))
             Return Not cancel
         End Function
 
         Friend Function BeforePrint(wb As Workbook) As Boolean
             Dim cancel = False
-            If EnableEvents Then RaiseEvent WorkbookBeforePrint(wb, cancel)
+            If EnableEvents Then Raise(Sub() RaiseEvent WorkbookBeforePrint(wb, cancel))
             Return Not cancel
         End Function
+
+        ''' <summary>Raises an event before Excel's own action: a handler's fault is shown, as the host shows errors, and the action goes on.</summary>
+        Private Shared Sub Raise(handlers As Action)
+            Try
+                handlers()
+            Catch ex As Exception
+                Console.WriteLine("error: " & ex.GetType().Name & ": " & ex.Message)
+            End Try
+        End Sub
 
         Friend Function SheetOf(sh As ISheet) As WorksheetClass
             For Each b In m_Books

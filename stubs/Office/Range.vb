@@ -270,7 +270,9 @@ Namespace Microsoft.Office.Interop.Excel
             Return arr
         End Function
 
+        ''' <summary>Sets each cell (a range given stands for its value); in a merged area only its top left cell holds one, as in Excel.</summary>
         Private Sub SetValues(value As Object, formula As Boolean)
+            If TypeOf value Is Range Then value = CType(value, Range).Value
             Dim arr = TryCast(value, Array)
             For Each area In Areas
                 For r = area(0) To area(2)
@@ -283,7 +285,7 @@ Namespace Microsoft.Office.Interop.Excel
                             Dim j = c - area(1) + arr.GetLowerBound(0)
                             v = If(j <= arr.GetUpperBound(0), arr.GetValue(j), Nothing)
                         End If
-                        Ws.SetCell(r, c, v)
+                        If Not Ws.InsideMerge(r, c) Then Ws.SetCell(r, c, v)
                     Next
                 Next
             Next

@@ -15,7 +15,7 @@ Namespace Microsoft.Office.Interop.Word
             End Get
             Set(value As Boolean)
                 m_Visible = value
-                If value AndAlso ActiveDocument IsNot Nothing Then Process.Start(New ProcessStartInfo(ActiveDocument.FullName) With {.UseShellExecute = True})
+                If value AndAlso ActiveDocument IsNot Nothing Then Global.Microsoft.Office.Interop.Excel.OpenOnDesktop(ActiveDocument.FullName)
             End Set
         End Property
     End Class

@@ -105,7 +105,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         ''' <summary>Opens the address with the desktop's program for it.</summary>
         Public Sub FollowHyperlink(Address As String, Optional SubAddress As Object = Nothing, Optional NewWindow As Object = Nothing, Optional AddHistory As Object = Nothing, Optional ExtraInfo As Object = Nothing, Optional Method As Object = Nothing, Optional HeaderInfo As Object = Nothing)
-            Process.Start(New ProcessStartInfo(Address) With {.UseShellExecute = True})
+            OpenOnDesktop(Address)
         End Sub
 
         Public Sub Save()
@@ -195,7 +195,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Sub
 
         Friend Sub RemoveSheet(ws As WorksheetClass)
-            If SheetObjs.Count = 1 Then Throw ComError("A workbook must contain at least one visible worksheet.")
+            If ws.Visible = XlSheetVisibility.xlSheetVisible AndAlso SheetObjs.Where(Function(s) s.Visible = XlSheetVisibility.xlSheetVisible).Count() = 1 Then Throw ComError("A workbook must contain at least one visible worksheet.")
             Wb.RemoveSheetAt(ws.Index - 1)
             SheetObjs.Remove(ws)
             If ActiveSheetObj Is ws Then

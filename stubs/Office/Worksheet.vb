@@ -307,11 +307,14 @@ Namespace Microsoft.Office.Interop.Excel
                 cell.SetCellValue(CDate(v).ToOADate())
                 If cell.CellStyle.DataFormat = 0 Then CellUtil.SetCellStyleProperty(cell, CellUtil.DATA_FORMAT, Book.Wb.CreateDataFormat().GetFormat(If(CDate(v).TimeOfDay.Ticks = 0, "m/d/yyyy", "m/d/yyyy h:mm")))
             ElseIf TypeOf v Is String Then
-                Dim s = CStr(v), d As Double
-                If s.StartsWith("'") Then
-                    cell.SetCellValue(s.Substring(1))
-                ElseIf cell.CellStyle.GetDataFormatString() <> "@" AndAlso Double.TryParse(s, Globalization.NumberStyles.Float, Globalization.CultureInfo.CurrentCulture, d) Then
+                Dim s = CStr(v), d As Double, fmt As String = Nothing
+                If s.StartsWith("'") OrElse cell.CellStyle.GetDataFormatString() = "@" Then
+                    cell.SetCellValue(If(s.StartsWith("'"), s.Substring(1), s))
+                ElseIf Double.TryParse(s, Globalization.NumberStyles.Float, Globalization.CultureInfo.CurrentCulture, d) Then
                     cell.SetCellValue(d)
+                ElseIf DateText(s, d, fmt) Then
+                    cell.SetCellValue(d)
+                    If cell.CellStyle.DataFormat = 0 Then CellUtil.SetCellStyleProperty(cell, CellUtil.DATA_FORMAT, Book.Wb.CreateDataFormat().GetFormat(fmt))
                 Else
                     cell.SetCellValue(s)
                 End If
@@ -321,6 +324,35 @@ Namespace Microsoft.Office.Interop.Excel
                 cell.SetCellValue(CStr(v))
             End If
         End Sub
+
+        ' A date (digits and the culture's separator, "/" or "-"), a time (h:mm, h:mm:ss, AM/PM), or both.
+        Private Shared ReadOnly DatePattern As New Text.RegularExpressions.Regex("^\s*(?<d>\d{1,4}(?<s>[-/.])\d{1,2}(\k<s>\d{1,4})?)?\s*(?<t>\d{1,2}:\d{1,2}(?<sec>:\d{1,2}(\.\d+)?)?\s*(?<ap>[AaPp][Mm])?)?\s*$")
+
+        ''' <summary>Whether Excel reads the text as a date or time, as in the culture's way of writing them; gives its serial number and the format Excel gives it.</summary>
+        Private Shared Function DateText(s As String, ByRef serial As Double, ByRef fmt As String) As Boolean
+            Dim ci = Globalization.CultureInfo.CurrentCulture, t As Date
+            Dim m = DatePattern.Match(s)
+            If Not m.Success OrElse (Not m.Groups("d").Success AndAlso Not m.Groups("t").Success) Then Return False
+            If m.Groups("s").Value = "." AndAlso ci.DateTimeFormat.DateSeparator <> "." Then Return False
+            If Not Date.TryParse(s, ci, Globalization.DateTimeStyles.NoCurrentDateDefault, t) Then Return False
+            If m.Groups("d").Success Then
+                serial = t.ToOADate()
+                fmt = If(m.Groups("t").Success, "m/d/yyyy h:mm", "m/d/yyyy")
+            Else
+                serial = t.TimeOfDay.TotalDays
+                fmt = If(m.Groups("sec").Success, "h:mm:ss", "h:mm") & If(m.Groups("ap").Success, " AM/PM", "")
+            End If
+            Return True
+        End Function
+
+        ''' <summary>Whether the cell lies in a merged area but not at its top left.</summary>
+        Friend Function InsideMerge(r As Integer, c As Integer) As Boolean
+            For i = 0 To Sh.NumMergedRegions - 1
+                Dim m = Sh.GetMergedRegion(i)
+                If m.IsInRange(r - 1, c - 1) AndAlso (m.FirstRow <> r - 1 OrElse m.FirstColumn <> c - 1) Then Return True
+            Next
+            Return False
+        End Function
 
         ''' <summary>Called after cells changed: results are recomputed and Change is raised.</summary>
         Friend Sub Changed(target As Range)

@@ -1,4 +1,4 @@
-' Stands in for nothing of Excel itself: helpers the Excel stand-in shares (cell addresses, errors).
+' Stands in for nothing of Excel itself: helpers the Excel stand-in shares (cell addresses, errors, the desktop opener).
 Imports System.Runtime.InteropServices
 Imports System.Text.RegularExpressions
 
@@ -7,6 +7,16 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Function ComError(Optional msg As String = "Exception from HRESULT: 0x800A03EC") As COMException
             Return New COMException(msg, &H800A03EC)
         End Function
+
+        ''' <summary>Hands a document or address to the desktop's opener (xdg-open), as Excel hands it to the system; without one, says what would have been opened.</summary>
+        Friend Sub OpenOnDesktop(target As String)
+            Dim opener = If(Environment.GetEnvironmentVariable("PATH"), "").Split(System.IO.Path.PathSeparator).Select(Function(d) System.IO.Path.Combine(d, "xdg-open")).FirstOrDefault(AddressOf System.IO.File.Exists)
+            If opener Is Nothing Then
+                Console.WriteLine("(no xdg-open) would open " & target)
+            Else
+                Process.Start(New ProcessStartInfo(opener, """" & target & """") With {.UseShellExecute = False})
+            End If
+        End Sub
 
         Friend Function ColName(c As Integer) As String
             Dim s = ""
