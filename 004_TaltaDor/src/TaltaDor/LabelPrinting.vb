@@ -367,7 +367,8 @@ Public Class LabelPrinting
 
             ' Existing buttons are cleared first, because this runs on every activation.
             ThisWorkbook.m_tbMan.ClearSollemexbar()
-            ThisWorkbook.m_tbMan.GetConnectNameTip(strCaption, strTooltip)
+            strCaption = ctlToolbar.GetString("ToolBarButton2.Text")
+            strTooltip = ctlToolbar.GetString("ToolBarButton2.ToolTipText")
             ThisWorkbook.m_tbMan.AddButtonToBar(oKingBar, strCaption, 5, strTooltip, 16, shtIdx)
 
             strCaption = ctlToolbar.GetString("ToolBarButton3.Text")
@@ -753,6 +754,24 @@ Public Class LabelPrinting
             Dim L As LossTestingPrintData = New LossTestingPrintData()
 
             Dim useReturnLoss As Boolean = IIf(strLossType = "Return Loss", True, False)
+            Dim v As New DataColumnsData
+            Dim iRow, iLoss, N As Integer
+            Dim ws As Excel.Worksheet = General.KitsWorkbook.Sheets(ThisWorkbook.m_sheets.SheetName(ThisWorkbook.KitsSheet.SheetId.LiveData, -1))
+
+            ' Live Data holds one row per fibre per wavelength; the fibre's id, test time and
+            ' pass/fail stand in its first row. Fibre 3 at 2 wavelengths starts 4 rows down.
+            ThisWorkbook.GetLiveDataDataLayout(iRow, v)
+            N = ThisWorkbook.m_Settings.NumOfWavelength
+            iRow = iRow + (i - 1) * N
+            iLoss = IIf(useReturnLoss, v.ReturnLossA, IIf(strLossType = "Loss B to A", v.LinkLossBtoA, v.LinkLossAtoB))
+            L.FI = CStr(ws.Range(MakeCell(v.FibreID1, iRow)).Value)
+            L.strPassFail = CStr(ws.Range(MakeCell(v.PassFailTest, iRow)).Value)
+            L.strTestDate = CStr(ws.Range(MakeCell(v.TestTime, iRow)).Value)
+            ' A label shows the first two wavelengths.
+            If N > 0 Then L.Lambda1 = CInt(DVal(CStr(ws.Range(MakeCell(v.TestWavelength, iRow)).Value)))
+            If N > 0 Then L.Loss1 = DVal(CStr(ws.Range(MakeCell(iLoss, iRow)).Value))
+            If N > 1 Then L.Lambda2 = CInt(DVal(CStr(ws.Range(MakeCell(v.TestWavelength, iRow + 1)).Value)))
+            If N > 1 Then L.Loss2 = DVal(CStr(ws.Range(MakeCell(iLoss, iRow + 1)).Value))
 
             GetLabelData = L
 
@@ -804,20 +823,20 @@ Public Class LabelPrinting
 
         'Write a message at the first line of formats file.
         'UPGRADE_WARNING: Couldn't resolve default property of object FileNum. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        Print(FileNum, "Label Formats - Do not modify")
+        PrintLine(FileNum, "Label Formats - Do not modify")
         'UPGRADE_WARNING: Couldn't resolve default property of object FileNum. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        Print(FileNum, "")
+        PrintLine(FileNum, "")
 
-        ' Rows 1 to 4000 of columns A (name) and B (value) are scanned. An empty prefix writes
-        ' every named row; otherwise only names that start with the prefix are written.
+        ' Rows 1 to 4000 of the Hidden sheet's columns A (name) and B (value) are scanned. An empty
+        ' prefix writes every named row; otherwise only names that start with the prefix are written.
         For i = 1 To 4000
-            Variable = CStr(mysheet.Range("A" & CStr(i)).Value)
-            Value = CStr(mysheet.Range("B" & CStr(i)).Value)
+            Variable = CStr(General.KitsWorkbook.Sheets(KITSHIDDEN).Range("A" & CStr(i)).Value)
+            Value = CStr(General.KitsWorkbook.Sheets(KITSHIDDEN).Range("B" & CStr(i)).Value)
             If (Variable <> "") And ((strPrefix = "") Or (strPrefix = Left(Variable, Len(strPrefix)))) Then
                 'UPGRADE_WARNING: Couldn't resolve default property of object FileNum. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-                Print(FileNum, Variable)
+                PrintLine(FileNum, Variable)
                 'UPGRADE_WARNING: Couldn't resolve default property of object FileNum. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-                Print(FileNum, Value)
+                PrintLine(FileNum, Value)
             End If
         Next i
         'UPGRADE_WARNING: Couldn't resolve default property of object FileNum. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'

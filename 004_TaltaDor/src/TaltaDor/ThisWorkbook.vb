@@ -1060,6 +1060,10 @@ Module ThisWorkbook
                 End If
 
                 If m_uimanager.bLabelPrinting Or bAllSheets Then
+                    InsertKitsSheet(wbTemp, "Label Printing", KitsSheet.SheetId.LabelPrinting)
+                    If m_sheets.LabelPrinting Then
+                        m_labelprinting = New LabelPrinting
+                    End If
                 End If
 
                 'migrate formulae
