@@ -505,10 +505,9 @@ Public Class frmLabelSetup
             cboLossTypes.Items.Add(zzzLossTypes2.Text)
             cboLossTypes.Items.Add(zzzLossTypes3.Text)
             EnvString.EnvironStack = LossType
-            ' Whether the Default key exists, not its value, decides between the third and the
-            ' first loss type.
+            ' The stored Default names the loss type shown; without one the first is shown.
             If EnvString.GetEnvString("Default", strWork) Then
-                cboLossTypes.SelectedIndex = 2
+                cboLossTypes.Text = strWork
             Else
                 cboLossTypes.SelectedIndex = 0
 

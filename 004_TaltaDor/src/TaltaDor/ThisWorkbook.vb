@@ -215,7 +215,7 @@ Module ThisWorkbook
         End If
 
         ' For a new workbook, show one sheet in this order of preference: Meter Reading, Data
-        ' Logging, Live Data (with the reference reading reminder), then Meter Dump.
+        ' Logging, Live Data (with the reference reading reminder), Meter Dump, then Label Printing.
         If bIsNewKITS Then
             If m_sheets.MeterReading Then
                 General.KitsWorkbook.Sheets(m_sheets.SheetName(KitsSheet.SheetId.MeterReading)).Activate()
@@ -240,6 +240,11 @@ Module ThisWorkbook
                             General.KitsWorkbook.Sheets(m_sheets.SheetName(KitsSheet.SheetId.MeterDump)).Activate()
                             If Not bDoActivateIsDone Then
                                 m_meterdump.DoActivate()
+                            End If
+                        ElseIf m_sheets.LabelPrinting Then
+                            General.KitsWorkbook.Sheets(m_sheets.SheetName(KitsSheet.SheetId.LabelPrinting)).Activate()
+                            If Not bDoActivateIsDone Then
+                                m_labelprinting.DoActivate()
                             End If
                         End If
                     End If
