@@ -1,0 +1,166 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Microsoft.Office.Core
+Imports Excel = Microsoft.Office.Interop.Excel
+Imports Xunit
+
+' The KITS menu's help items, the New Report sheet and the Label Printing sheet, run from a new
+' report as the host runs them: menu items and bar buttons clicked by caption, the add-in's forms
+' answered by the test, results downloaded from the meter's memory into Live Data.
+Public Class ReportAndLabels
+    ' Two fibres in memory, autotest both ways at 1310 and 1550 nm: fibre 1 loses 0.5 dB A to B and
+    ' 0.2 dB B to A at 1310 nm, fibre 2 loses 2.1 dB A to B at 1310 nm.
+    Private Const Meter As String = "{""instrument_type"": 4, ""serial_number"": 7301, ""firmware"": 1040, ""wavelengths"": [1310, 1550], ""source_devices"": [1310, 1550], ""current_device"": 1, ""memory"": [" &
+        "{""type"": 6, ""remote_serial"": 7456, ""values"": [{""wavelength"": 1310, ""local"": {""source_power"": -5, ""reference"": -5.0, ""reading"": -5.3, ""return_loss"": 41.5}, ""remote"": {""source_power"": -5, ""reference"": -5.1, ""reading"": -5.5, ""return_loss"": 40.9}}," &
+        "{""wavelength"": 1550, ""local"": {""source_power"": -5, ""reference"": -5.4, ""reading"": -5.7, ""return_loss"": 43.2}, ""remote"": {""source_power"": -5, ""reference"": -5.5, ""reading"": -5.8, ""return_loss"": 42.8}}]}," &
+        "{""type"": 6, ""remote_serial"": 7456, ""values"": [{""wavelength"": 1310, ""local"": {""source_power"": -5, ""reference"": -5.0, ""reading"": -7.0, ""return_loss"": 41.5}, ""remote"": {""source_power"": -5, ""reference"": -5.1, ""reading"": -7.1, ""return_loss"": 40.9}}," &
+        "{""wavelength"": 1550, ""local"": {""source_power"": -5, ""reference"": -5.4, ""reading"": -7.2, ""return_loss"": 43.2}, ""remote"": {""source_power"": -5, ""reference"": -5.5, ""reading"": -7.3, ""return_loss"": 42.8}}]}]}"
+
+    ' A new report of Loss Testing and the given work modes, whose pass/fail is a simple limit of
+    ' 1.5 dB (1310 nm) and 1.2 dB (1550 nm), with the meter's memory downloaded into Live Data (the
+    ' sheet the start shows); the test's own work modes and form answers are taken back after.
+    Private Shared Sub WithResults(ByVal modes As String(), ByVal answers As Dictionary(Of String, Action(Of Form)), ByVal job As Action(Of Excel.Application, Excel.Workbook))
+        answers("frmPassFailSetup") = Sub(f)
+                                          AddInStart.Ctl(Of RadioButton)(f, "optSimpleLimit").PerformClick()
+                                          AddInStart.Ctl(Of TextBox)(f, "txtLimitValue1").Text = "1.5"
+                                          AddInStart.Ctl(Of TextBox)(f, "txtLimitValue2").Text = "1.2"
+                                          AddInStart.Ctl(Of Button)(f, "cmdOK").PerformClick()
+                                      End Sub
+        answers("frmMemoryDownload") = Sub(f) AddInStart.Ctl(Of Button)(f, "cmdOK").PerformClick()
+        For Each a In answers
+            AddInStart.Answers(a.Key) = a.Value
+        Next
+        Dim startModes As String() = AddInStart.Modes
+        AddInStart.Modes = modes
+        Try
+            Using New MeterStandIn(Meter)
+                Dim app As New Excel.Application
+                Dim addIn = AddInStart.Connect(app)
+                Dim report As Excel.Workbook = AddInStart.NewReport(app)
+                Click(app, "Download from Meter Memory...")
+                job(app, report)
+                addIn.OnBeginShutdown(New Object() {})
+            End Using
+        Finally
+            AddInStart.Modes = startModes
+            For Each a In answers
+                AddInStart.Answers.Remove(a.Key)
+            Next
+        End Try
+    End Sub
+
+    ' Clicks the first visible menu item or bar button of that caption, as a user does.
+    Private Shared Sub Click(ByVal app As Excel.Application, ByVal caption As String)
+        Dim found As Func(Of IEnumerable, CommandBarControl) =
+            Function(controls)
+                For Each c As CommandBarControl In controls
+                    If Not c.Visible Then Continue For
+                    If c.Caption.Replace("&", "") = caption Then Return c
+                    If TypeOf c Is CommandBarPopup Then
+                        Dim inner = found(CType(c, CommandBarPopup).Controls)
+                        If inner IsNot Nothing Then Return inner
+                    End If
+                Next
+                Return Nothing
+            End Function
+        Dim control = app.CommandBars.Cast(Of CommandBar).Select(Function(b) found(b.Controls)).FirstOrDefault(Function(c) c IsNot Nothing)
+        Assert.True(control IsNot Nothing, "no menu item or button " & caption & " in " & String.Join(",", app.CommandBars.Cast(Of CommandBar).SelectMany(Function(b) b.Controls.Cast(Of CommandBarControl)).Select(Function(c) c.Caption)) & " sheet " & app.ActiveSheet.Name)
+        control.Execute()
+    End Sub
+
+    ' The cell of a bound list column's row (row 1 is the list's header).
+    Private Shared Function Bound(ByVal ws As Excel.Worksheet, ByVal path As String, Optional ByVal row As Integer = 1) As Object
+        Return ws.XmlMapQuery(path).Cells(row, 1).Value
+    End Function
+
+    <Fact>
+    Public Sub NewReportFillsFromLiveDataInEachLayoutAndClears()
+        Dim layout As String = "optTestDataLayoutA"
+        Dim answers As New Dictionary(Of String, Action(Of Form)) From {
+            {"frmNewReport", Sub(f)
+                                 AddInStart.Ctl(Of TextBox)(f, "txtSheetName").Text = "Harbour"
+                                 AddInStart.Ctl(Of RadioButton)(f, layout).Checked = True
+                                 AddInStart.Ctl(Of Button)(f, "cmdOK").PerformClick()
+                             End Sub}}
+        WithResults({}, answers,
+            Sub(app, report)
+                Click(app, "Add New Report Sheet")
+                Dim ws As Excel.Worksheet = report.Worksheets("Harbour")
+                Click(app, "Fill Report")
+                ' One column per result: a Test Data list for each wavelength, one row a fibre.
+                Assert.Equal("Report-" & Date.Today.ToString("yyyyMMdd"), Bound(ws, "/KITS/Project_x0020_Data/Report_x0020_No"))
+                Assert.Equal({1310.0, 1550.0}, {CDbl(Bound(ws, "/KITS/Test_x0020_Data/Test_x0020_Wavelength", 2)), CDbl(Bound(ws, "/KITS/Test_x0020_Data2/Test_x0020_Wavelength", 2))})
+                Assert.Equal(0.5, CDbl(Bound(ws, "/KITS/Test_x0020_Data/AB_x0020_Link_x0020_Loss", 2)), 2)
+                Assert.Equal(2.1, CDbl(Bound(ws, "/KITS/Test_x0020_Data/AB_x0020_Link_x0020_Loss", 3)), 2)
+                Assert.Equal({"PASS", "FAIL"}, {Bound(ws, "/KITS/Test_x0020_Result/Pass_x0020_Fail_x0020_Test", 2), Bound(ws, "/KITS/Test_x0020_Result/Pass_x0020_Fail_x0020_Test", 3)})
+
+                ' One row a fibre and wavelength: the list grows to 15 fibres x 2 wavelengths.
+                layout = "optTestDataLayoutB"
+                Click(app, "Report Setup")
+                Click(app, "Fill Report")
+                Assert.Equal(31, ws.XmlMapQuery("/KITS/Test_x0020_Data/Fibre_x0020_ID1").Count)
+                Assert.Equal({1.0, 1310.0, 1550.0}, {CDbl(Bound(ws, "/KITS/Test_x0020_Data/Fibre_x0020_ID1", 2)), CDbl(Bound(ws, "/KITS/Test_x0020_Data/Test_x0020_Wavelength", 2)), CDbl(Bound(ws, "/KITS/Test_x0020_Data/Test_x0020_Wavelength", 3))})
+                Assert.Equal(0.2, CDbl(Bound(ws, "/KITS/Test_x0020_Data/BA_x0020_Link_x0020_Loss", 2)), 2)
+                Assert.Equal("FAIL", Bound(ws, "/KITS/Test_x0020_Data/Pass_x0020_Fail_x0020_Test", 4))
+
+                Click(app, "Clear Report")
+                Assert.Null(Bound(ws, "/KITS/Test_x0020_Data/AB_x0020_Link_x0020_Loss", 2))
+                Assert.Null(Bound(ws, "/KITS/Test_x0020_Data/Mem_x0020_Location_x0020_A", 2))
+                Assert.Null(Bound(ws, "/KITS/Project_x0020_Data/Report_x0020_No"))
+                Assert.DoesNotContain(AddInStart.Boxes, Function(b) b.Contains("Error"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub LabelsTakeLiveDataInTheLayoutSavedBySetup()
+        ' The formats file the build put beside the add-in, where the add-in reads it (a copy of
+        ' the assembly, when the test runner runs one).
+        Dim shipped As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Programs", "LBFormats.txt"))
+        Dim formats As String = Path.Combine(Path.GetDirectoryName(GetType(TaltaDor.Connect).Assembly.Location), "Programs", "LBFormats.txt")
+        Directory.CreateDirectory(Path.GetDirectoryName(formats))
+        File.WriteAllText(formats, shipped)
+        Dim answers As New Dictionary(Of String, Action(Of Form)) From {
+            {"frmLabelSetup", Sub(f)
+                                  ' A new layout of 4 labels a row, saved by New..., then applied
+                                  ' with the loss B to A.
+                                  AddInStart.Ctl(Of NumericUpDown)(f, "numLabelsPerRow").Value = 4
+                                  AddInStart.Ctl(Of Button)(f, "cmdNew").PerformClick()
+                                  AddInStart.Ctl(Of ComboBox)(f, "cboLossTypes").Text = "Loss B to A"
+                                  AddInStart.Ctl(Of Button)(f, "cmdApply").PerformClick()
+                              End Sub},
+            {"Form", Sub(f)
+                         ' The name asked for by New...
+                         f.Controls.OfType(Of TextBox).First().Text = "Quad"
+                         f.Controls.OfType(Of Button).First(Function(b) b.DialogResult = DialogResult.OK).PerformClick()
+                     End Sub},
+            {"frmPrintOneLabel", Sub(f)
+                                     AddInStart.Ctl(Of NumericUpDown)(f, "numLabel").Value = 2
+                                     AddInStart.Ctl(Of Button)(f, "cmdPrintIt").PerformClick()
+                                 End Sub}}
+        Try
+            WithResults({"chkLabelPrinting"}, answers,
+                Sub(app, report)
+                    Dim ws As Excel.Worksheet = report.Worksheets("Label Printing")
+                    ws.Activate()
+                    Click(app, "Label Setup")
+                    Assert.Contains("Label Layout Quad" & vbCrLf & "Numbers=4;", File.ReadAllText(formats))
+
+                    Click(app, "Make Labels")
+                    ' One label a fibre, four a row in every second column and row.
+                    Assert.Equal("Fiber No.1 PASS Loss B to A (1310nm) = 0.20dB Loss B to A (1550nm) = 0.20dB", CStr(ws.Range("B3").Value).Trim())
+                    Assert.StartsWith("Fiber No.2 FAIL", CStr(ws.Range("D3").Value).Trim())
+                    Assert.StartsWith("Fiber No.5 ", CStr(ws.Range("B5").Value).Trim())
+
+                    Click(app, "Print Labels")
+                    Assert.Equal("$B$3:$H$11", ws.PageSetup.PrintArea)
+                    Click(app, "Print One Label")
+                    Assert.Equal("$D$3", app.ActiveCell.Address)
+                    Click(app, "Clear Labels")
+                    Assert.Null(ws.Range("B3").Value)
+                    Assert.Equal({"OnClearLabels1: To be reviewed."}, AddInStart.Boxes)
+                End Sub)
+        Finally
+            File.WriteAllText(formats, shipped)
+        End Try
+    End Sub
+End Class
