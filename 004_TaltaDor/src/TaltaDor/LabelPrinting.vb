@@ -768,8 +768,8 @@ Public Class LabelPrinting
             L.strPassFail = CStr(ws.Range(MakeCell(v.PassFailTest, iRow)).Value)
             L.strTestDate = CStr(ws.Range(MakeCell(v.TestTime, iRow)).Value)
             ' A label shows the first two wavelengths.
-            If N > 0 Then L.Lambda1 = CInt(DVal(CStr(ws.Range(MakeCell(v.TestWavelength, iRow)).Value)))
-            If N > 0 Then L.Loss1 = DVal(CStr(ws.Range(MakeCell(iLoss, iRow)).Value))
+            L.Lambda1 = CInt(DVal(CStr(ws.Range(MakeCell(v.TestWavelength, iRow)).Value)))
+            L.Loss1 = DVal(CStr(ws.Range(MakeCell(iLoss, iRow)).Value))
             If N > 1 Then L.Lambda2 = CInt(DVal(CStr(ws.Range(MakeCell(v.TestWavelength, iRow + 1)).Value)))
             If N > 1 Then L.Loss2 = DVal(CStr(ws.Range(MakeCell(iLoss, iRow + 1)).Value))
 
