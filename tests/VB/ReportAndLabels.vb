@@ -74,6 +74,32 @@ Public Class ReportAndLabels
     End Function
 
     <Fact>
+    Public Sub HelpItemsOpenTheManualAndTheAddress()
+        Dim said As New StringWriter
+        Dim out As TextWriter = Console.Out
+        Using New MeterStandIn(AddInStart.MeterJson)
+            Dim app As New Excel.Application
+            Dim addIn = AddInStart.Connect(app)
+            AddInStart.NewReport(app)
+            Console.SetOut(said)
+            Try
+                Click(app, "User Manual")
+                Click(app, "User Guide")
+                Click(app, "Sollemex on the Web")
+            Finally
+                Console.SetOut(out)
+            End Try
+            ' Without a desktop opener the stand-in says what it would open: the shipped manual,
+            ' from the menu and from the bar, and the string table's address.
+            Dim opened As String() = said.ToString().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+            Assert.Equal(3, opened.Length)
+            Assert.All(opened.Take(2), Sub(l) Assert.EndsWith("KITS4\UserGuide.docx", l.Replace("/", "\")))
+            Assert.EndsWith("would open http://localhost/", opened(2))
+            addIn.OnBeginShutdown(New Object() {})
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub NewReportFillsFromLiveDataInEachLayoutAndClears()
         Dim layout As String = "optTestDataLayoutA"
         Dim answers As New Dictionary(Of String, Action(Of Form)) From {
