@@ -215,7 +215,7 @@ Module ThisWorkbook
         End If
 
         ' For a new workbook, show one sheet in this order of preference: Meter Reading, Data
-        ' Logging, Live Data (with the reference reading reminder), then Meter Dump.
+        ' Logging, Live Data (with the reference reading reminder), Meter Dump, then Label Printing.
         If bIsNewKITS Then
             If m_sheets.MeterReading Then
                 General.KitsWorkbook.Sheets(m_sheets.SheetName(KitsSheet.SheetId.MeterReading)).Activate()
@@ -240,6 +240,11 @@ Module ThisWorkbook
                             General.KitsWorkbook.Sheets(m_sheets.SheetName(KitsSheet.SheetId.MeterDump)).Activate()
                             If Not bDoActivateIsDone Then
                                 m_meterdump.DoActivate()
+                            End If
+                        ElseIf m_sheets.LabelPrinting Then
+                            General.KitsWorkbook.Sheets(m_sheets.SheetName(KitsSheet.SheetId.LabelPrinting)).Activate()
+                            If Not bDoActivateIsDone Then
+                                m_labelprinting.DoActivate()
                             End If
                         End If
                     End If
@@ -1060,6 +1065,10 @@ Module ThisWorkbook
                 End If
 
                 If m_uimanager.bLabelPrinting Or bAllSheets Then
+                    InsertKitsSheet(wbTemp, "Label Printing", KitsSheet.SheetId.LabelPrinting)
+                    If m_sheets.LabelPrinting Then
+                        m_labelprinting = New LabelPrinting
+                    End If
                 End If
 
                 'migrate formulae
@@ -1450,6 +1459,7 @@ Module ThisWorkbook
             m_Settings = Nothing
             m_tbMan = Nothing
             m_uimanager = Nothing
+            If m_tester IsNot Nothing AndAlso m_tester.netMeter IsNot Nothing Then m_tester.DisposenetMeter()
             m_tester = Nothing
             LDxmlMap = Nothing
             JobDetailInfo = Nothing
