@@ -42,24 +42,33 @@ Public Class LiveDataSheet
 
     <Fact>
     Public Sub SelectingACellCapturesTheReadingAndAnEditUnsecuresTheData()
-        Using New MeterStandIn(Meter)
-            Dim app As New Excel.Application
-            Dim addIn = AddInStart.Connect(app)
-            Try
-                Dim ws As Excel.Worksheet = AddInStart.NewReport(app).Worksheets("Live Data")
-                ws.Activate()
-                ' The meter is at A: its power and the B-to-A reference, at each fibre's wavelength.
-                ws.Range("L32").Select()
-                ws.Range("L33").Select()
-                Assert.Equal({-3.1, -11.2, 8.1, -3.4, -12.6}, Nums(ws, "K32", "L32", "M32", "K33", "L33"))
-                Assert.Equal({"Meter", "Two-way", "Two-way"}, {CStr(ws.Range("Q14").Value), CStr(ws.Range("R15").Value), CStr(ws.Range("H16").Value)})
-                ws.Range("L32").Value = -10
-                Assert.Contains("A manual input in cell L32 is detected. This workbook will be set as NOT secure.", AddInStart.Boxes)
-                Assert.Equal("Test Data (Data Is NOT Secure)", CStr(ws.Range("A28").Value))
-            Finally
-                addIn.OnBeginShutdown(New Object() {})
-            End Try
-        End Using
+        Try
+            AddInStart.Answers("frmManualEntry") = Sub(f) AddInStart.Ctl(Of Button)(f, "cmdOK").PerformClick()
+            Using New MeterStandIn(Meter)
+                Dim app As New Excel.Application
+                Dim addIn = AddInStart.Connect(app)
+                Try
+                    Dim ws As Excel.Worksheet = AddInStart.NewReport(app).Worksheets("Live Data")
+                    ws.Activate()
+                    ' The meter is at A: its power and the B-to-A reference, at each fibre's wavelength.
+                    ws.Range("L32").Select()
+                    ws.Range("L33").Select()
+                    Assert.Equal({-3.1, -11.2, 8.1, -3.4, -12.6}, Nums(ws, "K32", "L32", "M32", "K33", "L33"))
+                    Assert.Equal({"Meter", "Two-way", "Two-way"}, {CStr(ws.Range("Q14").Value), CStr(ws.Range("R15").Value), CStr(ws.Range("H16").Value)})
+                    ' Secure data locks the results until Manual Entry, left unprotected, opens them to the user.
+                    Assert.True(CBool(ws.Range("L32").Locked))
+                    Click(app, "Manual Entry")
+                    Assert.False(CBool(ws.Range("L32").Locked))
+                    ws.Range("L32").Value = -10
+                    Assert.Contains("A manual input in cell L32 is detected. This workbook will be set as NOT secure.", AddInStart.Boxes)
+                    Assert.Equal("Test Data (Data Is NOT Secure)", CStr(ws.Range("A28").Value))
+                Finally
+                    addIn.OnBeginShutdown(New Object() {})
+                End Try
+            End Using
+        Finally
+            AddInStart.Answers.Clear()
+        End Try
     End Sub
 
     <Fact>
