@@ -77,17 +77,21 @@ Public Class ReportAndLabels
     Public Sub HelpItemsOpenTheManualAndTheAddress()
         Dim said As New StringWriter
         Dim out As TextWriter = Console.Out
+        Dim searchPath As String = Environment.GetEnvironmentVariable("PATH")
         Using New MeterStandIn(AddInStart.MeterJson)
             Dim app As New Excel.Application
             Dim addIn = AddInStart.Connect(app)
             AddInStart.NewReport(app)
             Console.SetOut(said)
+            ' No desktop opener, whatever this machine has.
+            Environment.SetEnvironmentVariable("PATH", "")
             Try
                 Click(app, "User Manual")
                 Click(app, "User Guide")
                 Click(app, "Sollemex on the Web")
             Finally
                 Console.SetOut(out)
+                Environment.SetEnvironmentVariable("PATH", searchPath)
             End Try
             ' Without a desktop opener the stand-in says what it would open: the shipped manual,
             ' from the menu and from the bar, and the string table's address.
