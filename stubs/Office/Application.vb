@@ -205,14 +205,7 @@ Namespace Microsoft.Office.Interop.Excel
             m_Active = wb
             If EnableEvents Then RaiseEvent WorkbookOpen(wb)
             If Not EnableEvents OrElse (m_Books.Contains(wb) AndAlso m_Active IsNot wb) Then Return wb
-            If old IsNot Nothing AndAlso m_Books.Contains(old) Then
-                RaiseEvent WindowDeactivate(old, old.Window)
-                RaiseEvent WorkbookDeactivate(old)
-            End If
-            If m_Active Is wb Then
-                RaiseEvent WorkbookActivate(wb)
-                RaiseEvent WindowActivate(wb, wb.Window)
-            End If
+            Switched(old, If(m_Active Is wb, wb, Nothing))
             Return wb
         End Function
 
@@ -232,7 +225,11 @@ Namespace Microsoft.Office.Interop.Excel
             If m_Active Is wb Then Return
             Dim old = m_Active
             m_Active = wb
-            If Not EnableEvents Then Return
+            If EnableEvents Then Switched(old, wb)
+        End Sub
+
+        ''' <summary>The events of a switch from the old workbook's window (if still open) to wb's (if any).</summary>
+        Private Sub Switched(old As Workbook, wb As Workbook)
             If old IsNot Nothing AndAlso m_Books.Contains(old) Then
                 RaiseEvent WindowDeactivate(old, old.Window)
                 RaiseEvent WorkbookDeactivate(old)
