@@ -236,6 +236,9 @@ Public Class frmLabelSetup
         RaiseEvent SetVarHidden("Label Format User Item 2", EnvString.EnvironStack)
         RaiseEvent SetVarHidden("Label Paper Format", cboPaperTypes.Text)
         If mpgSetup.SelectedTab.Text = "Layout" Or mpgSetup.SelectedTab.Text = "Label Size" Then
+            ' The values on screen are stored under the chosen layout and saved, as New... does.
+            NewLayoutName = CurrentLayout
+            RaiseEvent LabelGetVarHidden("Label Layout " & NewLayoutName, 10)
         End If
         EnvString = Nothing
     End Sub
