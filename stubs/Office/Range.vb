@@ -547,8 +547,9 @@ Namespace Microsoft.Office.Interop.Excel
         ' ---- clearing, copying, inserting, deleting ----
 
         Public Function ClearContents() As Object
+            ' Excel never leaves the header row of a mapped list empty: its cells keep their names.
             For Each c In CellsOf(False).ToList()
-                c.SetBlank()
+                If Not Ws.Bindings.Any(Function(b) b.Area(2) > b.Area(0) AndAlso b.Area(0) = c.RowIndex + 1 AndAlso b.Area(1) <= c.ColumnIndex + 1 AndAlso b.Area(3) >= c.ColumnIndex + 1) Then c.SetBlank()
             Next
             Ws.Changed(Me)
             Return True
