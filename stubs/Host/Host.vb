@@ -17,7 +17,7 @@
 '   close             closes the active workbook (WorkbookBeforeClose)
 '   quit              ends Excel (OnBeginShutdown, OnDisconnection); so does the end of the input
 ' After each command it shows the active workbook and sheet, the sheet's cells, controls and charts
-' (each series with its ranges) and the command bars.
+' (each series with its ranges) and the command bars (each control with its tooltip).
 ' Usage: Host.exe [WORKBOOK]
 Imports Microsoft.Office.Core
 Imports Excel = Microsoft.Office.Interop.Excel
@@ -219,7 +219,7 @@ Module Host
 
     Private Sub ShowControls(controls As CommandBarControls, indent As String)
         For Each c As CommandBarControl In controls
-            Console.WriteLine(indent & c.Caption & If(TypeOf c Is CommandBarPopup, " >", "") & Marks(c.Enabled, c.Visible))
+            Console.WriteLine(indent & c.Caption & If(TypeOf c Is CommandBarPopup, " >", "") & If(c.TooltipText = "", "", " (tip: " & c.TooltipText & ")") & Marks(c.Enabled, c.Visible))
             If TypeOf c Is CommandBarPopup Then ShowControls(CType(c, CommandBarPopup).Controls, indent & "  ")
         Next
     End Sub
