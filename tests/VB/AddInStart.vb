@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
+Imports Microsoft.Office.Core
 Imports Excel = Microsoft.Office.Interop.Excel
 Imports Xunit
 
@@ -65,12 +66,54 @@ Public Class AddInStart
         Return CType(f.Controls.Find(name, True)(0), T)
     End Function
 
-    Friend Shared Function Connect(ByVal app As Excel.Application) As Extensibility.IDTExtensibility2
+    Private Shared Function Connect(ByVal app As Excel.Application) As Extensibility.IDTExtensibility2
         Dim addIn = CType(CreateObject("TaltaDor.Connect"), Extensibility.IDTExtensibility2)
         addIn.OnConnection(app, Extensibility.ext_ConnectMode.ext_cm_Startup, Nothing, New Object() {})
         addIn.OnStartupComplete(New Object() {})
         Boxes = WelsaNixForms.Answer(DialogResult.OK)
         Return addIn
+    End Function
+
+    ' The add-in connected to Excel for the job, and shut down after it, also when the job fails.
+    Friend Shared Sub WithAddIn(ByVal job As Action(Of Excel.Application), Optional ByVal app As Excel.Application = Nothing)
+        app = If(app, New Excel.Application)
+        Dim addIn = Connect(app)
+        Try
+            job(app)
+        Finally
+            addIn.OnBeginShutdown(New Object() {})
+        End Try
+    End Sub
+
+    ' Clicks the first visible menu item or bar button of that caption, as a user does.
+    Friend Shared Sub Click(ByVal app As Excel.Application, ByVal caption As String)
+        Dim found As Func(Of IEnumerable, CommandBarControl) =
+            Function(controls)
+                For Each c As CommandBarControl In controls
+                    If Not c.Visible Then Continue For
+                    If c.Caption.Replace("&", "") = caption Then Return c
+                    If TypeOf c Is CommandBarPopup Then
+                        Dim inner = found(CType(c, CommandBarPopup).Controls)
+                        If inner IsNot Nothing Then Return inner
+                    End If
+                Next
+                Return Nothing
+            End Function
+        Dim control = app.CommandBars.Cast(Of CommandBar).Select(Function(b) found(b.Controls)).FirstOrDefault(Function(c) c IsNot Nothing)
+        Assert.True(control IsNot Nothing, "no menu item or button " & caption & " in " & String.Join(",", app.CommandBars.Cast(Of CommandBar).SelectMany(Function(b) b.Controls.Cast(Of CommandBarControl)).Select(Function(c) c.Caption)) & " sheet " & app.ActiveSheet.Name)
+        control.Execute()
+    End Sub
+
+    ' The file dialogs answered with this file, as a user types its name and presses Save or Open.
+    Friend Shared Sub FileName(ByVal file As String)
+        Answers("DialogForm") = Sub(f)
+                                    All(f).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+                                    All(f).OfType(Of Button)().First(Function(b) {"Save", "Open"}.Contains(b.Text.Replace("&", ""))).PerformClick()
+                                End Sub
+    End Sub
+
+    Private Shared Function All(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(All(x)))
     End Function
 
     ' A new report, started by opening KITSBLANK.xlsx.
@@ -116,18 +159,17 @@ Public Class AddInStart
     <Fact>
     Public Sub KitsBlankStartsANewReport()
         Using New MeterStandIn(MeterJson)
-            Dim app As New Excel.Application
-            Dim addIn = Connect(app)
-            Dim report As Excel.Workbook = NewReport(app)
-            Assert.Equal("Meter found on COM 1", Port)
-            Assert.Equal({"Hidden", "Live Data", "Loss Testing", "Meter Reading"}, SheetNames(report))
-            Dim hidden As Excel.Worksheet = report.Worksheets("Hidden")
-            Assert.Equal(Excel.XlSheetVisibility.xlSheetVeryHidden, hidden.Visible)
-            Dim row As Integer = Enumerable.Range(1, 200).First(Function(i) CStr(hidden.Range("A" & i).Value) = "Version")
-            Assert.Equal("V4.15", hidden.Range("B" & row).Value)
-            Assert.True(app.CommandBars("Sollemex").Controls.Count > 0)
-            Assert.Empty(Boxes)
-            addIn.OnBeginShutdown(New Object() {})
+            WithAddIn(Sub(app)
+                          Dim report As Excel.Workbook = NewReport(app)
+                          Assert.Equal("Meter found on COM 1", Port)
+                          Assert.Equal({"Hidden", "Live Data", "Loss Testing", "Meter Reading"}, SheetNames(report))
+                          Dim hidden As Excel.Worksheet = report.Worksheets("Hidden")
+                          Assert.Equal(Excel.XlSheetVisibility.xlSheetVeryHidden, hidden.Visible)
+                          Dim row As Integer = Enumerable.Range(1, 200).First(Function(i) CStr(hidden.Range("A" & i).Value) = "Version")
+                          Assert.Equal("V4.15", hidden.Range("B" & row).Value)
+                          Assert.True(app.CommandBars("Sollemex").Controls.Count > 0)
+                          Assert.Empty(Boxes)
+                      End Sub)
         End Using
     End Sub
 
@@ -135,21 +177,16 @@ Public Class AddInStart
     Public Sub ASavedReportLoadsAgain()
         Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
         Using New MeterStandIn(MeterJson)
-            Dim app As New Excel.Application
-            Dim addIn = Connect(app)
-            NewReport(app).SaveAs(file)
-            addIn.OnBeginShutdown(New Object() {})
-
-            app = New Excel.Application
-            addIn = Connect(app)
-            Dim report As Excel.Workbook = app.Workbooks.Open(file)
-            Assert.Equal({"Hidden", "Live Data", "Loss Testing", "Meter Reading"}, SheetNames(report))
-            ' The test setup's wavelengths come back from the Hidden sheet, and the meter is linked.
-            Dim liveData As Excel.Worksheet = report.Worksheets("Live Data")
-            Assert.Equal({1310.0, 1550.0}, {CDbl(liveData.Range("L11").Value), CDbl(liveData.Range("M11").Value)})
-            Assert.Equal("Connected", CStr(CType(report.Worksheets("Meter Reading"), Excel.Worksheet).Range("D9").Value))
-            Assert.Empty(Boxes)
-            addIn.OnBeginShutdown(New Object() {})
+            WithAddIn(Sub(app) NewReport(app).SaveAs(file))
+            WithAddIn(Sub(app)
+                          Dim report As Excel.Workbook = app.Workbooks.Open(file)
+                          Assert.Equal({"Hidden", "Live Data", "Loss Testing", "Meter Reading"}, SheetNames(report))
+                          ' The test setup's wavelengths come back from the Hidden sheet, and the meter is linked.
+                          Dim liveData As Excel.Worksheet = report.Worksheets("Live Data")
+                          Assert.Equal({1310.0, 1550.0}, {CDbl(liveData.Range("L11").Value), CDbl(liveData.Range("M11").Value)})
+                          Assert.Equal("Connected", CStr(CType(report.Worksheets("Meter Reading"), Excel.Worksheet).Range("D9").Value))
+                          Assert.Empty(Boxes)
+                      End Sub)
         End Using
     End Sub
 
@@ -157,29 +194,29 @@ Public Class AddInStart
     Public Sub AnotherVersionIsRefusedAndAPlainWorkbookLeftAlone()
         Dim app As New Excel.Application
         Dim older As String = Book(app, "V3.00"), plain As String = Book(app, Nothing)
-        Dim addIn = Connect(app)
-        app.Workbooks.Open(older)
-        app.Workbooks.Open(plain)
-        Assert.Equal("This is KITS workbook version V3.00, which is not supported by this release.", Boxes(0))
-        ' No report was made, and no bar or menu of the add-in came up (Excel's menu bar holds its File menu alone).
-        Assert.Equal(2, app.Workbooks.Count)
-        Assert.Equal(1, app.CommandBars("Worksheet Menu Bar").Controls.Count)
-        Assert.Equal(1, app.CommandBars.Count)
-        addIn.OnBeginShutdown(New Object() {})
+        WithAddIn(Sub()
+                      app.Workbooks.Open(older)
+                      app.Workbooks.Open(plain)
+                      Assert.Equal("This is KITS workbook version V3.00, which is not supported by this release.", Boxes(0))
+                      ' No report was made, and no bar or menu of the add-in came up (Excel's menu bar holds its File menu alone).
+                      Assert.Equal(2, app.Workbooks.Count)
+                      Assert.Equal(1, app.CommandBars("Worksheet Menu Bar").Controls.Count)
+                      Assert.Equal(1, app.CommandBars.Count)
+                  End Sub, app)
     End Sub
 
     <Fact>
     Public Sub ASecondReportIsClosedAndQuittingReleasesMeterAndWorkbook()
         Dim file As String = Book(New Excel.Application, "V4.15")
+        Dim app As New Excel.Application
         Using meter As New MeterStandIn(MeterJson)
-            Dim app As New Excel.Application
-            Dim addIn = Connect(app)
-            NewReport(app)
-            app.Workbooks.Open(file)
-            Assert.Single(Boxes)
-            Assert.Equal(1, app.Workbooks.Count)
-            Assert.Contains(meter.Device, OpenFiles())
-            addIn.OnBeginShutdown(New Object() {})
+            WithAddIn(Sub()
+                          NewReport(app)
+                          app.Workbooks.Open(file)
+                          Assert.Single(Boxes)
+                          Assert.Equal(1, app.Workbooks.Count)
+                          Assert.Contains(meter.Device, OpenFiles())
+                      End Sub, app)
             Assert.Equal(0, app.Workbooks.Count)
             Assert.DoesNotContain(meter.Device, OpenFiles())
         End Using

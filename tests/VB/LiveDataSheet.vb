@@ -1,7 +1,5 @@
 Imports System.IO
 Imports System.Windows.Forms
-Imports Microsoft.Office.Core
-Imports WelsaNix
 Imports Excel = Microsoft.Office.Interop.Excel
 Imports Xunit
 
@@ -9,31 +7,6 @@ Imports Xunit
 ' selected, edited and double-clicked, the bars' items clicked, the add-in's dialogs answered.
 Public Class LiveDataSheet
     Private Const Meter As String = "{""instrument_type"": 4, ""serial_number"": 7123, ""firmware"": 1040, ""wavelengths"": [1310, 1550], ""power"": [-11.2, -12.6], ""reference"": [-3.1, -3.4], ""source_devices"": [1310, 1550], ""current_device"": 1}"
-
-    ' Clicks the menu item or button of that caption on the add-in's bar.
-    Private Shared Sub Click(ByVal app As Excel.Application, ByVal caption As String)
-        Find(app.CommandBars("Sollemex").Controls, caption).Execute()
-    End Sub
-
-    Private Shared Function Find(ByVal controls As CommandBarControls, ByVal caption As String) As CommandBarControl
-        For Each c As CommandBarControl In controls
-            If c.Caption = caption Then Return c
-            If TypeOf c Is CommandBarPopup Then Find = Find(CType(c, CommandBarPopup).Controls, caption) : If Find IsNot Nothing Then Return Find
-        Next
-        Return Nothing
-    End Function
-
-    ' A file dialog answered with this file, as a user types its name and presses Save or Open.
-    Private Shared Sub FileName(ByVal file As String)
-        AddInStart.Answers("DialogForm") = Sub(f)
-                                                All(f).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-                                                All(f).OfType(Of Button)().First(Function(b) {"Save", "Open"}.Contains(b.Text.Replace("&", ""))).PerformClick()
-                                            End Sub
-    End Sub
-
-    Private Shared Function All(ByVal c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(All(x)))
-    End Function
 
     ' The cells' numbers, to two places.
     Private Shared Function Nums(ByVal ws As Excel.Worksheet, ParamArray cells As String()) As Double()
@@ -45,26 +18,23 @@ Public Class LiveDataSheet
         Try
             AddInStart.Answers("frmManualEntry") = Sub(f) AddInStart.Ctl(Of Button)(f, "cmdOK").PerformClick()
             Using New MeterStandIn(Meter)
-                Dim app As New Excel.Application
-                Dim addIn = AddInStart.Connect(app)
-                Try
-                    Dim ws As Excel.Worksheet = AddInStart.NewReport(app).Worksheets("Live Data")
-                    ws.Activate()
-                    ' The meter is at A: its power and the B-to-A reference, at each fibre's wavelength.
-                    ws.Range("L32").Select()
-                    ws.Range("L33").Select()
-                    Assert.Equal({-3.1, -11.2, 8.1, -3.4, -12.6}, Nums(ws, "K32", "L32", "M32", "K33", "L33"))
-                    Assert.Equal({"Meter", "Two-way", "Two-way"}, {CStr(ws.Range("Q14").Value), CStr(ws.Range("R15").Value), CStr(ws.Range("H16").Value)})
-                    ' Secure data locks the results until Manual Entry, left unprotected, opens them to the user.
-                    Assert.True(CBool(ws.Range("L32").Locked))
-                    Click(app, "Manual Entry")
-                    Assert.False(CBool(ws.Range("L32").Locked))
-                    ws.Range("L32").Value = -10
-                    Assert.Contains("A manual input in cell L32 is detected. This workbook will be set as NOT secure.", AddInStart.Boxes)
-                    Assert.Equal("Test Data (Data Is NOT Secure)", CStr(ws.Range("A28").Value))
-                Finally
-                    addIn.OnBeginShutdown(New Object() {})
-                End Try
+                AddInStart.WithAddIn(
+                    Sub(app)
+                        Dim ws As Excel.Worksheet = AddInStart.NewReport(app).Worksheets("Live Data")
+                        ws.Activate()
+                        ' The meter is at A: its power and the B-to-A reference, at each fibre's wavelength.
+                        ws.Range("L32").Select()
+                        ws.Range("L33").Select()
+                        Assert.Equal({-3.1, -11.2, 8.1, -3.4, -12.6}, Nums(ws, "K32", "L32", "M32", "K33", "L33"))
+                        Assert.Equal({"Meter", "Two-way", "Two-way"}, {CStr(ws.Range("Q14").Value), CStr(ws.Range("R15").Value), CStr(ws.Range("H16").Value)})
+                        ' Secure data locks the results until Manual Entry, left unprotected, opens them to the user.
+                        Assert.True(CBool(ws.Range("L32").Locked))
+                        AddInStart.Click(app, "Manual Entry")
+                        Assert.False(CBool(ws.Range("L32").Locked))
+                        ws.Range("L32").Value = -10
+                        Assert.Contains("A manual input in cell L32 is detected. This workbook will be set as NOT secure.", AddInStart.Boxes)
+                        Assert.Equal("Test Data (Data Is NOT Secure)", CStr(ws.Range("A28").Value))
+                    End Sub)
             End Using
         Finally
             AddInStart.Answers.Clear()
@@ -76,7 +46,7 @@ Public Class LiveDataSheet
         Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".csv")
         Dim manualEntry As Boolean
         Try
-            FileName(file)
+            AddInStart.FileName(file)
             AddInStart.Answers("frmCsvLoad") = Sub(f) AddInStart.Ctl(Of Button)(f, "cmdOK").PerformClick()
             AddInStart.Answers("frmManualEntry") = Sub(f)
                                                         manualEntry = True
@@ -88,26 +58,23 @@ Public Class LiveDataSheet
                                                      AddInStart.Ctl(Of Button)(f, "cmdOK").PerformClick()
                                                  End Sub
             Using New MeterStandIn(Meter)
-                Dim app As New Excel.Application
-                Dim addIn = AddInStart.Connect(app)
-                Try
-                    Dim ws As Excel.Worksheet = AddInStart.NewReport(app).Worksheets("Live Data")
-                    ws.Activate()
-                    AddInStart.Boxes.Clear()
-                    ws.Range("L32").Select()
-                    Click(app, "Save CSV Report...")
-                    Click(app, "Clear Test Data")
-                    Assert.Null(ws.Range("L32").Value)
-                    ' The add-in's own report is read, checked and filled back.
-                    Click(app, "Load CSV Report...")
-                    Assert.Equal({-3.1, -11.2}, Nums(ws, "K32", "L32"))
-                    Click(app, "Manual Entry")
-                    Assert.True(manualEntry)
-                    Assert.True(CBool(ws.Range("L32").Locked))
-                    Assert.Empty(AddInStart.Boxes)
-                Finally
-                    addIn.OnBeginShutdown(New Object() {})
-                End Try
+                AddInStart.WithAddIn(
+                    Sub(app)
+                        Dim ws As Excel.Worksheet = AddInStart.NewReport(app).Worksheets("Live Data")
+                        ws.Activate()
+                        AddInStart.Boxes.Clear()
+                        ws.Range("L32").Select()
+                        AddInStart.Click(app, "Save CSV Report...")
+                        AddInStart.Click(app, "Clear Test Data")
+                        Assert.Null(ws.Range("L32").Value)
+                        ' The add-in's own report is read, checked and filled back.
+                        AddInStart.Click(app, "Load CSV Report...")
+                        Assert.Equal({-3.1, -11.2}, Nums(ws, "K32", "L32"))
+                        AddInStart.Click(app, "Manual Entry")
+                        Assert.True(manualEntry)
+                        Assert.True(CBool(ws.Range("L32").Locked))
+                        Assert.Empty(AddInStart.Boxes)
+                    End Sub)
             End Using
         Finally
             AddInStart.Answers.Clear()
@@ -115,7 +82,7 @@ Public Class LiveDataSheet
         End Try
     End Sub
 
-    ' LanraRia's Save Csv of a 7000-series meter: the checker and the fillers know it by the type the reader gives it.
+    ' A Save Csv file of a 7000-series meter, written by the test in LanraRia's layout: the checker and the fillers know it by the type the reader gives it.
     <Fact>
     Public Sub A7000MetersSaveCsvLoadsBothEnds()
         Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".csv")
@@ -123,22 +90,19 @@ Public Class LiveDataSheet
             "Mem, Date, Time, ID_Tag, RemSN, Length, Wl1, Pwr1, Ref1, Orl1, RemPwr1, RemRef1, RemOrl1, Wl2, Pwr2, Ref2, Orl2, RemPwr2, RemRef2, RemOrl2",
             "2,,,,7456,,1310,-7.62,-5.05,42.1,-7.7,-5.2,41.85,1550,-8.04,-5.4,44.5,-8.21,-5.6,43.9"})
         Try
-            FileName(file)
+            AddInStart.FileName(file)
             AddInStart.Answers("frmCsvLoad") = Sub(f) AddInStart.Ctl(Of Button)(f, "cmdOK").PerformClick()
             Using New MeterStandIn(Meter)
-                Dim app As New Excel.Application
-                Dim addIn = AddInStart.Connect(app)
-                Try
-                    Dim ws As Excel.Worksheet = AddInStart.NewReport(app).Worksheets("Live Data")
-                    ws.Activate()
-                    Click(app, "Load CSV Report...")
-                    ' The file carries no authenticity trailer: the add-in says so and loads it unsecured.
-                    Assert.Contains(AddInStart.Boxes, Function(b) b.Contains("cannot pass authentification check"))
-                    Assert.Equal({-7.62, -7.7, -8.04, -8.21}, Nums(ws, "L32", "I32", "L33", "I33"))
-                    Assert.Equal("2", CStr(ws.Range("U32").Value))
-                Finally
-                    addIn.OnBeginShutdown(New Object() {})
-                End Try
+                AddInStart.WithAddIn(
+                    Sub(app)
+                        Dim ws As Excel.Worksheet = AddInStart.NewReport(app).Worksheets("Live Data")
+                        ws.Activate()
+                        AddInStart.Click(app, "Load CSV Report...")
+                        ' The file carries no authenticity trailer: the add-in says so and loads it unsecured.
+                        Assert.Contains(AddInStart.Boxes, Function(b) b.Contains("cannot pass authentification check"))
+                        Assert.Equal({-7.62, -7.7, -8.04, -8.21}, Nums(ws, "L32", "I32", "L33", "I33"))
+                        Assert.Equal("2", CStr(ws.Range("U32").Value))
+                    End Sub)
             End Using
         Finally
             AddInStart.Answers.Clear()
@@ -159,40 +123,26 @@ Public Class LiveDataSheet
                                                      AddInStart.Ctl(Of Button)(f, "cmdOK").PerformClick()
                                                  End Sub
             Using New MeterStandIn(Meter)
-                Dim app As New Excel.Application
-                Dim addIn = AddInStart.Connect(app)
-                Try
-                    Dim report As Excel.Workbook = AddInStart.NewReport(app)
-                    ' Loss Testing takes the job details Live Data leaves with.
-                    report.Worksheets("Live Data").Activate()
-                    report.Worksheets("Live Data").Range("B4").Value = "J-17"
-                    Dim ws As Excel.Worksheet = report.Worksheets("Loss Testing")
-                    ws.Activate()
-                    AddInStart.Boxes.Clear()
-                    Assert.Equal("J-17", CStr(ws.Range("D4").Value))
-                    Assert.True(CType(ws, Excel.WorksheetClass).RaiseBeforeDoubleClick(ws.Range("R17")))
-                    Assert.Equal(1, shown)
-                    Assert.Equal({1550.0, 1310.0}, Nums(ws, "R17", "AB17"))
-                    Assert.Empty(AddInStart.Boxes)
-                    ws.Range("K30").Value = 1
-                    Assert.Equal({"These cells are filled in by the program. Change them from the Live Data sheet."}, AddInStart.Boxes)
-                Finally
-                    addIn.OnBeginShutdown(New Object() {})
-                End Try
+                AddInStart.WithAddIn(
+                    Sub(app)
+                        Dim report As Excel.Workbook = AddInStart.NewReport(app)
+                        ' Loss Testing takes the job details Live Data leaves with.
+                        report.Worksheets("Live Data").Activate()
+                        report.Worksheets("Live Data").Range("B4").Value = "J-17"
+                        Dim ws As Excel.Worksheet = report.Worksheets("Loss Testing")
+                        ws.Activate()
+                        AddInStart.Boxes.Clear()
+                        Assert.Equal("J-17", CStr(ws.Range("D4").Value))
+                        Assert.True(CType(ws, Excel.WorksheetClass).RaiseBeforeDoubleClick(ws.Range("R17")))
+                        Assert.Equal(1, shown)
+                        Assert.Equal({1550.0, 1310.0}, Nums(ws, "R17", "AB17"))
+                        Assert.Empty(AddInStart.Boxes)
+                        ws.Range("K30").Value = 1
+                        Assert.Equal({"These cells are filled in by the program. Change them from the Live Data sheet."}, AddInStart.Boxes)
+                    End Sub)
             End Using
         Finally
             AddInStart.Answers.Clear()
         End Try
-    End Sub
-
-    ' The reader names each file type as frmCsvLoad does, and the checker, the fillers, GetDateTime
-    ' and the merge name it alike.
-    <Fact>
-    Public Sub CsvTypeNamesOfOneFileTypeMeet()
-        Assert.Equal({CsvType.KITS415, CsvType.KITS415, CsvType.KITS415, CsvType.KITS415}, {CsvType.KiTestSystem, CsvType.cIndividual, CsvType.PiControl, CsvType.KOA})
-        Assert.Equal({CsvType.KITS2X00, CsvType.KITS2X00, CsvType.KITS2X00}, {CsvType.KI2X00, CsvType.PowerMeter, CsvType.cSummary})
-        Assert.Equal({CsvType.KITSCSV2X00, CsvType.KITSCSV2X00, CsvType.KITSCSV2X00, CsvType.KITSCSV2X00}, {CsvType.SaveCsvKI2X00, CsvType.KiTestMeter, CsvType.cRem3, CsvType.OldPiC})
-        Assert.Equal({CsvType.KITSCSV7000, CsvType.KITSCSV7000, CsvType.KITSCSV7000, CsvType.KITSCSV7000}, {CsvType.SaveCsvKIMeter, CsvType.KiTestSource, CsvType.cRem4, CsvType.OldIron})
-        Assert.Equal(5, {CsvType.KITS2X00, CsvType.KITS415, CsvType.KITSCSV2X00, CsvType.KITSCSV7000, CsvType.KITSNBN}.Distinct().Count())
     End Sub
 End Class

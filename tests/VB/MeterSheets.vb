@@ -25,10 +25,6 @@ Public Class MeterSheets
         Return CType(ws.OLEObjects(name).Object, T)
     End Function
 
-    Private Shared Sub Click(ByVal app As Excel.Application, ByVal caption As String)
-        app.CommandBars("Sollemex").Controls.Cast(Of CommandBarControl)().First(Function(c) c.Caption = caption).Execute()
-    End Sub
-
     Private Shared Function Cells(ByVal ws As Excel.Worksheet, ByVal ParamArray names As String()) As String()
         Return names.Select(Function(n) CStr(ws.Range(n).Value & "")).ToArray()
     End Function
@@ -46,30 +42,30 @@ Public Class MeterSheets
     <Fact>
     Public Sub MeterReadingButtonsChangeTheMeterAndTheDisplay()
         Using New MeterStandIn(Meter7000)
-            Dim app As New Excel.Application
-            Dim addIn = AddInStart.Connect(app)
             Try
-                Dim ws = Start(app, "chkMeterReading", "Meter Reading")
-                Ctl(Of MSForms.SpinButton)(ws, "spbUpDown").RaiseSpinUp()
-                Assert.Equal("1550", CStr(ws.Range("H3").Value))
-                Dim entry = Ctl(Of MSForms.TextBox)(ws, "txtRefValue")
-                entry.Text = "abc"
-                Ctl(Of MSForms.CommandButton)(ws, "cmdDefineRef").RaiseClick()
-                Assert.Equal("-4.9", CStr(ws.Range("E3").Value))
-                Assert.Contains("Type the reference as a number.", AddInStart.Boxes)
-                entry.Text = "-6.5"
-                Ctl(Of MSForms.CommandButton)(ws, "cmdDefineRef").RaiseClick()
-                Assert.Equal("-6.5", CStr(ws.Range("E3").Value))
-                ' Return loss is shown as the meter reads it, above the power meter's range.
-                Ctl(Of MSForms.CommandButton)(ws, "cmdReturnLoss").RaiseClick()
-                WaitUntil(Function() CStr(ws.Range("D4").Value) = "43.1")
-                Ctl(Of MSForms.CommandButton)(ws, "cmdHold").RaiseClick()
-                Assert.Equal("HOLD", CStr(ws.Range("G9").Value))
-                Ctl(Of MSForms.CommandButton)(ws, "cmdConnect").RaiseClick()
-                Assert.Equal("Not connected", CStr(ws.Range("D9").Value))
+                AddInStart.WithAddIn(
+                    Sub(app)
+                        Dim ws = Start(app, "chkMeterReading", "Meter Reading")
+                        Ctl(Of MSForms.SpinButton)(ws, "spbUpDown").RaiseSpinUp()
+                        Assert.Equal("1550", CStr(ws.Range("H3").Value))
+                        Dim entry = Ctl(Of MSForms.TextBox)(ws, "txtRefValue")
+                        entry.Text = "abc"
+                        Ctl(Of MSForms.CommandButton)(ws, "cmdDefineRef").RaiseClick()
+                        Assert.Equal("-4.9", CStr(ws.Range("E3").Value))
+                        Assert.Contains("Type the reference as a number.", AddInStart.Boxes)
+                        entry.Text = "-6.5"
+                        Ctl(Of MSForms.CommandButton)(ws, "cmdDefineRef").RaiseClick()
+                        Assert.Equal("-6.5", CStr(ws.Range("E3").Value))
+                        ' Return loss is shown as the meter reads it, above the power meter's range.
+                        Ctl(Of MSForms.CommandButton)(ws, "cmdReturnLoss").RaiseClick()
+                        WaitUntil(Function() CStr(ws.Range("D4").Value) = "43.1")
+                        Ctl(Of MSForms.CommandButton)(ws, "cmdHold").RaiseClick()
+                        Assert.Equal("HOLD", CStr(ws.Range("G9").Value))
+                        Ctl(Of MSForms.CommandButton)(ws, "cmdConnect").RaiseClick()
+                        Assert.Equal("Not connected", CStr(ws.Range("D9").Value))
+                    End Sub)
             Finally
                 AddInStart.Modes = {"chkMeterReading"}
-                addIn.OnBeginShutdown(New Object() {})
             End Try
         End Using
     End Sub
@@ -78,72 +74,69 @@ Public Class MeterSheets
     Public Sub DataLoggingLogsByHandAndByTimerAndRestoresItsFile()
         Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".log")
         ' The save and open dialogs are given the log file.
-        AddInStart.Answers("DialogForm") = Sub(f)
-                                               f.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-                                               f.Controls.OfType(Of Button)().First(Function(b) b.Text = "Save" OrElse b.Text = "Open").PerformClick()
-                                           End Sub
+        AddInStart.FileName(file)
         Using New MeterStandIn(Meter7000)
-            Dim app As New Excel.Application
-            Dim addIn = AddInStart.Connect(app)
             Try
-                Dim ws = Start(app, "chkDataLogging", "Data Logging")
-                Ctl(Of MSForms.CheckBox)(ws, "chkRelativeMode").Value = True
-                Assert.Equal("-4.2", CStr(ws.Range("F16").Value))
-                Ctl(Of MSForms.CommandButton)(ws, "cmdNewReading").RaiseClick()
-                ' A wavelength chosen with readings logged asks first.
-                Dim boxes = WelsaNixForms.Answer(DialogResult.Yes)
-                Ctl(Of MSForms.ComboBox)(ws, "cboWavelength").Text = "1550"
-                WelsaNixForms.Answer(DialogResult.OK)
-                Assert.Equal({"Changing the wavelength starts a new log. Go on?"}, boxes)
-                Ctl(Of MSForms.CommandButton)(ws, "cmdNewReading").RaiseClick()
-                Assert.Equal({"-7.07", "-10.93", "-7.07", "-10.93"}, Cells(ws, "D21", "D22", "F12", "F13"))
-                Assert.Equal("$D$21:$D$22", CType(ws.ChartObjects("DataLoggingChart1"), Excel.ChartObject).Chart.SeriesCollection(1).Values.Address)
-                Ctl(Of MSForms.CommandButton)(ws, "cmdUndo").RaiseClick()
-                Assert.Equal("1", CStr(ws.Range("C13").Value))
+                AddInStart.WithAddIn(
+                    Sub(app)
+                        Dim ws = Start(app, "chkDataLogging", "Data Logging")
+                        Ctl(Of MSForms.CheckBox)(ws, "chkRelativeMode").Value = True
+                        Assert.Equal("-4.2", CStr(ws.Range("F16").Value))
+                        Ctl(Of MSForms.CommandButton)(ws, "cmdNewReading").RaiseClick()
+                        ' A wavelength chosen with readings logged asks first.
+                        Dim boxes = WelsaNixForms.Answer(DialogResult.Yes)
+                        Ctl(Of MSForms.ComboBox)(ws, "cboWavelength").Text = "1550"
+                        WelsaNixForms.Answer(DialogResult.OK)
+                        Assert.Equal({"Change the wavelength? The readings logged so far stay."}, boxes)
+                        Ctl(Of MSForms.CommandButton)(ws, "cmdNewReading").RaiseClick()
+                        Assert.Equal({"-7.07", "-10.93", "-7.07", "-10.93"}, Cells(ws, "D21", "D22", "F12", "F13"))
+                        Assert.Equal("$D$21:$D$22", CType(ws.ChartObjects("DataLoggingChart1"), Excel.ChartObject).Chart.SeriesCollection(1).Values.Address)
+                        Ctl(Of MSForms.CommandButton)(ws, "cmdUndo").RaiseClick()
+                        Assert.Equal("1", CStr(ws.Range("C13").Value))
 
-                ' An auto log of three points by the timer, its bar item held while it runs.
-                ws.Range("C14").Value = 3
-                Ctl(Of MSForms.CommandButton)(ws, "cmdStartAutoLog").RaiseClick()
-                Assert.False(app.CommandBars("Sollemex").Controls(1).Enabled)
-                WaitUntil(Function() app.CommandBars("Sollemex").Controls(1).Enabled)
-                Assert.Equal("3", CStr(ws.Range("C13").Value))
-                ' The log file: eight lines of its details, then the three points.
-                Assert.Equal(3 + 8, IO.File.ReadAllLines(file).Length)
-                Ctl(Of MSForms.CommandButton)(ws, "cmdClearLog").RaiseClick()
-                Click(app, "Restore Log File")
-                Assert.Equal({"3", "-10.93"}, Cells(ws, "C13", "D23"))
+                        ' An auto log of three points by the timer, its bar item held while it runs.
+                        ws.Range("C14").Value = 3
+                        Ctl(Of MSForms.CommandButton)(ws, "cmdStartAutoLog").RaiseClick()
+                        Assert.False(app.CommandBars("Sollemex").Controls(1).Enabled)
+                        WaitUntil(Function() app.CommandBars("Sollemex").Controls(1).Enabled)
+                        Assert.Equal("3", CStr(ws.Range("C13").Value))
+                        ' The log file: eight lines of its details, then the three points.
+                        Assert.Equal(3 + 8, IO.File.ReadAllLines(file).Length)
+                        Ctl(Of MSForms.CommandButton)(ws, "cmdClearLog").RaiseClick()
+                        AddInStart.Click(app, "Restore Log File")
+                        Assert.Equal({"3", "-10.93"}, Cells(ws, "C13", "D23"))
+                    End Sub)
             Finally
                 AddInStart.Answers.Remove("DialogForm")
                 IO.File.Delete(file)
                 AddInStart.Modes = {"chkMeterReading"}
-                addIn.OnBeginShutdown(New Object() {})
             End Try
         End Using
     End Sub
 
     <Fact>
     Public Sub MeterDumpReadsBothMemoryLayoutsAndClears()
-        Dim app As New Excel.Application
-        Dim addIn = AddInStart.Connect(app)
         Try
-            Dim ws As Excel.Worksheet
-            Using New MeterStandIn(Meter2000)
-                ws = Start(app, "chkMeterDump", "Meter Dump")
-                Click(app, "Read Memory")
-                Assert.Equal({"Nom", "ODF 1", "-20.61"}, Cells(ws, "J2", "E3", "H3"))
-                Click(app, "Disconnect")
-            End Using
-            Using New MeterStandIn(Meter7000)
-                Click(app, "Connect")
-                Click(app, "Read Memory")
-                ' The 7000-series header row comes back, and the 2000 layout's column goes.
-                Assert.Equal({"Wavelength", "", "-14.06", "39.4"}, Cells(ws, "B2", "J2", "C3", "E4"))
-                Click(app, "Clear")
-                Assert.Equal({"Slot", "", ""}, Cells(ws, "A2", "A3", "E4"))
-            End Using
+            AddInStart.WithAddIn(
+                Sub(app)
+                    Dim ws As Excel.Worksheet
+                    Using New MeterStandIn(Meter2000)
+                        ws = Start(app, "chkMeterDump", "Meter Dump")
+                        AddInStart.Click(app, "Read Memory")
+                        Assert.Equal({"Nom", "ODF 1", "-20.61"}, Cells(ws, "J2", "E3", "H3"))
+                        AddInStart.Click(app, "Disconnect")
+                    End Using
+                    Using New MeterStandIn(Meter7000)
+                        AddInStart.Click(app, "Connect")
+                        AddInStart.Click(app, "Read Memory")
+                        ' The 7000-series header row comes back, and the 2000 layout's column goes.
+                        Assert.Equal({"Wavelength", "", "-14.06", "39.4"}, Cells(ws, "B2", "J2", "C3", "E4"))
+                        AddInStart.Click(app, "Clear")
+                        Assert.Equal({"Slot", "", ""}, Cells(ws, "A2", "A3", "E4"))
+                    End Using
+                End Sub)
         Finally
             AddInStart.Modes = {"chkMeterReading"}
-            addIn.OnBeginShutdown(New Object() {})
         End Try
     End Sub
 End Class

@@ -34,12 +34,12 @@ Public Class ReportAndLabels
         AddInStart.Modes = modes
         Try
             Using New MeterStandIn(Meter)
-                Dim app As New Excel.Application
-                Dim addIn = AddInStart.Connect(app)
-                Dim report As Excel.Workbook = AddInStart.NewReport(app)
-                Click(app, "Download from Meter Memory...")
-                job(app, report)
-                addIn.OnBeginShutdown(New Object() {})
+                AddInStart.WithAddIn(
+                    Sub(app)
+                        Dim report As Excel.Workbook = AddInStart.NewReport(app)
+                        AddInStart.Click(app, "Download from Meter Memory...")
+                        job(app, report)
+                    End Sub)
             End Using
         Finally
             AddInStart.Modes = startModes
@@ -47,25 +47,6 @@ Public Class ReportAndLabels
                 AddInStart.Answers.Remove(a.Key)
             Next
         End Try
-    End Sub
-
-    ' Clicks the first visible menu item or bar button of that caption, as a user does.
-    Private Shared Sub Click(ByVal app As Excel.Application, ByVal caption As String)
-        Dim found As Func(Of IEnumerable, CommandBarControl) =
-            Function(controls)
-                For Each c As CommandBarControl In controls
-                    If Not c.Visible Then Continue For
-                    If c.Caption.Replace("&", "") = caption Then Return c
-                    If TypeOf c Is CommandBarPopup Then
-                        Dim inner = found(CType(c, CommandBarPopup).Controls)
-                        If inner IsNot Nothing Then Return inner
-                    End If
-                Next
-                Return Nothing
-            End Function
-        Dim control = app.CommandBars.Cast(Of CommandBar).Select(Function(b) found(b.Controls)).FirstOrDefault(Function(c) c IsNot Nothing)
-        Assert.True(control IsNot Nothing, "no menu item or button " & caption & " in " & String.Join(",", app.CommandBars.Cast(Of CommandBar).SelectMany(Function(b) b.Controls.Cast(Of CommandBarControl)).Select(Function(c) c.Caption)) & " sheet " & app.ActiveSheet.Name)
-        control.Execute()
     End Sub
 
     ' The cell of a bound list column's row (row 1 is the list's header).
@@ -79,27 +60,27 @@ Public Class ReportAndLabels
         Dim out As TextWriter = Console.Out
         Dim searchPath As String = Environment.GetEnvironmentVariable("PATH")
         Using New MeterStandIn(AddInStart.MeterJson)
-            Dim app As New Excel.Application
-            Dim addIn = AddInStart.Connect(app)
-            AddInStart.NewReport(app)
-            Console.SetOut(said)
-            ' No desktop opener, whatever this machine has.
-            Environment.SetEnvironmentVariable("PATH", "")
-            Try
-                Click(app, "User Manual")
-                Click(app, "User Guide")
-                Click(app, "Sollemex on the Web")
-            Finally
-                Console.SetOut(out)
-                Environment.SetEnvironmentVariable("PATH", searchPath)
-            End Try
-            ' Without a desktop opener the stand-in says what it would open: the shipped manual,
-            ' from the menu and from the bar, and the string table's address.
-            Dim opened As String() = said.ToString().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
-            Assert.Equal(3, opened.Length)
-            Assert.All(opened.Take(2), Sub(l) Assert.EndsWith("KITS4\UserGuide.docx", l.Replace("/", "\")))
-            Assert.EndsWith("would open http://localhost/", opened(2))
-            addIn.OnBeginShutdown(New Object() {})
+            AddInStart.WithAddIn(
+                Sub(app)
+                    AddInStart.NewReport(app)
+                    Console.SetOut(said)
+                    ' No desktop opener, whatever this machine has.
+                    Environment.SetEnvironmentVariable("PATH", "")
+                    Try
+                        AddInStart.Click(app, "User Manual")
+                        AddInStart.Click(app, "User Guide")
+                        AddInStart.Click(app, "Sollemex on the Web")
+                    Finally
+                        Console.SetOut(out)
+                        Environment.SetEnvironmentVariable("PATH", searchPath)
+                    End Try
+                    ' Without a desktop opener the stand-in says what it would open: the shipped manual,
+                    ' from the menu and from the bar, and the string table's address.
+                    Dim opened As String() = said.ToString().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+                    Assert.Equal(3, opened.Length)
+                    Assert.All(opened.Take(2), Sub(l) Assert.EndsWith("KITS4\UserGuide.docx", l.Replace("/", "\")))
+                    Assert.EndsWith("would open http://localhost/", opened(2))
+                End Sub)
         End Using
     End Sub
 
@@ -114,9 +95,9 @@ Public Class ReportAndLabels
                              End Sub}}
         WithResults({}, answers,
             Sub(app, report)
-                Click(app, "Add New Report Sheet")
+                AddInStart.Click(app, "Add New Report Sheet")
                 Dim ws As Excel.Worksheet = report.Worksheets("Harbour")
-                Click(app, "Fill Report")
+                AddInStart.Click(app, "Fill Report")
                 ' One column per result: a Test Data list for each wavelength, one row a fibre.
                 Assert.Equal("Report-" & Date.Today.ToString("yyyyMMdd"), Bound(ws, "/KITS/Project_x0020_Data/Report_x0020_No"))
                 Assert.Equal({1310.0, 1550.0}, {CDbl(Bound(ws, "/KITS/Test_x0020_Data/Test_x0020_Wavelength", 2)), CDbl(Bound(ws, "/KITS/Test_x0020_Data2/Test_x0020_Wavelength", 2))})
@@ -126,14 +107,16 @@ Public Class ReportAndLabels
 
                 ' One row a fibre and wavelength: the list grows to 15 fibres x 2 wavelengths.
                 layout = "optTestDataLayoutB"
-                Click(app, "Report Setup")
-                Click(app, "Fill Report")
+                AddInStart.Click(app, "Report Setup")
+                AddInStart.Click(app, "Fill Report")
                 Assert.Equal(31, ws.XmlMapQuery("/KITS/Test_x0020_Data/Fibre_x0020_ID1").Count)
                 Assert.Equal({1.0, 1310.0, 1550.0}, {CDbl(Bound(ws, "/KITS/Test_x0020_Data/Fibre_x0020_ID1", 2)), CDbl(Bound(ws, "/KITS/Test_x0020_Data/Test_x0020_Wavelength", 2)), CDbl(Bound(ws, "/KITS/Test_x0020_Data/Test_x0020_Wavelength", 3))})
                 Assert.Equal(0.2, CDbl(Bound(ws, "/KITS/Test_x0020_Data/BA_x0020_Link_x0020_Loss", 2)), 2)
                 Assert.Equal("FAIL", Bound(ws, "/KITS/Test_x0020_Data/Pass_x0020_Fail_x0020_Test", 4))
 
-                Click(app, "Clear Report")
+                AddInStart.Click(app, "Clear Report")
+                ' The template's labels are the list's header row, and stay.
+                Assert.Equal("Loss A to B", Bound(ws, "/KITS/Test_x0020_Data/AB_x0020_Link_x0020_Loss"))
                 Assert.Null(Bound(ws, "/KITS/Test_x0020_Data/AB_x0020_Link_x0020_Loss", 2))
                 Assert.Null(Bound(ws, "/KITS/Test_x0020_Data/Mem_x0020_Location_x0020_A", 2))
                 Assert.Null(Bound(ws, "/KITS/Project_x0020_Data/Report_x0020_No"))
@@ -149,12 +132,15 @@ Public Class ReportAndLabels
         Dim formats As String = Path.Combine(Path.GetDirectoryName(GetType(TaltaDor.Connect).Assembly.Location), "Programs", "LBFormats.txt")
         Directory.CreateDirectory(Path.GetDirectoryName(formats))
         File.WriteAllText(formats, shipped)
+        Dim saved As String = ""
         Dim answers As New Dictionary(Of String, Action(Of Form)) From {
             {"frmLabelSetup", Sub(f)
-                                  ' A new layout of 4 labels a row, saved by New..., then applied
-                                  ' with the loss B to A.
+                                  ' A new layout of 4 labels a row, saved by New..., then changed
+                                  ' to 3 a row and applied on the Layout page with the loss B to A.
                                   AddInStart.Ctl(Of NumericUpDown)(f, "numLabelsPerRow").Value = 4
                                   AddInStart.Ctl(Of Button)(f, "cmdNew").PerformClick()
+                                  saved = File.ReadAllText(formats)
+                                  AddInStart.Ctl(Of NumericUpDown)(f, "numLabelsPerRow").Value = 3
                                   AddInStart.Ctl(Of ComboBox)(f, "cboLossTypes").Text = "Loss B to A"
                                   AddInStart.Ctl(Of Button)(f, "cmdApply").PerformClick()
                               End Sub},
@@ -172,20 +158,21 @@ Public Class ReportAndLabels
                 Sub(app, report)
                     Dim ws As Excel.Worksheet = report.Worksheets("Label Printing")
                     ws.Activate()
-                    Click(app, "Label Setup")
-                    Assert.Contains("Label Layout Quad" & vbCrLf & "Numbers=4;", File.ReadAllText(formats))
+                    AddInStart.Click(app, "Label Setup")
+                    Assert.Contains("Label Layout Quad" & vbCrLf & "Numbers=4;", saved)
+                    Assert.Contains("Label Layout Quad" & vbCrLf & "Numbers=3;", File.ReadAllText(formats))
 
-                    Click(app, "Make Labels")
-                    ' One label a fibre, four a row in every second column and row.
+                    AddInStart.Click(app, "Make Labels")
+                    ' One label a fibre, three a row in every second column and row.
                     Assert.Equal("Fiber No.1 PASS Loss B to A (1310nm) = 0.20dB Loss B to A (1550nm) = 0.20dB", CStr(ws.Range("B3").Value).Trim())
                     Assert.StartsWith("Fiber No.2 FAIL", CStr(ws.Range("D3").Value).Trim())
-                    Assert.StartsWith("Fiber No.5 ", CStr(ws.Range("B5").Value).Trim())
+                    Assert.StartsWith("Fiber No.4 ", CStr(ws.Range("B5").Value).Trim())
 
-                    Click(app, "Print Labels")
-                    Assert.Equal("$B$3:$H$11", ws.PageSetup.PrintArea)
-                    Click(app, "Print One Label")
+                    AddInStart.Click(app, "Print Labels")
+                    Assert.Equal("$B$3:$F$11", ws.PageSetup.PrintArea)
+                    AddInStart.Click(app, "Print One Label")
                     Assert.Equal("$D$3", app.ActiveCell.Address)
-                    Click(app, "Clear Labels")
+                    AddInStart.Click(app, "Clear Labels")
                     Assert.Null(ws.Range("B3").Value)
                     Assert.Equal({"OnClearLabels1: To be reviewed."}, AddInStart.Boxes)
                 End Sub)

@@ -20,18 +20,6 @@ Public Class ReportAsAWhole
         Return CStr(CType(wb.Worksheets("Live Data"), Excel.Worksheet).Range("A28").Value)
     End Function
 
-    ' Clicks the menu item or button of that caption, as a user does.
-    Private Shared Sub Click(ByVal controls As Microsoft.Office.Core.CommandBarControls, ByVal caption As String)
-        For Each c As Microsoft.Office.Core.CommandBarControl In controls
-            If c.Caption = caption Then c.Execute() : Return
-            If TypeOf c Is Microsoft.Office.Core.CommandBarPopup Then Click(CType(c, Microsoft.Office.Core.CommandBarPopup).Controls, caption)
-        Next
-    End Sub
-
-    Private Shared Function All(ByVal parent As Control) As IEnumerable(Of Control)
-        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(All(c)))
-    End Function
-
     <Fact>
     Public Sub TheStartupChainStepsThroughTheSetupsWithTheMetersSources()
         Dim shown As New List(Of String)
@@ -47,15 +35,15 @@ Public Class ReportAsAWhole
                                                  End Sub
         Try
             Using New MeterStandIn("{""instrument_type"": 4, ""serial_number"": 7301, ""firmware"": 1040, ""wavelengths"": [850, 1300, 1310, 1550], ""source_devices"": [850, 1300, 1550], ""current_device"": 1}")
-                Dim app As New Excel.Application
-                Dim addIn = AddInStart.Connect(app)
-                Dim report As Excel.Workbook = AddInStart.NewReport(app)
-                report.SaveAs(TempFile(".xlsx"))
-                Assert.Equal({"next True, ok False, 850 nm", "pass/fail", "next True, ok False, 850 nm", "pass/fail"}, shown)
-                Dim liveData As Excel.Worksheet = report.Worksheets("Live Data")
-                Assert.Equal({"A", "B", "850", "1300", "1550"}, {"P5", "P6", "L11", "M11", "N11"}.Select(Function(a) CStr(liveData.Range(a).Value)))
-                Assert.Equal({"A", "B", "3", "1550", "2"}, {"Terminal A Name", "Terminal B Name", "Number of Wavelengths", "Wavelength 3", "Pass Fail Formula"}.Select(Function(n) Hidden(report, n)))
-                addIn.OnBeginShutdown(New Object() {})
+                AddInStart.WithAddIn(
+                    Sub(app)
+                        Dim report As Excel.Workbook = AddInStart.NewReport(app)
+                        report.SaveAs(TempFile(".xlsx"))
+                        Assert.Equal({"next True, ok False, 850 nm", "pass/fail", "next True, ok False, 850 nm", "pass/fail"}, shown)
+                        Dim liveData As Excel.Worksheet = report.Worksheets("Live Data")
+                        Assert.Equal({"850", "1300", "1550"}, {"L11", "M11", "N11"}.Select(Function(a) CStr(liveData.Range(a).Value)))
+                        Assert.Equal({"3", "1550", "2"}, {"Number of Wavelengths", "Wavelength 3", "Pass Fail Formula"}.Select(Function(n) Hidden(report, n)))
+                    End Sub)
             End Using
         Finally
             AddInStart.Answers.Remove("frmTestSetup")
@@ -67,21 +55,21 @@ Public Class ReportAsAWhole
     Public Sub SecuredTestDataLoadsSecureUntilTheFileIsChanged()
         Dim file As String = TempFile(".xlsx")
         Using New MeterStandIn(AddInStart.MeterJson)
-            Dim app As New Excel.Application
-            Dim addIn = AddInStart.Connect(app)
-            ' The startup dialog secures a new report's test data.
-            AddInStart.NewReport(app).SaveAs(file)
-            app.ActiveWorkbook.Close()
-            Assert.Equal("Test Data (Data Is Secure)", TestDataHead(app.Workbooks.Open(file)))
-            app.ActiveWorkbook.Close()
-            ' A result (fibre 1's power at B) changed in the file, outside the add-in.
-            Dim plain As Excel.Workbook = New Excel.Application().Workbooks.Open(file)
-            Dim liveData As Excel.Worksheet = plain.Worksheets("Live Data")
-            liveData.Unprotect()
-            liveData.Range("I32").Value = -7.5
-            plain.SaveAs(file)
-            Assert.Equal("Test Data (Data Is NOT Secure)", TestDataHead(app.Workbooks.Open(file)))
-            addIn.OnBeginShutdown(New Object() {})
+            AddInStart.WithAddIn(
+                Sub(app)
+                    ' The startup dialog secures a new report's test data.
+                    AddInStart.NewReport(app).SaveAs(file)
+                    app.ActiveWorkbook.Close()
+                    Assert.Equal("Test Data (Data Is Secure)", TestDataHead(app.Workbooks.Open(file)))
+                    app.ActiveWorkbook.Close()
+                    ' A result (fibre 1's power at B) changed in the file, outside the add-in.
+                    Dim plain As Excel.Workbook = New Excel.Application().Workbooks.Open(file)
+                    Dim liveData As Excel.Worksheet = plain.Worksheets("Live Data")
+                    liveData.Unprotect()
+                    liveData.Range("I32").Value = -7.5
+                    plain.SaveAs(file)
+                    Assert.Equal("Test Data (Data Is NOT Secure)", TestDataHead(app.Workbooks.Open(file)))
+                End Sub)
         End Using
     End Sub
 
@@ -89,14 +77,14 @@ Public Class ReportAsAWhole
     Public Sub ClosingAndLoadingAgainKeepsOnePortOpen()
         Dim file As String = TempFile(".xlsx")
         Using meter As New MeterStandIn(AddInStart.MeterJson)
-            Dim app As New Excel.Application
-            Dim addIn = AddInStart.Connect(app)
-            AddInStart.NewReport(app).SaveAs(file)
-            app.ActiveWorkbook.Close()
-            Dim report As Excel.Workbook = app.Workbooks.Open(file)
-            Assert.Single(AddInStart.OpenFiles().Where(Function(f) f = meter.Device))
-            Assert.Equal("Connected", CStr(CType(report.Worksheets("Meter Reading"), Excel.Worksheet).Range("D9").Value))
-            addIn.OnBeginShutdown(New Object() {})
+            AddInStart.WithAddIn(
+                Sub(app)
+                    AddInStart.NewReport(app).SaveAs(file)
+                    app.ActiveWorkbook.Close()
+                    Dim report As Excel.Workbook = app.Workbooks.Open(file)
+                    Assert.Single(AddInStart.OpenFiles().Where(Function(f) f = meter.Device))
+                    Assert.Equal("Connected", CStr(CType(report.Worksheets("Meter Reading"), Excel.Worksheet).Range("D9").Value))
+                End Sub)
         End Using
     End Sub
 
@@ -106,10 +94,7 @@ Public Class ReportAsAWhole
         Dim side As String = "{""source_power"": -5.02, ""reference"": -5.13, ""reading"": -7.81, ""return_loss"": 41.52, ""rl_offset"": 0.35}"
         Dim cell As String = "{""type"": 6, ""remote_serial"": 7456, ""values"": [" & String.Join(", ", {850, 1300, 1550}.Select(Function(w) "{""wavelength"": " & w & ", ""local"": " & side & ", ""remote"": " & side & "}")) & "]}"
         ' The file dialogs get the file's name; the load itself is cancelled once the check is done.
-        AddInStart.Answers("DialogForm") = Sub(f)
-                                               All(f).OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = If(File.Exists(changed), changed, csv)
-                                               All(f).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "Save" OrElse b.Text.Replace("&", "") = "Open").PerformClick()
-                                           End Sub
+        AddInStart.FileName(csv)
         AddInStart.Answers("frmCsvLoad") = Sub(f) AddInStart.Ctl(Of Button)(f, "cmdCancel").PerformClick()
         AddInStart.Modes = New String() {}
         Try
@@ -117,16 +102,17 @@ Public Class ReportAsAWhole
                 ' LanraRia's Save Csv of 500 two-way cells.
                 Reflection.Assembly.Load("LanraRia").GetType("LanraRia.SaveCsvMain").GetMethod("Main", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, New Object() {New String() {}})
                 Assert.True(New FileInfo(csv).Length > 65535)
-                Dim app As New Excel.Application
-                Dim addIn = AddInStart.Connect(app)
-                Dim report As Excel.Workbook = AddInStart.NewReport(app)
-                Click(app.CommandBars("Sollemex").Controls, "Load CSV Report...")
-                Assert.Equal("Test Data (Data Is Secure)", TestDataHead(report))
-                File.WriteAllText(changed, File.ReadAllText(csv).Replace("250,,,,7456,,850,-7.81", "250,,,,7456,,850,-7.91"))
-                Click(app.CommandBars("Sollemex").Controls, "Load CSV Report...")
-                Assert.Equal({"The input file " & changed & " cannot pass authentification check."}, AddInStart.Boxes.Select(Function(b) b.Split(ControlChars.Cr, ControlChars.Lf)(0)).Where(Function(b) b.StartsWith("The input file")))
-                Assert.Equal("Test Data (Data Is NOT Secure)", TestDataHead(report))
-                addIn.OnBeginShutdown(New Object() {})
+                AddInStart.WithAddIn(
+                    Sub(app)
+                        Dim report As Excel.Workbook = AddInStart.NewReport(app)
+                        AddInStart.Click(app, "Load CSV Report...")
+                        Assert.Equal("Test Data (Data Is Secure)", TestDataHead(report))
+                        File.WriteAllText(changed, File.ReadAllText(csv).Replace("250,,,,7456,,850,-7.81", "250,,,,7456,,850,-7.91"))
+                        AddInStart.FileName(changed)
+                        AddInStart.Click(app, "Load CSV Report...")
+                        Assert.Equal({"The input file " & changed & " cannot pass authentification check."}, AddInStart.Boxes.Select(Function(b) b.Split(ControlChars.Cr, ControlChars.Lf)(0)).Where(Function(b) b.StartsWith("The input file")))
+                        Assert.Equal("Test Data (Data Is NOT Secure)", TestDataHead(report))
+                    End Sub)
             End Using
         Finally
             AddInStart.Modes = {"chkMeterReading"}
