@@ -124,14 +124,20 @@ Public Class ReportAndLabels
             End Sub)
     End Sub
 
-    <Fact>
-    Public Sub LabelsTakeLiveDataInTheLayoutSavedBySetup()
-        ' The formats file the build put beside the add-in, where the add-in reads it (a copy of
-        ' the assembly, when the test runner runs one).
+    ' The formats file the build put beside the add-in, written where the add-in reads it (beside
+    ' a copy of the assembly, when the test runner runs one); its shipped text is returned.
+    Private Shared Function PlaceFormats(ByRef formats As String) As String
         Dim shipped As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Programs", "LBFormats.txt"))
-        Dim formats As String = Path.Combine(Path.GetDirectoryName(GetType(TaltaDor.Connect).Assembly.Location), "Programs", "LBFormats.txt")
+        formats = Path.Combine(Path.GetDirectoryName(GetType(TaltaDor.Connect).Assembly.Location), "Programs", "LBFormats.txt")
         Directory.CreateDirectory(Path.GetDirectoryName(formats))
         File.WriteAllText(formats, shipped)
+        Return shipped
+    End Function
+
+    <Fact>
+    Public Sub LabelsTakeLiveDataInTheLayoutSavedBySetup()
+        Dim formats As String = ""
+        Dim shipped As String = PlaceFormats(formats)
         Dim saved As String = ""
         Dim answers As New Dictionary(Of String, Action(Of Form)) From {
             {"frmLabelSetup", Sub(f)
@@ -178,6 +184,31 @@ Public Class ReportAndLabels
                 End Sub)
         Finally
             File.WriteAllText(formats, shipped)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LabelsWithoutLiveDataAreLaidOutWithNoValues()
+        ' Only Label Printing ticked: the report has no Live Data sheet to take values from.
+        AddInStart.Answers("frmDlgNew") = Sub(f)
+                                              AddInStart.Ctl(Of CheckBox)(f, "chkLossTesting").Checked = False
+                                              AddInStart.Ctl(Of CheckBox)(f, "chkLabelPrinting").Checked = True
+                                              AddInStart.Ctl(Of Button)(f, "cmdOK").PerformClick()
+                                          End Sub
+        PlaceFormats("")
+        Try
+            Using New MeterStandIn(AddInStart.MeterJson)
+                AddInStart.WithAddIn(
+                    Sub(app)
+                        Dim ws As Excel.Worksheet = AddInStart.NewReport(app).Worksheets("Label Printing")
+                        AddInStart.Click(app, "Make Labels")
+                        Assert.Empty(AddInStart.Boxes)
+                        ' Fifteen labels, two a row, the last in B17.
+                        Assert.Equal({"Fiber No.", "Fiber No."}, {CStr(ws.Range("B3").Value).Trim(), CStr(ws.Range("B17").Value).Trim()})
+                    End Sub)
+            End Using
+        Finally
+            AddInStart.Answers.Remove("frmDlgNew")
         End Try
     End Sub
 End Class

@@ -756,6 +756,8 @@ Public Class LabelPrinting
             Dim useReturnLoss As Boolean = IIf(strLossType = "Return Loss", True, False)
             Dim v As New DataColumnsData
             Dim iRow, iLoss, N As Integer
+            ' A report without a Live Data sheet has no readings: its labels carry none.
+            If ThisWorkbook.m_sheets.SheetName(ThisWorkbook.KitsSheet.SheetId.LiveData, -1) = "" Then Exit Function
             Dim ws As Excel.Worksheet = General.KitsWorkbook.Sheets(ThisWorkbook.m_sheets.SheetName(ThisWorkbook.KitsSheet.SheetId.LiveData, -1))
 
             ' Live Data holds one row per fibre per wavelength; the fibre's id, test time and
