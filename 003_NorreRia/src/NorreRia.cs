@@ -18,7 +18,7 @@ namespace NorreRia
         public static extern IntPtr GetExceptionInformation();
 
         [DllImport("faultrep.dll", EntryPoint = "ReportFault")]
-        public static extern System.Enum ReportFault(IntPtr lpPep, int dwMode = 0);
+        public static extern int ReportFault(IntPtr lpPep, int dwMode = 0);
 
         private static LorraTra.frmDlgNew _frmDlg;
 
