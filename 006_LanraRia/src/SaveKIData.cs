@@ -35,14 +35,14 @@ public class SaveKIData
         }
         try
         {
-            // If a write throws, fout is never closed, yet SaveAuthenticFile still runs on the
-            // same path.
-            DoSaveToFile(fout,iSeries,iMeterNo,MemCnt,MemData);
-            fout.Close();
+            // fout is closed even if a write throws, and then SaveAuthenticFile is not run.
+            using (fout)
+                DoSaveToFile(fout,iSeries,iMeterNo,MemCnt,MemData);
         }
         catch (IOException e)
         {
             MessageBox.Show("Error: Could not write memory data to the file.\n" + e.Message);
+            return;
         }
         try
         {
@@ -133,6 +133,7 @@ public class SaveKIData
         catch (IOException e)
         {
             MessageBox.Show("Error: WriteToStream Failed.\n" + e.Message);
+            throw;
         }
     }
 }
