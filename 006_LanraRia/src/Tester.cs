@@ -356,14 +356,14 @@ public class Tester
                 MemData[k + k1, 5] = Convert.ToString(memcell.GetRemoteSerialNo());
 			if(mt != 0)
 			{
-                // Every row of the location copies reading 0, not reading k1.
-                wl = memcell.GetWavelength(0);
+                // Each row of the location holds its own reading k1.
+                wl = memcell.GetWavelength(k1);
 			if(wl != 0)
 			{
                 MemData[k + k1, 6] = Convert.ToString(wl);
-                MemData[k + k1, 7] = Convert.ToString(memcell.GetLocalPowerReading(0));
-                MemData[k + k1, 8] = Convert.ToString(memcell.GetLocalReference(0));
-                MemData[k + k1, 9] = Convert.ToString(memcell.GetRemoteSourcePower(0));
+                MemData[k + k1, 7] = Convert.ToString(memcell.GetLocalPowerReading(k1));
+                MemData[k + k1, 8] = Convert.ToString(memcell.GetLocalReference(k1));
+                MemData[k + k1, 9] = Convert.ToString(memcell.GetRemoteSourcePower(k1));
             }
 			}
             }
