@@ -1190,7 +1190,7 @@ namespace WELRAVIO
             // only need to fill bytes 0 to 2.
             n[3] = (byte)((byte)0xff - (n[0] + n[1] + n[2]));
 
-            // issue 2254, send packet is sometimes failed on some machine, so send again.
+            // Send packet is sometimes failed on some machine, so send again.
             for (int rc = 0; rc < 5; rc++)
             {
                 // Failed writes or reads are retried up to five times. After five failures the
