@@ -494,7 +494,6 @@ Partial Public Class LiveDatacells
         End Try
     End Function
 
-    ' Bug 8661
     ', Total New formula will look as follows :Loss = all loss out of limit (S17), 'average loss above kfactor' 
     '(K17)[excluding any loss that blongs to Kfactor], and then checks whether: Min(loss “ Kfactor ,0)
 
@@ -532,13 +531,13 @@ Partial Public Class LiveDatacells
                                       ThisWorkbook.m_CableDetails.TotalSplices & "+"
 
 
-            ' Add 'CL * number of connectors' to the formula. One exception is ref e3 channel test bug 8661
+            ' Add 'CL * number of connectors' to the formula. One exception is ref e3 channel test
             If bIECStandard And bChannelTest Then
                 ' CL * number of connectors
                 strRes = strRes & ThisWorkbook.f.Num(ThisWorkbook.m_Settings.PassFail.CL) & "*" & _
                                    ThisWorkbook.m_CableDetails.NumberOfConnectors & "+"
             Else
-                ' ' Test 12 of Bug 8661 : leaave one connector loss out : note, by default, NumberOfConnectors=2
+                ' ' Leave one connector loss out : note, by default, NumberOfConnectors=2
                 Dim nConn As Integer ' number of connectors left after subtracting 2
                 ' Outside an IEC channel test, two connectors are left out of the count. Example:
                 ' 4 connectors give CL*2, and 1 connector gives CL*0 after the clamp.
