@@ -16,7 +16,7 @@ Public Class HID
     Public Const MY_PRODUCT_ID2 As Short = &H7000
 
     Public Sub Close()
-        hidHandle.Close()
+        If hidHandle IsNot Nothing Then hidHandle.Close()
         MyDeviceDetected = False
         MyDeviceManagement.StopReceivingDeviceNotifications(DeviceNotificationHandle)
     End Sub
@@ -34,6 +34,7 @@ Public Class HID
         Dim MyHidGuid As System.Guid
         MyDevicePathName = ""
         MyDeviceDetected = False
+        If hidHandle IsNot Nothing Then hidHandle.Close()
 
 
         Try
@@ -118,7 +119,8 @@ Public Class HID
 
     ''' <summary>
     ''' Returns bytes left over from an earlier report before reading a new one. pdata must hold at
-    ''' least bytesWanted bytes. After 100 reports in a row with no data it gives up and returns 0.
+    ''' least bytesWanted bytes. After 100 reports in a row with no data it gives up and returns the
+    ''' number of bytes copied so far.
     ''' </summary>
     Public Function Read(ByRef pdata() As Byte, bytesWanted As Integer) As Integer
         Dim gotten As Integer
@@ -131,13 +133,15 @@ Public Class HID
                     Do
                         aborted = aborted + 1
                         If aborted > 100 Then
-                            Return 0
+                            Return gotten
                         End If
+                        BytesRead = 0
                         FileIOApiDeclarations.ReadFile(hidHandle, ReadBuffer, REPORT_LENGTH, BytesRead, CType(Nothing, IntPtr))
                         ' Byte 0 is the report ID. The low three bits of byte 1 give the data
                         ' count (0 to 7), and the data starts at byte 2. Seven bytes fill the rest
                         ' of the 9-byte report.
-                        Have = CByte(ReadBuffer((1)) And 7)
+                        Have = 0
+                        If BytesRead > 1 Then Have = CByte(ReadBuffer((1)) And 7)
                     Loop While Have <= 0
                     Taken = 0
                 End If
@@ -198,7 +202,7 @@ Public Class HID
         m_timeout.ReadTotalTimeoutConstant = CInt(msec / 2)
         m_timeout.WriteTotalTimeoutMultiplier = CInt(msec / 4)
         m_timeout.WriteTotalTimeoutConstant = CInt(msec / 2)
-        FileIOApiDeclarations.SetCommTimeouts(hidHandle, m_timeout)
+        If Not FileIOApiDeclarations.SetCommTimeouts(hidHandle, m_timeout) Then Return False
         Return True
     End Function
 
