@@ -34,5 +34,9 @@ Public Class frmAbout
         myTimer.Start()
 
     End Sub
+
+    Private Sub frmAbout_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+        RemoveHandler myTimer.Tick, AddressOf OnTick
+    End Sub
 End Class
 End Namespace
