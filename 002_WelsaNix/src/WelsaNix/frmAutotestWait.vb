@@ -12,9 +12,13 @@ Public Class frmAutotestWait
             txtAutotestWait.Text = CStr(iAutotestWait)
             Exit Sub
         End If
-        If CInt(txtAutotestWait.Text) <= 0 Then
+        Try
+            If CInt(txtAutotestWait.Text) <= 0 Then
+                txtAutotestWait.Text = CStr(iAutotestWait)
+            End If
+        Catch ex As OverflowException
             txtAutotestWait.Text = CStr(iAutotestWait)
-        End If
+        End Try
     End Sub
     Private Sub frmThis_Layout()
 
@@ -35,6 +39,7 @@ Public Class frmAutotestWait
     End Sub
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
         ' CInt rounds, so 2.5 is stored as 2.
+        txtAutotestWait_LostFocus(txtAutotestWait, System.EventArgs.Empty)
         If IsNumeric(txtAutotestWait.Text) Then
             iAutotestWait = CInt(txtAutotestWait.Text)
         End If
