@@ -151,9 +151,9 @@ Public Class frmMemoryDownload
 
         If Not IsNumeric(txtMemoryStart.Text) Then
             txtMemoryStart.Text = "1"
-        ElseIf CInt(txtMemoryStart.Text) > MemoryCount Then
+        ElseIf CDbl(txtMemoryStart.Text) > MemoryCount Then
             txtMemoryStart.Text = CStr(MemoryCount)
-        ElseIf CInt(txtMemoryStart.Text) < 1 Then
+        ElseIf CDbl(txtMemoryStart.Text) < 1 Then
             txtMemoryStart.Text = "1"
         End If
 
@@ -165,6 +165,9 @@ Public Class frmMemoryDownload
 
         ' This runs after the event so that any MemoryStartText set by a handler is shown.
         SetMemoryStart(MemoryStartText)
+
+        ' The count is checked again so it stays within memory.
+        TestedFibresChanged()
 
         bValueAssign = False
 
