@@ -511,7 +511,7 @@ Public Class frmPassFailSetup
     Private Sub txtFibreAttenuation2_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtFibreAttenuation2.LostFocus
         ' Slots beyond the configured wavelength count are kept empty. The same rule applies to
         ' the other slot 2 to 4 handlers.
-        If Me.wlCnt < 2 Then
+        If Me.TempwlCnt < 2 Then
             Me.txtFibreAttenuation2.Text = ""
             Exit Sub
         End If
@@ -783,7 +783,7 @@ Public Class frmPassFailSetup
         Dim txtLimit As TextBox
         Dim txtORPLoss As TextBox
         ' A standard formula with no standard chosen has nothing to compute from.
-        If (Me.WlPassFail.PassFailFormula = 0) And (Me.iStandardIndex < 0) Then Exit Sub
+        If (Me.WlPassFail.PassFailFormula = 0) And (Me.iLinkIndex < 0) Then Exit Sub
 
         bInit = True
         Try
@@ -878,6 +878,7 @@ Public Class frmPassFailSetup
         Dim j As Integer
         Dim bOK As Boolean
         CheckWavelenMatch = ""
+        Me.TempwlCnt = 4
         For i = 0 To 3
             If Me.aStandards(Me.iStandardIndex).WavelengLoss(i).Wavelength > 0 Then
                 CheckWavelenMatch += " " + CStr(Me.aStandards(Me.iStandardIndex).WavelengLoss(i).Wavelength)
@@ -891,6 +892,7 @@ Public Class frmPassFailSetup
                 Exit For
             End If
         Next
+        If Me.TempwlCnt <> Me.wlCnt Then Exit Function
         ' Order does not matter. Each standard wavelength only has to appear somewhere among the
         ' first TempwlCnt entries of Wavelen.
         For i = 0 To Me.TempwlCnt - 1
