@@ -179,7 +179,7 @@ Public Class EnvString
         End If
 
         sName = Trim(Name) + "="
-        iPos = InStr(EnvironStack, sName, CompareMethod.Text)
+        iPos = InStr(";" + EnvironStack, ";" + sName, CompareMethod.Text)
 
         ' Example: with EnvironStack A=1;B=x\s; and Name B, iPos is 5 and the pair found is B=x\s.
         ' The text after B= is x\s, and Value becomes x;.
@@ -209,7 +209,7 @@ Public Class EnvString
         sName = Trim(Name) + "="
         sValue = EscapeSpecialChars(Value)
 
-        iPos = InStr(EnvironStack, sName, CompareMethod.Text)
+        iPos = InStr(";" + EnvironStack, ";" + sName, CompareMethod.Text)
 
         ' A new name is appended at the end, always followed by the ; that FindNameValueLen looks
         ' for.
@@ -248,7 +248,7 @@ Public Class EnvString
         If iNameLen = 0 Then Exit Function
 
         For i = iNameLen + 1 To Len(sStr)
-            If Right(Left(sStr, i), 1) = ";" And Not Right(Left(sStr, i - 1), 1) = "\" Then
+            If Right(Left(sStr, i), 1) = ";" Then
                 FindNameValueLen = i - 1
                 Exit For
             End If
