@@ -147,9 +147,9 @@ Public Class frmMemoryDownload
         bValueAssign = True
         If Not IsNumeric(Me.txtMemoryStart.Text) Then
             Me.txtMemoryStart.Text = "1"
-        ElseIf CInt(Me.txtMemoryStart.Text) > MemoryCount Then
+        ElseIf CDbl(Me.txtMemoryStart.Text) > MemoryCount Then
             Me.txtMemoryStart.Text = CStr(MemoryCount)
-        ElseIf CInt(Me.txtMemoryStart.Text) < 1 Then
+        ElseIf CDbl(Me.txtMemoryStart.Text) < 1 Then
             Me.txtMemoryStart.Text = "1"
         End If
         ' The box is 1-based and MemoryStartIndex is 0-based, so an entry of 5 gives index 4.
@@ -158,6 +158,7 @@ Public Class frmMemoryDownload
         ' Rewrites the box from MemoryStartText, so the clamped value shows only if a
         ' MemConvertToNo handler has updated that field.
         SetMemoryStart(MemoryStartText)
+        TestedFibresChanged()
         bValueAssign = False
     End Sub
 
