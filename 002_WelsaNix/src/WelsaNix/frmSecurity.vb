@@ -12,7 +12,7 @@ Public Class frmSecurity
     Private Sub frmSecurity_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Centers the dialog on the screen it is on; the halves are converted back to Integer for
         ' SetBounds, and only the location changes.
-        Me.SetBounds(CType((Screen.GetBounds(Me).Width - Me.Width) / 2, Integer), CType((Screen.GetBounds(Me).Height - Me.Height) / 2, Integer), Me.Width, Me.Height, BoundsSpecified.Location) 'locate the monitor to center
+        Me.SetBounds(Screen.GetBounds(Me).X + CType((Screen.GetBounds(Me).Width - Me.Width) / 2, Integer), Screen.GetBounds(Me).Y + CType((Screen.GetBounds(Me).Height - Me.Height) / 2, Integer), Me.Width, Me.Height, BoundsSpecified.Location) 'locate the monitor to center
         If bSetPassword Then
             ' The title is taken from the context menu item's resource text, so the menu items
             ' serve as the source of the two titles.
