@@ -23,6 +23,7 @@ Public Class frmSelectWL
     Private Sub cboWavelength1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboWavelength1.SelectedIndexChanged
         Dim WaveInd As Integer
         WaveInd = Me.cboWavelength1.SelectedIndex
+        If WaveInd < 0 Then Exit Sub
         ' "----" is refused when the other box already holds it, so at least one real wavelength
         ' stays selected.
         If (WaveInd >= wlCnt) And (Wavelength2 >= wlCnt) Then
