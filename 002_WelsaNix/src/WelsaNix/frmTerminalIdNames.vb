@@ -39,7 +39,7 @@ Public Class frmTerminalIdNames
         If Not IsNumeric(txtNumCharDisplay.Text) Then
             txtNumCharDisplay.Text = NumCharDisplay
         Else
-            If CInt(txtNumCharDisplay.Text) <= 0 Then
+            If Math.Round(CDbl(txtNumCharDisplay.Text)) <= 0 Then
                 txtNumCharDisplay.Text = NumCharDisplay
             End If
         End If
