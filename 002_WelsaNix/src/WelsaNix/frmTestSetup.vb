@@ -454,6 +454,7 @@ Public Class frmTestSetup
         ElseIf optMeterLocationB.Checked Then
             RaiseEvent ValidateMeter(2, bAnswer)
         End If
+        If Not bAnswer Then Exit Function
 
         WLcntTemp = 0 ' Reset count
 
