@@ -92,12 +92,17 @@ Module ActionResponse
     End Sub
 
     Public Sub OnWordManual()
-        ' Starts a new Word instance by late binding and has no error handling.
+        ' Starts a new Word instance by late binding and quits it if the document cannot be shown.
         Dim objWord As Object = CreateObject("word.application")
-        objWord.documents.Open(ThisWorkbook.m_AppDirectory & "\UserGuide.doc")
-        objWord.activedocument.showrevisions = False
-        ' Word is shown only after the document is open and revisions are hidden.
-        objWord.Visible = True
+        Try
+            objWord.documents.Open(ThisWorkbook.m_AppDirectory & "\UserGuide.doc")
+            objWord.activedocument.showrevisions = False
+            ' Word is shown only after the document is open and revisions are hidden.
+            objWord.Visible = True
+        Catch
+            objWord.Quit(False)
+            Throw
+        End Try
     End Sub
     Public Sub OnHtmlManual()
         workbook.FollowHyperlink(ThisWorkbook.m_AppDirectory & "\UserGuide.htm")
