@@ -94,10 +94,13 @@ Public Class Connect
                     ' Events are off during conversion, so the convert step and the close do not
                     ' run these handlers again.
                     app.EnableEvents = False
-                    ThisWorkbook.Workbook_Convert(Wb)
-                    ' The converted source is closed without saving.
-                    Wb.Close(False)
-                    app.EnableEvents = True
+                    Try
+                        ThisWorkbook.Workbook_Convert(Wb)
+                        ' The converted source is closed without saving.
+                        Wb.Close(False)
+                    Finally
+                        app.EnableEvents = True
+                    End Try
                     Exit Sub
                 End If
                 ' The KIForms workbook is left alone.
