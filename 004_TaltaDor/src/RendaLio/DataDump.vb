@@ -113,7 +113,7 @@ Public Class DataDump
                     c.Value = locRM.GetString("DataDumpCell8")
             End Select
         Next
-        ' Any meter or sheet error stops the fill silently, and rows already written stay on the
+        ' Any meter or sheet error stops the fill and is reported, and rows already written stay on the
         ' sheet.
         Try
             count = m_Meter.MemCount
@@ -129,6 +129,7 @@ Public Class DataDump
                 c.Borders(9).Weight = 2 '<Excel.constants.XlBorderWeight.xlThin
             Next
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
     End Sub
     Private Sub mysheet_Activate() Handles mysheet.Activate
@@ -211,23 +212,21 @@ Public Class DataDump
 
             Try
                 btn = cmdBar.Controls.Item(tt)
+                Debug.Assert(btn.TooltipText = str1)
+                btn.Delete()
             Catch ex As System.ArgumentException
             End Try
-
-            Debug.Assert(btn.TooltipText = str1)
-            btn.Delete()
 
             tt = locRM.GetString("DataDumpToolbar3")
             str1 = locRM.GetString("DataDumpTooltip3")
 
             Try
                 btn = cmdBar.Controls.Item(tt)
+                Debug.Assert(btn.TooltipText = str1)
+                btn.Delete()
             Catch ex As System.ArgumentException
 
             End Try
-
-            Debug.Assert(btn.TooltipText = str1)
-            btn.Delete()
 
             tt = ""
             str1 = locRM.GetString("DataDumpTooltip4")
