@@ -112,7 +112,7 @@ Module General
         If VarType(varFileName) = vbBoolean Then If Not CBool(varFileName) Then GoTo ExitSub ' cancelled
 
         ' Initialize variables to use for restoring workbooks and sheets
-        strOriginalFile = Application.ThisWorkbook.Name
+        strOriginalFile = Application.ActiveWorkbook.Name
         strOriginalSheet = Application.ActiveSheet.Name
         ' The original workbook, sheet and cell are captured before Workbooks.Add changes the
         ' active workbook, so they can be restored at the end.
@@ -184,6 +184,17 @@ ExitSub:
 
 ErrHandler:
         GerrorMessenger(11, 3)
+        Resume ErrCleanup
+
+ErrCleanup:
+        On Error Resume Next
+        Application.ThisWorkbook.IsSaving = False
+        If strReportFile <> "" Then CType(Application.Workbooks(strReportFile), Excel._Workbook).Close(False)
+        If strOriginalFile <> "" Then
+            Application.Windows(strOriginalFile).Activate()
+            Application.Sheets(strOriginalSheet).Select()
+            cellActive.Select()
+        End If
 
     End Sub
 
@@ -213,6 +224,14 @@ ExitSub:
 
 ErrHandler:
         GerrorMessenger(11, 4)
+        Resume ErrCleanup
+
+ErrCleanup:
+        On Error Resume Next
+        If ThisWorkbook.IsSaving Then
+            ThisWorkbook.IsSaving = False
+            ThisWorkbook.AfterSave()
+        End If
 
     End Sub
 
@@ -364,7 +383,7 @@ ErrHandler:
         idx = InStrRev(strVer, " ")
 
         If Right(strVer, 1) = "U" Or Right(strVer, 1) = "F" Or Right(strVer, 1) = "P" Then
-            ipeStr = Mid(strVer, idx + 1, Len(strVer) - 1)
+            ipeStr = Mid(strVer, idx + 1, Len(strVer) - idx - 1)
         Else
             ipeStr = Mid(strVer, idx + 1, Len(strVer))
         End If
@@ -379,7 +398,7 @@ ErrHandler:
 
     End Function
 
-    Public Function EncodeTestDirections(ByVal LossTestAtoB As Boolean, ByVal LossTestBtoA As Boolean, ByVal ORLTestAtA As Boolean, ByVal ORLTestAtB As Boolean, ByVal TestDirection As Integer) As Boolean
+    Public Function EncodeTestDirections(ByVal LossTestAtoB As Boolean, ByVal LossTestBtoA As Boolean, ByVal ORLTestAtA As Boolean, ByVal ORLTestAtB As Boolean, ByRef TestDirection As Integer) As Boolean
         ' encodes the test directions into a single integer for storage into the database
         ' TestDirection = TestDirection% + 10 * ORLD%
         ' where  TestDirection%; 0 = A->B and B->A
@@ -427,7 +446,7 @@ ErrHandler:
         End If
     End Function
 
-    Public Sub DecodeTestDirections(ByVal TestDirection As Integer, ByVal LossTestAtoB As Boolean, ByVal LossTestBtoA As Boolean, ByVal ORLTestAtA As Boolean, ByVal ORLTestAtB As Boolean)
+    Public Sub DecodeTestDirections(ByVal TestDirection As Integer, ByRef LossTestAtoB As Boolean, ByRef LossTestBtoA As Boolean, ByRef ORLTestAtA As Boolean, ByRef ORLTestAtB As Boolean)
         ' decodes the test directions from a single integer to individual booleans for displaying in GUI
         ' TestDirection = TestDirection% + 10 * ORLD%
         ' where  TestDirection%; 0 = A->B and B->A
@@ -493,7 +512,7 @@ ErrHandler:
         SetStart = Val(spanTokens)
 
         restTokens = Trim(Right(SetRange, Len(SetRange) - comma1))
-        comma1 = InStr(comma1, restTokens, ",", vbTextCompare)
+        comma1 = InStr(1, restTokens, ",", vbTextCompare)
         If comma1 < 1 Then Exit Function
         spanTokens = Trim(Left(restTokens, comma1 - 1))
         setEnd = Val(spanTokens)
@@ -502,6 +521,8 @@ ErrHandler:
         span1 = Val(restTokens)
         SpanOfWavelengths = CStr(SetStart)
         restTokens = addrange
+        addEnd = SetStart
+        If Trim(addrange) <> "" Then
         Do
             comma1 = InStr(1, restTokens, ",", vbTextCompare)
             If comma1 > 0 Then
@@ -522,7 +543,7 @@ ErrHandler:
                     ' The step span1 is the third field of SetRange and must be nonzero, or this
                     ' integer division raises an error. This method has no error handler.
                     idxLast = (addEnd - SetStart) \ span1
-                    For i = 0 To idxLast
+                    For i = IIf(SpanOfWavelengths = CStr(SetStart), 1, 0) To idxLast
                         SpanOfWavelengths = SpanOfWavelengths & "," & CStr((SetStart + i * span1))
                     Next
                 End If
@@ -541,6 +562,7 @@ ErrHandler:
                 span2 = addEnd
             End If
         Loop While comma1 > 0
+        End If
 
         ' After the last added value, the grid continues up to setEnd, for example 1600.
         If addEnd < setEnd Then
