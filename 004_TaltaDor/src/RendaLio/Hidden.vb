@@ -119,10 +119,9 @@ Public Class Hidden
         Input(iFileNumber, sName)
 
         While Not EOF(iFileNumber)
-            ' Input splits on commas as well as line ends, so a comma in a name or value breaks
-            ' the name/value pairing.
-            Input(iFileNumber, sName)
-            Input(iFileNumber, sValue)
+            ' Each name and value is read as a whole line, so a comma in either stays in it.
+            sName = LineInput(iFileNumber)
+            sValue = LineInput(iFileNumber)
             SetVariable(sName, sValue, True)
         End While
         FileClose(iFileNumber)
@@ -151,7 +150,7 @@ Public Class Hidden
         PrintLine(iFileNumber, "Label Formats - Do not modify")
         'keep a comment
         PrintLine(iFileNumber, "")
-        For iIndex = 1 To MAXVARS
+        For iIndex = 2 To MAXVARS
 
             sName = mysheet.Range("A" & CStr(iIndex)).Value
             sValue = mysheet.Range("B" & CStr(iIndex)).Value
