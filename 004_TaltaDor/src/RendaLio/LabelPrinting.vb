@@ -233,6 +233,7 @@ L0: 	workbook.Saved = mybook
 			m_Index = frm.ActiveLabel
 		Else
 			SetActiveLabel(frm.ActiveLabel)
+			m_Index = iLast
 		End If
 		
 		frm = Nothing
@@ -525,8 +526,10 @@ L0: 	workbook.Saved = mybook
 	End Sub
 	
 	Private Sub mysheet_Activate()
+		Dim iPlaced As Integer = m_Index
 		'Set the custom toolbar
 		InitialiseMe()
+		m_Index = iPlaced
 		CreateSollemexBar()
 		SetProtection()
 		' Shades the banner row from A1 to I1.
