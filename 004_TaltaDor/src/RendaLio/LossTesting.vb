@@ -582,7 +582,7 @@ Public Class LossTesting
             ElseIf strLoss1 = "" And strLoss2 <> "" Then
                 strPF1 = "(" & strLimit2 & "-" & strLoss2 & ")"
             Else
-                strPF2 = ""
+                strPF1 = ""
             End If
             strPF2 = "=IF(" & strPF & "=""" & strPass & """," & strPF1 & ","""")"
             ' display it on the cell
@@ -621,14 +621,14 @@ Public Class LossTesting
         End Try
     End Sub
     ''' <summary>
-    ''' Matches on the whole TestDirections value, so only 1 and 2 pick a single-direction column.
+    ''' Matches on the ones digit of TestDirections, so only 1 and 2 pick a single-direction column.
     ''' Every other value uses the AV columns.
     ''' </summary>
     Private Sub RecalcMinMaxLoss()
         Dim strRange1, strRange2 As String
         Dim strTitleLL1, strTitleLL2 As String
         ' set the range
-        Select Case oSettings.TestDirections
+        Select Case oSettings.TestDirections Mod 10
             Case 1 ' A-B direction
                 strTitleLL1 = "1st AB Link Loss"
                 strTitleLL2 = "2nd AB Link Loss"
@@ -797,7 +797,7 @@ Public Class LossTesting
     ''' <summary>
     ''' Inserts ColInsCount rows below StartRow and pastes the first data row (m_MeasRow) over them
     ''' as a template. It then renumbers and clears by fibre index relative to m_MeasRow. For
-    ''' example, m_MeasRow 20, StartRow 22 and 2 rows give indexes 3 to 5.
+    ''' example, m_MeasRow 20, StartRow 22 and 2 rows give indexes 4 and 5.
     ''' </summary>
     Private Sub InsertDataRows(ByVal StartRow As Integer, ByVal ColInsCount As Integer)
 
@@ -814,7 +814,7 @@ Public Class LossTesting
             General.Application.CutCopyMode = 0
             ' reset default position
             SetDefaultPosition()
-            For i = 1 To ColInsCount + 1
+            For i = 2 To ColInsCount + 1
                 ' fill the array
                 m_TestMap.Range("Fibre Index", -1, -1, StartRow - m_MeasRow + i).Value = StartRow - m_MeasRow + i
                 m_TestMap.Range("Ref", 1, "AB", StartRow - m_MeasRow + i).Value = ""
@@ -854,7 +854,7 @@ Public Class LossTesting
     ''' Compares the cell name with each Dialog Control element's Cell attribute, using a
     ''' case-insensitive substring test. The first element that matches ends the search.
     ''' </summary>
-    Private Function FindAssociatedDialog(ByVal RowNo As Integer, ByVal ColNo As Integer, ByVal strSection As String) As Boolean
+    Private Function FindAssociatedDialog(ByVal RowNo As Integer, ByVal ColNo As Integer, ByRef strSection As String) As Boolean
         ' does the current cell have an associated dialog ?
         Dim i, iElemCount As Integer
         Dim DE As Interop.DATAMAPLib.DataElem
@@ -974,7 +974,7 @@ Public Class LossTesting
                     oState.m_L2LocPCol = oState.L2BP
             End Select
             ' which column is the cell in ?
-            If ColNo = oState.m_L1LocRCol Or ColNo = oState.m_L1LocPCol And (oSettings.TestWavelengths = 1 Or oSettings.TestWavelengths = 0) Then
+            If (ColNo = oState.m_L1LocRCol Or ColNo = oState.m_L1LocPCol) And (oSettings.TestWavelengths = 1 Or oSettings.TestWavelengths = 0) Then
                 intLambdaLoc = 1
                 m_CurrentWavelength = GetWavelength(1)
                 TestPowerReadTarget = True
@@ -1203,7 +1203,8 @@ Public Class LossTesting
                     If oState.m_L2LocRCol > 0 Then strRef = MakeCell(oState.m_L2LocRCol, RowNo)
                 End If
                 If oSettings.KeepSourceOn Then
-                    Debug.Assert(m_tester.TurnSourceOn(LambdaLoc) = m_CurrentWavelength)
+                    Dim dblSource As Double = m_tester.TurnSourceOn(LambdaLoc)
+                    Debug.Assert(dblSource = m_CurrentWavelength)
                 End If
                 vPower = meter.Power
                 meter.Wavelength = m_CurrentWavelength
@@ -1276,6 +1277,7 @@ Public Class LossTesting
                 If oSettings.EnableRemoteHold Then
                     frm.Show()
                     If frm.Canceled Then
+                        frm.Dispose()
                         frm = Nothing
                         Exit Sub
                     Else
@@ -1367,7 +1369,8 @@ Public Class LossTesting
                 Next
 
             End If
-            If oSettings.ConnectedMeter = 1 Then
+            If TwoWayData Is Nothing Then
+            ElseIf oSettings.ConnectedMeter = 1 Then
                 m_RepMap.Range("A Terminal!Meter S/N").value = meter.LocalSerialNo(0)
 
                 m_RepMap.Range("B Terminal!Meter S/N").value = CStr(TwoWayData.RemoteSerial)
@@ -2065,6 +2068,7 @@ Public Class LossTesting
             frm.Lambda2 = GetWavelength(2)
             frm.Show()
             If frm.Canceled Then
+                frm.Dispose()
                 Exit Sub
             End If
             oSettings.TestDirections = frm.TestDirection
@@ -2266,6 +2270,7 @@ Public Class LossTesting
                                 ' Accepting moves on to the next fibre.
                                 iResult = MsgBox(m_tester.LegacyError(1018061, 3) & vbNewLine & m_tester.LegacyError(1018061, 4), vbYesNo)
                                 If iResult <> vbYes Then
+                                    prg.Dispose()
                                     Exit Sub
                                 End If
                             End If
