@@ -92,13 +92,14 @@ Partial Public Class MeterReading
             If Not kmcMeter.LinkState Then Exit Sub
             If Not kmcMeter.AutoMeasure Then Exit Sub
             General.SetWaitCursor()
-            ' bRel is a field so that UpdateRelativeStatus can read it. It holds the mode from
+            ' bRel holds the mode from
             ' before this toggle.
             bRel = kmcMeter.RelativeMode
             kmcMeter.RelativeMode = Not (bRel)
             UpdateRelativeStatus()
             General.RestoreCursor()
         Catch ex As Exception
+            General.RestoreCursor()
             Debug.Assert(False, ex.Message)
         End Try
     End Sub
@@ -305,8 +306,8 @@ L0:
             mysheet.Range(AtCol(1) & 20).Value = ""
             mysheet.Range(AtCol(2) & 18).Value = ""
             mysheet.Range(AtCol(2) & 20).Value = ""
-            ' The units come from bRel, the mode recorded before the last relative toggle.
-            Dim Units As String = IIf(bRel, "dBr", "dBm")
+            ' The units come from the meter's current relative mode.
+            Dim Units As String = IIf(kmcMeter.RelativeMode, "dBr", "dBm")
             mysheet.Range(AtRow2u).Value = Units
             mysheet.Range(AtRow4u).Value = Units
             Exit Sub
@@ -320,7 +321,7 @@ L0:
             mysheet.Protect(Contents:=True, Scenarios:=True, UserInterfaceOnly:=True)
         Else
             m_MeterReferencePower = kmcMeter.Reference
-            txtRefDisplay = General.Application.Format(m_MeterReferencePower, "#0.00")
+            txtRefDisplay.Text = General.Application.Format(m_MeterReferencePower, "#0.00")
             mysheet.Range(UnitCell).Value = "dBr"
         End If
         ' Clears the flag set by the return-loss toggle.
