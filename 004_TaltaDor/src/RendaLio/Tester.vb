@@ -28,9 +28,13 @@ Public Class Tester
         '   True if user selected a port
         On Error GoTo ErrHandler
 
-        ' Port and speed go to GetLinkParams ByVal, so this call leaves m_MeterPort and
-        ' m_MeterSpeed unchanged. The pick is kept only in the hidden variables.
+        ' Port and speed go to GetLinkParams ByVal, so the pick is kept in the hidden
+        ' variables and read back from there into m_MeterPort and m_MeterSpeed.
         ThisWorkbook.m_PortSelected = GetLinkParams(objMeter, ThisWorkbook.m_MeterPort, ThisWorkbook.m_MeterSpeed, True)
+        If ThisWorkbook.m_PortSelected Then
+            ThisWorkbook.m_MeterPort = CInt(Val(m_Hidden.GetVariable("RS232 Port")))
+            ThisWorkbook.m_MeterSpeed = CLng(Val(m_Hidden.GetVariable("RS232 Speed")))
+        End If
         Return ThisWorkbook.m_PortSelected
 
 ErrHandler:
@@ -163,8 +167,11 @@ ErrHandler:
                         ErrLink = ThisWorkbook.m_MeterPort
                     End If
                 Catch ex As Exception
-
-                    'deliberate
+                    ThisWorkbook.m_PreviousConnectFail = True
+                    m_Connecting = False
+                    RestoreCursor()
+                    GerrorMessenger(0, 2)
+                    Return False
                 Finally
                     Try
                         RestoreCursor()
@@ -303,30 +310,32 @@ ErrHandler:
         On Error Resume Next
 
         ' Speeds are tried in the order 9600, 19200, 38400. AutoLink's result is stored as the
-        ' port without Abs.
+        ' port through Abs.
         nErr = CInt(objConn.AutoLink(Port, 9600))
 
         If Err.Number = 0 Then
             'found it
             Err.Clear()
             FindMeterSpeed = 9600
-            ThisWorkbook.m_MeterPort = nErr
+            ThisWorkbook.m_MeterPort = Math.Abs(nErr)
             Exit Function
         End If
 
+        Err.Clear()
         nErr = CInt(objConn.AutoLink(Port, 19200))
         If Err.Number = 0 Then
             Err.Clear()
             FindMeterSpeed = 19200
-            ThisWorkbook.m_MeterPort = nErr
+            ThisWorkbook.m_MeterPort = Math.Abs(nErr)
             Exit Function
         End If
 
+        Err.Clear()
         nErr = CInt(objConn.AutoLink(Port, 38400))
         If Err.Number = 0 Then
             Err.Clear()
             FindMeterSpeed = 38400
-            ThisWorkbook.m_MeterPort = nErr
+            ThisWorkbook.m_MeterPort = Math.Abs(nErr)
             Exit Function
         End If
 
@@ -657,6 +666,8 @@ ErrHandler:
         StateObj.MatchedCount = 0
         m_AutotestReceive.Matched(1) = False
         m_AutotestReceive.Matched(2) = False
+        m_AutotestReceive.WaitingForFreshRead(1) = False
+        m_AutotestReceive.WaitingForFreshRead(2) = False
         StateObj.ExpectedCount = ExpectedCount
         m_AutotestReceive.Wavelengths(1) = Wavelength1
         m_AutotestReceive.Wavelengths(2) = Wavelength2
