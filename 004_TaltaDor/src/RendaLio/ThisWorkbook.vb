@@ -19,7 +19,7 @@ Module ThisWorkbook
         End Try
     End Sub
 
-    Friend Sub Workbook_BeforeClose(ByVal Cancel As Boolean)
+    Friend Sub Workbook_BeforeClose(ByRef Cancel As Boolean)
 
         Dim cbAddin As CommandBar
 
@@ -85,6 +85,7 @@ Module ThisWorkbook
             End Try
         Next
         If i <= 0 Then Debug.WriteLine("TaltaDor Too many tries")
+        Sig.start()
         Threading.Thread.CurrentThread.Abort()
     End Sub
     Property IsSaving() As Boolean
@@ -649,7 +650,7 @@ Module ThisWorkbook
         form.Show()
 
         'diaplay toolbars based on selection
-        If m_hidden.GetVariable("Hide Excel Bars") = "True" Then
+        If m_Prefs.HideExcelBars Then
             m_tbMan.HideAllToolbars()
         Else
             m_tbMan.RestoreToolbars()
@@ -820,6 +821,7 @@ Module ThisWorkbook
             End Try
 
             tempAppl = Nothing
+            Return True
 
         Catch ex As Exception
             Debug.Assert(False, ex.Message)
