@@ -124,9 +124,12 @@ ErrorHandle:
 
 		FileNum = FreeFile
 		FileOpen(FileNum, ThisWorkbook.m_AppDirectory & "\Programs\TBstack.txt", OpenMode.Input)
-		' These two reads skip the warning line and the formula-bar line.
+		' These two reads skip the warning line and take the formula-bar flag.
 		Input(FileNum, A)
 		Input(FileNum, A)
+		On Error Resume Next
+		Application.DisplayFormulaBar = (Val(A) <> 0)
+		On Error GoTo ErrorHandle
 
 		' A name that matches no bar raises an error that jumps to ErrorHandle, so any bars listed
 		' after it are not shown.
@@ -142,7 +145,10 @@ ErrorHandle:
 		Exit Sub
 
 ErrorHandle:
-		' do nothing
+		' close the file and leave
+#If Not MULTIPLATFORM Then
+		FileClose(FileNum)
+#End If
 	End Sub
 
 	''' <summary>
