@@ -195,7 +195,7 @@ Public Class frmLabelSetup
             r = s & ";"
             sNames = m_Hidden.GetVariable("Label Layout Names")
             ' The match ignores case, and only the first occurrence is removed.
-            i = InStr(1, sNames, r, vbTextCompare)
+            i = InStr(1, ";" & sNames, ";" & r, vbTextCompare)
             If (i > 0) Then
                 sNames = Left(sNames, i - 1) & Mid(sNames, i + Len(r))
                 m_Hidden.SetVariable("Label Layout Names", sNames, True)
