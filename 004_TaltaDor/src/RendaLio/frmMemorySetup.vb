@@ -24,6 +24,7 @@ Public Class frmMemorySetup
     Public FibreStartIndex As Integer
     Public DownloadNow As Boolean
     Public DownloadDirection As Integer
+    Private m_SetupValid As Boolean
 
 #Region " WindowsForms : ------------- MultiPage Controls -------------- "
 
@@ -70,6 +71,7 @@ Public Class frmMemorySetup
     End Sub
 
     Private Sub cmdCancel_Click() Handles cmdCancel.Click
+        Canceled = True
         ' The reference is dropped before the host is asked to destroy the form.
         frmThis = Nothing
         Application.Run("DestroyForm", ModNum)
@@ -78,6 +80,7 @@ Public Class frmMemorySetup
     Private Sub cmdOK_Click() Handles cmdOK.Click
 
         PrepareDownload()
+        If Not m_SetupValid Then Exit Sub
 
         Canceled = False
 
@@ -89,6 +92,7 @@ Public Class frmMemorySetup
 
     Private Sub PrepareDownload()
 
+        m_SetupValid = False
         Try
             Dim LastIdxUsed As Integer
             Dim MatchCount As Integer
@@ -135,9 +139,14 @@ Public Class frmMemorySetup
                 Exit Sub
             End If
 
+            m_SetupValid = True
+
         Catch ex As Exception
-            ' Any exception is reported only through Debug.Assert, which does nothing outside a
-            ' debug build.
+            ' Any exception is shown as an error and also passed to Debug.Assert.
+            GtextMessenger(MessageLevel.mlError, _
+                            5, _
+                            ex.Message, _
+                            "")
             Debug.Assert(False, ex.Message)
         End Try
 
