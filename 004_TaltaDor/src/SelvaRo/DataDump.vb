@@ -131,7 +131,7 @@ Public Class DataDump
 
         Dim k As Integer
 
-        ' Any exception ends the dump silently, and the rows already written stay on the sheet.
+        ' Any exception ends the dump with a message, and the rows already written stay on the sheet.
         Try
 
             p = m_Meter.MemCount
@@ -154,6 +154,7 @@ Public Class DataDump
             Next k
 
         Catch e2 As Exception
+            MsgBox(e2.Message)
 
 
         End Try
@@ -255,8 +256,9 @@ Public Class DataDump
             Try
                 button = myTB.Controls.Item(tbname)
             Catch ex As ArgumentException
+                button = Nothing
             End Try
-            button.Delete()
+            If button IsNot Nothing Then button.Delete()
 
 
             tbname = locRM.GetString("DataDumpToolbar3")
@@ -265,8 +267,9 @@ Public Class DataDump
                 button = myTB.Controls.Item(tbname)
 
             Catch ex As ArgumentException
+                button = Nothing
             End Try
-            button.Delete()
+            If button IsNot Nothing Then button.Delete()
 
 
             tbname = ""
