@@ -137,6 +137,7 @@ Public Class FileLogger
             m_StartRec.Version = "KI-Log 2.0"
             m_StartRec.LogDate = Format(Today(), "dd-MMM-yyyy")
             m_StartRec.Lambda = CType(WaveLength, String)
+            m_Count = 0
             m_StartRec.Count = CType(0, String)
             m_StartRec.EOL1 = vbCrLf
             m_StartRec.EOL2 = vbCrLf
@@ -150,6 +151,7 @@ Public Class FileLogger
             If LenDesc < 80 Then Description = Description & Space(CInt(80 - LenDesc))
             m_StartRec.Description = Description
 
+            If m_Open Then FileClose(m_File)
             m_File = FreeFile() ' Get unused file number.
             ' Opening in Output mode first creates the file, or empties an existing one, so
             ' records from an earlier log cannot remain behind the new header.
@@ -250,6 +252,7 @@ Public Class FileLogger
 
         Try
             ReOpenLog = 0
+            If m_Open Then FileClose(m_File)
             m_Open = False
             m_File = FreeFile() ' Get unused file number.
             FileOpen(m_File, strFile, OpenMode.Random, OpenAccess.Read)
@@ -264,7 +267,10 @@ Public Class FileLogger
             ' Style 1 shows OK and Cancel, and 1 is the OK result. Cancel returns 0 and leaves the
             ' public fields unchanged.
             lngNumber = MsgBox(Trim(Left(m_StartRec.Description, 78)) & vbCrLf & TaltaDor.ThisWorkbook.m_tester.LegacyError(1013041, 2) & m_StartRec.LogDate & TaltaDor.ThisWorkbook.m_tester.LegacyError(1013041, 3) & m_StartRec.Count, 1, TaltaDor.ThisWorkbook.m_tester.LegacyError(1013041, 4) & strFile)
-            If lngNumber <> 1 Then Exit Function
+            If lngNumber <> 1 Then
+                FileClose(m_File)
+                Exit Function
+            End If
 
             WaveLength = CType(Val(m_StartRec.Lambda), Integer)
             LogDate = Trim(m_StartRec.LogDate)
