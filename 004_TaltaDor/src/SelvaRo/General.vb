@@ -697,9 +697,9 @@ Partial Module General
                 For j = 1 To 200
                     sItem = wb.Worksheets(i).range("A" & j).value
                     ' Matches "No" anywhere in the cell text, within the first 200 rows of column
-                    ' A. The scan carries on after a match, so a later matching row replaces the
-                    ' earlier count and layout.
-                    If InStr(sItem, "No") > 0 Then
+                    ' A. Once a sheet's headings have all been found, later matching rows are
+                    ' ignored, so they cannot replace that count and layout.
+                    If ws Is Nothing AndAlso InStr(sItem, "No") > 0 Then
                         StdLayout.HeadRow = j
                         StdLayout.Num = 1
                         sHdr = CheckInStdHeadersNoXML(wb.Worksheets(i), StdLayout.HeadRow)
@@ -711,7 +711,7 @@ Partial Module General
                         ' Counts the consecutive numeric cells below the heading. A heading in row
                         ' 3 with numbers in rows 4 to 9 and text or a blank in row 10 gives
                         ' iStdCnt = 10 - 3 - 1 = 6.
-                        For k = j + 1 To 200 - j
+                        For k = j + 1 To ws.Rows.Count
                             If Not IsNumeric(ws.Range("A" & k).Value) Then
                                 'this iStdCnt is a count
                                 iStdCnt = k - j - 1
