@@ -66,7 +66,7 @@ Public Class GlobalRunOnce
             Case "CHS"
                 MsgBox("请选择一个 工具, Addins - Renvirix 要求") 'China
             Case "CHT"
-                MsgBox("請選擇一個 Tools, Addins 需要") 'Taiwan
+                MsgBox("請選擇一個 Tools, Addins - Renvirix 需要") 'Taiwan
             Case "ELL"
                 MsgBox("Επιλέξτε έναν Tools, Addins - Renvirix Απαιτούμενος") 'Greece
             Case "JPN"
