@@ -1366,7 +1366,7 @@ Public Class LiveData
     Public Sub Dispatch(ByVal CtrlName As String)
         ' Blocks dispatch of sheet events while the command edits cells.
         DoNotRespond = True                                 ' prevent multiple entrance
-
+        Try
         Select Case CtrlName
             ' A literal command name, not a menu caption.
             Case "UpDateSheetOnConnect"
@@ -1436,8 +1436,9 @@ Public Class LiveData
             Case ctlToolbar.GetString("ClearMenuItem5.Text")                        '09.09.2010
                 m_LiveDataCells.Dispatch(LDcmd.BtoAData)
         End Select
-
+        Finally
         DoNotRespond = False
+        End Try
     End Sub
 
     Private Sub SetTerminalIdNames()
@@ -1568,9 +1569,9 @@ Public Class LiveData
             ldt = sTimeTag(iTimeTagCnt - 3)
             ' Seconds are built from the hour, minute and second fields only, so the date is not
             ' used. If this block fails, avg stays 0, and 0 is still written.
-            avg = CDbl(Format(ldt, "hh")) * 3600 + CDbl(Format(ldt, "mm")) * 60 + CDbl(Format(ldt, "ss"))
+            avg = CDbl(Format(ldt, "HH")) * 3600 + CDbl(Format(ldt, "mm")) * 60 + CDbl(Format(ldt, "ss"))
             ldt = sTimeTag(iTimeTagCnt - iCnt - 3)
-            avg -= CDbl(Format(ldt, "hh")) * 3600 + CDbl(Format(ldt, "mm")) * 60 + CDbl(Format(ldt, "ss"))
+            avg -= CDbl(Format(ldt, "HH")) * 3600 + CDbl(Format(ldt, "mm")) * 60 + CDbl(Format(ldt, "ss"))
             avg = avg / iCnt
         Catch ex As Exception
 
@@ -1862,14 +1863,14 @@ Done:
         ReDim ReportLogParas.Wavelength(4), ReportLogParas.PassFail.WL(4)
         CheckInReportParas = ""
         line = LineInput(iLogFile)
-        ' Without this header nothing is read and an empty string is returned.
+        ' Without this header nothing is read and the unexpected line is returned.
         If InStr(line, "KITS Report Data Log 4.10", CompareMethod.Binary) > 0 Then      'V1.00.2362
             Try
                 line = LineInput(iLogFile)                                                                  ' Job Details
                 line = LineInput(iLogFile)
 
-                ' A missing section header ends reading through Terminate, which returns an empty
-                ' string.
+                ' A missing section header ends reading through Terminate, which returns the
+                ' unexpected line.
                 If InStr(line, "[Project Data]", CompareMethod.Binary) <= 0 Then GoTo Terminate
                 ReportLogParas.JobDetail.JobNo = CStr(CheckinLine(iLogFile, "Job No", 1))
                 ReportLogParas.JobDetail.Project = CStr(CheckinLine(iLogFile, "Project", 1))
@@ -1998,8 +1999,10 @@ LoadAllWL:
                 ErrorMsg &= "[Implicit Params], "
             End Try
             CheckInReportParas = ErrorMsg
+            Exit Function
         End If
 Terminate:
+        CheckInReportParas = ErrorMsg & "[" & line & "]"
     End Function
 
     'Called when loading or merging
@@ -2074,8 +2077,12 @@ Terminate:
                     End If
                     'chan link has now been used to set pass fail alarm formula.
                 End If
-                ' Replaces the whole pass/fail block with the report's values.
+                ' Replaces the pass/fail block with the report's values, keeping the change flags.
+                Dim bWLChanged As Boolean = ThisWorkbook.m_Settings.PassFail.WavelengthsChanged
+                Dim bFmChanged As Boolean = ThisWorkbook.m_Settings.PassFail.FormulaChanged
                 ThisWorkbook.m_Settings.PassFail = ReportLogParas.PassFail  'un-validate 11.09.09
+                ThisWorkbook.m_Settings.PassFail.WavelengthsChanged = bWLChanged
+                ThisWorkbook.m_Settings.PassFail.FormulaChanged = bFmChanged
                 'wavelength values V1.00.4040 one again. reset above again.
                 For i = 0 To ThisWorkbook.m_Settings.NumOfWavelength - 1
                     ThisWorkbook.m_Settings.Wavelength(i) = ReportLogParas.Wavelength(i)
