@@ -80,6 +80,9 @@ Partial Public Class LiveDatacells
                     .MeterSN = m_LDSheet.XmlMapQuery(strPath & "Meter_x0020_SN")
                     .CalYN = m_LDSheet.XmlMapQuery(strPath & "Cal_x0020_YN")
                     .OperatorName = m_LDSheet.XmlMapQuery(strPath & "Operator_x0020_Name")
+                    If .TerminalName Is Nothing OrElse .SheathID Is Nothing OrElse .SourceType Is Nothing OrElse _
+                        .SourceSN Is Nothing OrElse .MeterType Is Nothing OrElse .MeterSN Is Nothing OrElse _
+                        .CalYN Is Nothing OrElse .OperatorName Is Nothing Then strCell += "A Terminal, "
                 End With
             Catch ex As NullReferenceException
                 strCell += "A Terminal, "
@@ -96,6 +99,9 @@ Partial Public Class LiveDatacells
                     .MeterSN = m_LDSheet.XmlMapQuery(strPath & "Meter_x0020_SN")
                     .CalYN = m_LDSheet.XmlMapQuery(strPath & "Cal_x0020_YN")
                     .OperatorName = m_LDSheet.XmlMapQuery(strPath & "Operator_x0020_Name")
+                    If .TerminalName Is Nothing OrElse .SheathID Is Nothing OrElse .SourceType Is Nothing OrElse _
+                        .SourceSN Is Nothing OrElse .MeterType Is Nothing OrElse .MeterSN Is Nothing OrElse _
+                        .CalYN Is Nothing OrElse .OperatorName Is Nothing Then strCell += "B Terminal, "
                 End With
             Catch ex As NullReferenceException
                 strCell += "B Terminal, "
@@ -144,9 +150,9 @@ Partial Public Class LiveDatacells
                 Next
             Catch ex As Exception
                 ' indx is zero-based while the XML paths count from 1, so a failure reading
-                ' PassFail_x0020_Formula3 is reported with 2. Formulas before the failing one keep
+                ' PassFail_x0020_Formula3 is reported with indx + 1, which is 3. Formulas before the failing one keep
                 ' their new cells, and the rest are not read.
-                strCell &= "Pass Fail Formila" & CStr(indx) & ", "
+                strCell &= "Pass Fail Formila" & CStr(indx + 1) & ", "
             End Try
 
             If Not StatAnalysisRange() Then strCell &= "Stat Analysis, "
