@@ -296,7 +296,7 @@ Partial Public Class LiveDatacells
         ' The tenth field is everything after the ninth comma up to the end of the line.
         iStrPos2 = Len(sStr)
         If iStrPos2 > iStrPos1 Then
-            sItems(9) = Trim(Right(sStr, iStrPos2 - iStrPos1 - 1))
+            sItems(9) = Trim(Right(sStr, iStrPos2 - iStrPos1))
         Else
             sItems(9) = ""
         End If
