@@ -135,7 +135,10 @@ Partial Public Class LiveDatacells
             End If
 
             'If the entire sheet being rebuilt (Fibre Count and Wavelengths change) skip the copy.
-            If StartFibre = 1 And NumFibre = 1 Then GoTo Exit1
+            If StartFibre = 1 And NumFibre = 1 Then
+                FibreEndOffset = m_Settings.NumOfWavelength
+                GoTo Exit1
+            End If
 
             'Else - copy the first block, and insert to paste using ranges
             m_LDSheet.Rows(CStr(m_DataRow) & ":" & CStr(m_DataRow + m_Settings.NumOfWavelength - 1)).EntireRow.copy()
@@ -264,6 +267,10 @@ Exit1:
             Dim kmemlocaltype As Integer = m_memlocal.GetType
             
             count = m_memlocal.GetCount()
+            If count = 0 Then
+                MemFillDataCells = True
+                Exit Function
+            End If
 
             For i = 0 To count - 1
                 Wave = m_memlocal.GetWavelength(i)
@@ -397,6 +404,7 @@ Exit1:
             Next i
             MemFillDataCells = True
         Catch e As Exception
+            KitsApplication.EnableEvents = True 'Start events again
             ' Only the first error is reported, so repeated failures across a download raise one
             ' message.
             If bFirstError Then GerrorMessenger(ModNum, 10, e.Message)
