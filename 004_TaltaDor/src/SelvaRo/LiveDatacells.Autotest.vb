@@ -182,7 +182,7 @@ Partial Public Class LiveDatacells
             If ThisWorkbook.m_tester.netMeter.Hold Then
                 If ThisWorkbook.m_Settings.EnableRemoteHold Then
                     frmp = New frmOnHold
-                    frmp.Show()
+                    frmp.ShowDialog()
                     System.Windows.Forms.Application.DoEvents()
                     'Wait for the operator to acknowledge the popup form.
                     If frmp.DialogResult = DialogResult.Cancel Then
@@ -262,7 +262,7 @@ Partial Public Class LiveDatacells
             If ThisWorkbook.m_tester.netMeter.Hold Then
                 If ThisWorkbook.m_Settings.EnableRemoteHold Then
                     frmp = New frmOnHold
-                    frmp.Show()
+                    frmp.ShowDialog()
                     System.Windows.Forms.Application.DoEvents()
                     'Wait for the operator to acknowledge the popup form.
                     If frmp.DialogResult = DialogResult.Cancel Then
@@ -356,6 +356,7 @@ Partial Public Class LiveDatacells
 
         Catch e As Exception
             GerrorMessenger(ModNum, 36, e.Message)
+            Exit Sub
         End Try
 
         If Overwrite = 2 Then Exit Sub ' Cancel the Milior data capture
