@@ -56,7 +56,7 @@ Partial Public Class LiveDatacells
                 ' The old value is read before it is overwritten, so a row that already had a
                 ' stamp can be flagged as retested.
                 strTestedCell = .Value
-                .Value = Format(Now, "yyMMdd") + "/" + Format(Now, "hh:mm:ss")
+                .Value = Format(Now, "yyMMdd") + "/" + Format(Now, "HH:mm:ss")
                 If (iOverWrite = 1) And (strTestedCell <> "") Then
                     .Interior.ColorIndex = LDRetestedColor
                     .ClearComments()
