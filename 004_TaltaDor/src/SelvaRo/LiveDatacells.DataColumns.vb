@@ -153,6 +153,7 @@ Partial Public Class LiveDatacells
         Catch ex As System.Exception
 
         Finally
+            General.KitsApplication.EnableEvents = True
             netMemoryCell = Nothing
         End Try
 
@@ -199,9 +200,9 @@ Partial Public Class LiveDatacells
         Catch ex As Exception
             LorraTra.General.GerrorMessenger(ModNum, 11, ex.Message)
         End Try
-        ' The return-loss column is picked from the same loss-direction digit k, not from the tens
-        ' digit; for both directions ReturnLossA is summarised.
-        Select Case k
+        ' The return-loss column is picked from the tens digit of TestDirections; for both
+        ' directions ReturnLossA is summarised.
+        Select Case ThisWorkbook.m_Settings.TestDirections \ 10
             Case 1 ' return LossA
                 t = ReturnLossA
             Case 2 'return LossB
