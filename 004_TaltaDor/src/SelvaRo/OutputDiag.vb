@@ -65,7 +65,9 @@ Public Class OutputDiag
     Private varFile As Object
 
     Public Overridable Sub Dispose()
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(varFile)
+        If varFile IsNot Nothing Then
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(varFile)
+        End If
         GC.Collect()
     End Sub
 
