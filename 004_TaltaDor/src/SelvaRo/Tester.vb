@@ -340,6 +340,7 @@ Public Class Tester
         Dim NumRead As Integer
         Dim Start As Date
         Dim StartSeconds As Integer
+        Dim Deadline As Date
         Dim ProgressFrm As LorraTra.frmProgress = Nothing
         Dim strMsg As String
 
@@ -360,6 +361,7 @@ Public Class Tester
             ' StartSeconds is the deadline as seconds since midnight plus AutotestWait. For
             ' example, a start at 10:15:30 with a wait of 20 gives (10*60+15)*60+30+20 = 36950.
             StartSeconds = CInt(((CDbl(Format(Start, "HH")) * 60) + CDbl(Format(Start, "mm"))) * 60 + CDbl(Format(Start, "ss")) + ThisWorkbook.m_Prefs.AutotestWait)
+            Deadline = Start.AddSeconds(CDbl(ThisWorkbook.m_Prefs.AutotestWait))
 
             Do
                 AT = netMeter.AutoTestData
@@ -390,10 +392,9 @@ Public Class Tester
                 If NumRead = ThisWorkbook.m_Settings.NumOfWavelength Then Exit Do
                 Start = Now()
 
-                ' The current time is turned into seconds since midnight the same way and checked
-                ' against the deadline. Polling stops once it passes, even if some wavelengths
-                ' were never read.
-                If (((CDbl(Format(Start, "HH")) * 60) + CDbl(Format(Start, "mm"))) * 60) + CDbl(Format(Start, "ss")) > StartSeconds Then Exit Do
+                ' The current date and time are checked against the deadline. Polling stops once
+                ' it passes, even if some wavelengths were never read.
+                If Start > Deadline Then Exit Do
                 Thread.Sleep(2000)
             Loop
         Catch oEx As Exception
@@ -425,7 +426,7 @@ Public Class Tester
         'it is only sensible, if you want to search again for a real meter, 
         'then unlink from a fake meter, if it does exist.
         Try
-            netMeter.Unlink()
+            If Not netMeter Is Nothing Then netMeter.Unlink()
 
             If netMeter Is Nothing Then
                 netMeter = New kits.netMeter
