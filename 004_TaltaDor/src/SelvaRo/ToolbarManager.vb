@@ -526,7 +526,12 @@ Public Class ToolbarManager
         Next
 
         ' Try and delete all KIT buttons from the top
-        kbar = KitsApplication.CommandBars(TOOLBAR_NAME)
+        Try
+            kbar = KitsApplication.CommandBars(TOOLBAR_NAME)
+        Catch ex As Exception
+            ' When there is no commandbar
+            kbar = Nothing
+        End Try
         If kbar Is Nothing Then Exit Sub
         ' The loop stops at 2 so control 1, the menu, is kept. It runs downward so each deletion
         ' does not renumber the controls still to be visited.
