@@ -705,6 +705,7 @@ Public Class UIManager
                 theming.Dispose()
             End If
             Call RestoreCursor()
+            UIFormProgress.Hide()
         End Try
     End Function
 
@@ -735,7 +736,7 @@ Public Class UIManager
                 i = i + 1
             Next
 
-            objNewReport.SetShtNames(sFName, KitsWorkbook.Worksheets.Count)
+            objNewReport.SetShtNames(sFName, i)
             objNewReport.Show()
             Application.DoEvents()
 
