@@ -52,7 +52,7 @@ Public Class frmLabelSetup
     ''' Sets the step for the pitch and size spin buttons: 1 when fine tuning is checked, otherwise
     ''' 25.
     ''' </summary>
-    Private Sub chkFineTuning2_Click()
+    Private Sub chkFineTuning2_Click() Handles chkFineTuning2.Click
         If chkFineTuning2.Value = True Then
             spbPitchH.SmallChange = 1
             spbPitchV.SmallChange = 1
@@ -67,7 +67,7 @@ Public Class frmLabelSetup
     End Sub
 
     'Set spin button increments
-    Private Sub chkFineTuning_Click()
+    Private Sub chkFineTuning_Click() Handles chkFineTuning.Click
         If chkFineTuning.Value = True Then
             spbTopMargin.SmallChange = 1
             spbSideMargin.SmallChange = 1
@@ -82,7 +82,7 @@ Public Class frmLabelSetup
     ''' writes the whole string back. The key comes from the current item name. If any step throws,
     ''' nothing is written and the error is dropped.
     ''' </summary>
-    Private Sub chkNewLine_Click()
+    Private Sub chkNewLine_Click() Handles chkNewLine.Click
         Dim udtEnvStr As Interop.MIDRIVESLib.EnvString
         Try
             udtEnvStr = New Interop.MIDRIVESLib.EnvString
@@ -97,7 +97,7 @@ Public Class frmLabelSetup
     ''' <summary>
     ''' Same read-update-write as chkNewLine_Click, but for the Print entry.
     ''' </summary>
-    Private Sub chkPrintable_Click()
+    Private Sub chkPrintable_Click() Handles chkPrintable.Click
         Dim udtEnvStr As Interop.MIDRIVESLib.EnvString
         Try
             udtEnvStr = New Interop.MIDRIVESLib.EnvString
@@ -114,7 +114,7 @@ Public Class frmLabelSetup
     ''' CurrentLayout is assigned before any store call, so it changes even if a later write throws.
     ''' Canceled is cleared only after every write succeeds.
     ''' </summary>
-    Private Sub cmdApply_Click()
+    Private Sub cmdApply_Click() Handles cmdApply.Click
         Dim udtEnvStr As Interop.MIDRIVESLib.EnvString
         Try
             CurrentLayout = Trim(cboPaperTypes.Value)
@@ -143,7 +143,7 @@ Public Class frmLabelSetup
     ''' <summary>
     ''' The form reference is released before the workbook macro destroys the form.
     ''' </summary>
-    Private Sub cmdClose_Click()
+    Private Sub cmdClose_Click() Handles cmdClose.Click
         Me.frmThis = Nothing
         Application.Run("DestroyForm", Me.ModNum)
     End Sub
@@ -151,7 +151,7 @@ Public Class frmLabelSetup
     ''' <summary>
     ''' Keeps the text box showing the spin button's value.
     ''' </summary>
-    Private Sub spbLabelsPerRow_Change()
+    Private Sub spbLabelsPerRow_Change() Handles spbLabelsPerRow.Change
         Me.txtLabelsPerRow.Value = Me.spbLabelsPerRow.Value
     End Sub
 
@@ -160,7 +160,7 @@ Public Class frmLabelSetup
     ''' match is cut out. For example, deleting "A4" from "A4;Letter;" finds "A4;" at position 1 and
     ''' leaves "Letter;".
     ''' </summary>
-    Private Sub cmdDelete_Click()
+    Private Sub cmdDelete_Click() Handles cmdDelete.Click
         Dim i As Integer
         Dim s As String
         Dim v As String
@@ -169,7 +169,7 @@ Public Class frmLabelSetup
             s = cboPaperTypes.Value
             v = s & ";"
             vv = hidden.GetVariable("Label Layout Names")
-            i = InStr(1, vv, v, vbTextCompare)
+            i = InStr(1, ";" & vv, ";" & v, vbTextCompare)
             If i > 0 Then
                 vv = Left(vv, i - 1) & Mid(vv, i + Len(v))
                 hidden.SetVariable("Label Layout Names", vv, True)
