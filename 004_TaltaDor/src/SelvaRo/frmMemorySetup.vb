@@ -20,6 +20,7 @@ Public Class frmMemorySetup
     Public FibreStartIndex As Integer
     Public DownloadNow As Boolean
     Public DownloadDirection As Integer
+    Private DownloadReady As Boolean    ' True only when PrepareDownload accepted the settings
 
     Private WithEvents frmThis As MSForms.UserForm
     Private WithEvents cmdOK As MSForms.CommandButton
@@ -64,6 +65,7 @@ Public Class frmMemorySetup
 
     Private Sub cmdOK_Click() Handles cmdOK.Click
         PrepareDownload()
+        If Not DownloadReady Then Return
 
         Canceled = False    ' because several dialog entries are calculated in LoadMemoryTable
         DownloadNow = True     ' Memory table display only when false
@@ -72,6 +74,7 @@ Public Class frmMemorySetup
     End Sub
 
     Private Sub PrepareDownload()
+        DownloadReady = False
         Try
 
             ' Specimen identification
@@ -107,8 +110,9 @@ Public Class frmMemorySetup
                 Return
             End If
 
+            DownloadReady = True
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
     End Sub
 
