@@ -327,7 +327,7 @@ Partial Public Class DataLogging      ' Attached to WorkSheet called "DataLoggin
             nCurrentIndex += 1
 
             ' The reading is stored rounded to two decimal places.
-            mysheet.Range(LogPointDataCol & nCurrentRow).Value = Format(DataPoint, "#.##")
+            mysheet.Range(LogPointDataCol & nCurrentRow).Value = Format(DataPoint, "0.##")
             ' Column G adds the reference in F16 back onto the logged value in column D. F14 and
             ' F15 are built from G14 and G15, so this formula and the statistics formulas in
             ' UpdateStatistics must be changed together.
