@@ -836,8 +836,8 @@ Module General
         Try
             sError = "No, "
             For i = 1 To wb.Worksheets.Count
-                ' The scan goes on after a match, so a later row or sheet containing "No" repeats
-                ' the detection and replaces the earlier result.
+                ' The scan stops at the first match whose headers pass the check, so a later row or
+                ' sheet containing "No" does not replace that result.
                 For j = LTDefaultRows To 200
                     sKeyword = wb.Worksheets(i).range("A" & CStr(j)).value
                     If InStr(sKeyword, "No") > 0 Then
@@ -849,7 +849,7 @@ Module General
                         If sError <> "" Then Exit For
                         wsWorksheet = wb.Worksheets(i)
 
-                        For k = j + 1 To (200 - j)
+                        For k = j + 1 To 201
                             'get all standards from A (Num) to 200 row
                             If Not IsNumeric(wsWorksheet.range("A" & CStr(k)).value) Then
                                 ' Example: header on row 3, numbers in A4 to A8, and text in A9.
@@ -866,9 +866,11 @@ Module General
                             ' below.
                             ReDim aStandardSet(iBaseCount + k).WavelengLoss(4)
                         Next
+                        Exit For
                     End If
 
                 Next
+                If Not wsWorksheet Is Nothing Then Exit For
             Next
             'no rows found
             If wsWorksheet Is Nothing Or iStdCount < 2 Then
@@ -1174,8 +1176,9 @@ Module General
             RegKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Contoso", True)
             If RegKey Is Nothing Then
                 Dim sPath As String = "Software\Contoso"
-                My.Computer.Registry.CurrentUser.CreateSubKey(sPath)
+                RegKey = My.Computer.Registry.CurrentUser.CreateSubKey(sPath)
             End If
+            If RegKey IsNot Nothing Then RegKey.Close()
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Contoso", sKey, sValue)
         Catch ex As Exception
         End Try
