@@ -111,9 +111,9 @@ Public Class GlobalSupport
                 For p = 0 To iPrecision - 1
                     sNum = sNum & "0"
                 Next p
-                ' Builds a mask such as "0.00", so Num(3.14159, 2) gives "3.14" with the culture's
+                ' Builds a mask such as "0.00", so Num(3.14159, 2) gives "3.14" with the configured
                 ' separator.
-                sFmt = Format(dValue, "0." & sNum)
+                sFmt = Replace(Format(dValue, "0." & sNum), System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator, sDecimal)
             End If
             Num = sFmt
         End Get
