@@ -306,7 +306,7 @@ Public Class LabelPrinting
                 strCell = Chr(66 + 2 * (i - 1))
                 strWidth = strCell & ":" & strCell
                 'UPGRADE_WARNING: Couldn't resolve default property of object mysheet.Columns(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-                mysheet.Columns(strWidth).ColumnWidth = ratio * IIf(m_Width <= 0, -1, m_Width)
+                mysheet.Columns(strWidth).ColumnWidth = ratio * IIf(m_Width <= 0, 0, m_Width)
                 strCell = Chr(67 + 2 * (i - 1))
                 strWidth = strCell & ":" & strCell
                 'UPGRADE_WARNING: Couldn't resolve default property of object mysheet.Columns(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
@@ -853,6 +853,7 @@ Public Class LabelPrinting
         FileNum = FreeFile()
         'UPGRADE_WARNING: Empty Command... statement is removed. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="44046A63-069C-45E9-8289-B2425DC7ED9D"'
         'UPGRADE_WARNING: Couldn't resolve default property of object FileNum. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
+        If Not System.IO.File.Exists(m_AppDirectory & "\Programs\LBFormats.txt") Then Exit Sub
         FileOpen(FileNum, m_AppDirectory & "\Programs\LBFormats.txt", OpenMode.Input, OpenAccess.Read, OpenShare.Default, -1)
         If Err.Number <> 0 Then
             Exit Sub
