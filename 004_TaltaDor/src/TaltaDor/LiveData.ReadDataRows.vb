@@ -407,6 +407,7 @@ Partial Public Class LiveData
                     ' the merged values.
                     m_LiveDataCells.RecalcMinMaxLoss()
                 Else
+                    MergeReportData = sError & "[Test Data], "
                     Exit Function
                 End If
             Catch ex As Exception
@@ -422,7 +423,7 @@ Partial Public Class LiveData
                     ' Tested cells are recoloured only when the end marker is found.
                     m_LiveDataCells.UpdateTestedCellColor()
                 Else
-                    Exit Function
+                    sError = sError & "[End], "
                 End If
             Catch ex As Exception
                 sError = sError & "[End], "
