@@ -165,7 +165,11 @@ Partial Public Class LiveData
             WelsaNix.General.GerrorMessenger(ModNum, 7, ex.Message)
         End Try
 
-        popMenuBar = General.KitsApplication.CommandBars(General.TOOLBAR_NAME)
+        Try
+            popMenuBar = General.KitsApplication.CommandBars(General.TOOLBAR_NAME)
+        Catch ex As Exception
+            popMenuBar = Nothing
+        End Try
 
         ' When there is no toolbar of that name, nothing is cleared or added.
         If popMenuBar Is Nothing Then Exit Sub
