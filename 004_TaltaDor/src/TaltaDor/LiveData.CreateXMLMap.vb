@@ -292,6 +292,7 @@ Partial Public Class LiveData
                 ' section message below from repeating them.
                 GerrorMessenger(ModNum, 27, ex.Message & vbLf & vbLf & ErrorReturn)
                 ErrorReturn = ""
+                Return ret
             End Try
             ' Each section has its own Try, so one failing section does not stop the others.
             ' ErrorReturn ends up as a comma-separated list of the sections that failed. A section
