@@ -291,7 +291,7 @@ Partial Public Class LiveData
       m_LiveDataCells.LDSetFibreLength()
       m_LiveDataCells.LDSetNSandNC()
     Catch e As Exception
-      GerrorMessenger(ModNum, m_MeasRow, e.Message)
+      GerrorMessenger(ModNum, 32, e.Message)
     End Try
   End Sub
 
@@ -337,7 +337,7 @@ Partial Public Class LiveData
         End If
       End If
     Catch e As Exception
-
+      MsgBox(e.Message, MsgBoxStyle.Critical)
     Finally
       dlgsetting = Nothing
     End Try
@@ -372,7 +372,7 @@ Partial Public Class LiveData
       seconds = seconds - (CDbl(Format(sTime, "HH")) * 3600 + CDbl(Format(sTime, "mm")) * 60 + CDbl(Format(sTime, "ss")))
       seconds = seconds / iCnt
     Catch ex As Exception
-
+      seconds = 0
     End Try
     WriteLine(fileNum, "Average time to download data for 1 fibre is " & Format(seconds, "#.##") & " seconds")
     FileClose(fileNum)
