@@ -80,8 +80,9 @@ Partial Public Class LiveData
                 ' Despite its name, this holds a row count: extra fibres times wavelengths.
                 LastCol = (FibreStartIndex + FibreCount - 1 - ThisWorkbook.m_CableDetails.FibreCount) * ThisWorkbook.m_Settings.NumOfWavelength
                 mysheet.Rows(Lastrow & ":" & Lastrow + LastCol - 1).EntireRow.Insert()
+                Dim RebuildStart As Integer = Math.Min(FibreStartIndex, ThisWorkbook.m_CableDetails.FibreCount + 1)
                 ThisWorkbook.m_CableDetails.FibreCount = FibreStartIndex + FibreCount - 1
-                m_LiveDataCells.LDRebuildDataRows(ThisWorkbook.m_CableDetails.FibreCount - FibreCount + 1, FibreCount)
+                m_LiveDataCells.LDRebuildDataRows(RebuildStart, ThisWorkbook.m_CableDetails.FibreCount - RebuildStart + 1)
             End If
         Catch ex As Exception
             GerrorMessenger(ModNum, 34, ex.Message)
@@ -160,7 +161,7 @@ Partial Public Class LiveData
         ' the loop covers only the fibres already on the sheet. With 12 fibres on the sheet,
         ' position 10 and 6 requested, 3 overflow, so the sum starts at 30 and 3 fibres are
         ' checked.
-        ReDoFibres = FibreStartIndex + FibreCount - ThisWorkbook.m_CableDetails.FibreCount - 1
+        ReDoFibres = Math.Min(FibreCount, FibreStartIndex + FibreCount - ThisWorkbook.m_CableDetails.FibreCount - 1)
         If ReDoFibres > 0 Then
             UsedFibresSum = ReDoFibres * 10
             FibreCount = FibreCount - ReDoFibres
@@ -257,9 +258,8 @@ Partial Public Class LiveData
             sLine = LineInput(iLogFile)
             sLine = LineInput(iLogFile)
             ' Each section reads two lines, and only the second is checked for the header. When
-            ' the header is missing, GoTo Incomplete skips all later sections. The function then
-            ' returns the empty string set at the top, so names already collected in the missing
-            ' list are not returned.
+            ' the header is missing, its name is added to the missing list and GoTo Incomplete
+            ' skips all later sections.
             If InStr(sLine, "[Project Data]") > 0 Then
                 ReportLogParas.JobDetail.JobNo = CheckinLine(iLogFile, "Job No", 1)
                 ReportLogParas.JobDetail.Project = CheckinLine(iLogFile, "Project", 1)
@@ -272,7 +272,7 @@ Partial Public Class LiveData
                 ' ChannLink must be read before this line because the enum is derived from it.
                 ReportLogParas.PassFail.ChanLinkTest = m_LiveDataCells.ChanLinkEnum(ReportLogParas.JobDetail.ChannLink)
 
-            Else : GoTo Incomplete
+            Else : sListOfMissingIDs = sListOfMissingIDs & "[Project Data], " : GoTo Incomplete
             End If
 
         Catch ex As Exception
@@ -293,7 +293,7 @@ Partial Public Class LiveData
                 ReportLogParas.JobDetail.TerminalA.MeterType = CheckinLine(iLogFile, "Meter Type", 1)
                 ReportLogParas.JobDetail.TerminalA.MeterSN = CheckinLine(iLogFile, "Meter SN", 1)
                 ReportLogParas.JobDetail.TerminalA.CalYN = CheckinLine(iLogFile, "CAL Y/N", 1)
-            Else : GoTo Incomplete
+            Else : sListOfMissingIDs = sListOfMissingIDs & "[A Terminal], " : GoTo Incomplete
             End If
         Catch ex As Exception
             sListOfMissingIDs = sListOfMissingIDs & "[A Terminal], "
@@ -312,7 +312,7 @@ Partial Public Class LiveData
                 ReportLogParas.JobDetail.TerminalB.MeterSN = CheckinLine(iLogFile, "Meter SN", 1)
                 ReportLogParas.JobDetail.TerminalB.CalYN = CheckinLine(iLogFile, "CAL Y/N", 1)
 
-            Else : GoTo Incomplete
+            Else : sListOfMissingIDs = sListOfMissingIDs & "[B Terminal], " : GoTo Incomplete
             End If
         Catch ex As Exception
             sListOfMissingIDs = sListOfMissingIDs & "[B Terminal], "
@@ -333,7 +333,7 @@ Partial Public Class LiveData
                 Else
                     ReportLogParas.CableDetail.FibreIDConsecutive = False
                 End If
-            Else : GoTo Incomplete
+            Else : sListOfMissingIDs = sListOfMissingIDs & "[Formula Data], " : GoTo Incomplete
             End If
             'fiber type and name
             ReportLogParas.CableDetail.FibreType = CheckinLine(iLogFile, "Fiber Type", 1)
@@ -409,14 +409,14 @@ Partial Public Class LiveData
                 ReportLogParas.TestDirections = CheckinLine(iLogFile, "Test Directions", 2)
                 ReportLogParas.MeterConnections = CheckinLine(iLogFile, "Meter Connections", 2)
                 ReportLogParas.NumCharDisplay = CheckinLine(iLogFile, "Num Char Display", 2)
-            Else : GoTo Incomplete
+            Else : sListOfMissingIDs = sListOfMissingIDs & "[Implicit Params], " : GoTo Incomplete
             End If
         Catch ex As Exception
             sListOfMissingIDs = sListOfMissingIDs & "[Implicit Params], "
         End Try
 
-        CheckInTestParas = sListOfMissingIDs
 Incomplete:
+        CheckInTestParas = sListOfMissingIDs
     End Function
 
 End Class
