@@ -63,6 +63,7 @@ Partial Public Class LiveData
                     TestWavelengthCount = ThisWorkbook.m_Settings.NumOfWavelength
                     ' PassFail is replaced from the file first. The changes below only ever set
                     ' the flags to True on the new value.
+                    Dim OldChanLinkTest As LossTestType = ThisWorkbook.m_Settings.PassFail.ChanLinkTest
                     ThisWorkbook.m_Settings.PassFail = .PassFail
                     ' Compares only up to the file's count, so m_Settings.Wavelength needs at
                     ' least that many slots.
@@ -80,9 +81,9 @@ Partial Public Class LiveData
                     ' A formula change is flagged only when switching to or from LinkLoss. Channel
                     ' to link sets it; a change between two non-link types does not.
                     ThisWorkbook.m_Settings.PassFail.FormulaChanged = False
-                    If (.PassFail.ChanLinkTest <> ThisWorkbook.m_Settings.PassFail.ChanLinkTest) _
+                    If (.PassFail.ChanLinkTest <> OldChanLinkTest) _
                             AndAlso (.PassFail.ChanLinkTest = LossTestType.LinkLoss _
-                            Or ThisWorkbook.m_Settings.PassFail.ChanLinkTest = LossTestType.LinkLoss) Then
+                            Or OldChanLinkTest = LossTestType.LinkLoss) Then
                         ThisWorkbook.m_Settings.PassFail.FormulaChanged = True
                     End If
                     ' LDNumWavelenChanged runs once, whether wavelengths, formula or both changed.
@@ -444,11 +445,11 @@ Partial Public Class LiveData
         Dim NewTerminalB As TerminalSettingData
         Dim sCheckKitSN As String
         Try
-            ' With the mapping swapped, the workbook's terminal B stands in for the A side.
-            ' NewTerminalB is terminal B either way.
+            ' With the mapping swapped, the workbook's terminal B stands in for the A side and
+            ' terminal A for the B side.
             If LoadMappingSwap Then
                 TmpTermSetting = ThisWorkbook.m_Settings.TerminalB
-                NewTerminalB = ThisWorkbook.m_Settings.TerminalB
+                NewTerminalB = ThisWorkbook.m_Settings.TerminalA
             Else
                 TmpTermSetting = ThisWorkbook.m_Settings.TerminalA
                 NewTerminalB = ThisWorkbook.m_Settings.TerminalB
