@@ -287,7 +287,7 @@ Partial Public Class LiveDatacells
             dateCell = TestTime.Range(row, 1)
             temp = dateCell.Value
             ' The time is written only when every column the test needs holds a number.
-            dateCell.Value = Format(Now(), "yyMMdd") & "/" & Format(Now(), "hh:mm:ss")
+            dateCell.Value = Format(Now(), "yyMMdd") & "/" & Format(Now(), "HH:mm:ss")
             ' Colours only a confirmed overwrite of a row that already had a time, so a first test
             ' is never marked as retested.
             If iOverWrite = 1 And (Not temp = "") Then dateCell.Interior.ColorIndex = LDRetestedColor
