@@ -315,6 +315,7 @@ Partial Public Class LiveDatacells
                 sItems(i) = Trim$(Right$(Left$(sStr, second_comma - 1), second_comma - first_comma - 1))
             Else
                 sItems(i) = ""
+                second_comma = Len(sStr)
             End If
             i = i + 1
         Loop While i <= 9
@@ -322,7 +323,7 @@ Partial Public Class LiveDatacells
         strLen = Len(sStr)
         If strLen > first_comma Then
             'and get related string
-            sItems(10) = Trim$(Right$(sStr, (strLen - first_comma - 1)))
+            sItems(10) = Trim$(Right$(sStr, (strLen - first_comma)))
         Else
             sItems(10) = ""
         End If
