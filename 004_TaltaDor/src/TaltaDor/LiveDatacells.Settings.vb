@@ -178,8 +178,8 @@ Partial Public Class LiveDatacells
 
 
     ''' <summary>
-    ''' Locked only takes effect while the sheet is protected, so the sheet is protected again after
-    ''' each column's flag is set. A column whose Range is Nothing is skipped.
+    ''' Locked only takes effect while the sheet is protected, so the sheet is unprotected before and
+    ''' protected again after each later column's flag is set. A column whose Range is Nothing is skipped.
     ''' </summary>
     Public Sub LockDataArea___()
         Try
@@ -189,27 +189,32 @@ Partial Public Class LiveDatacells
                 m_LDSheet.Protect(DrawingObjects:=True, Contents:=True, Scenarios:=True)
             End If
             If ReferenceB.Range Is Nothing = False Then
-                ReferenceA.Range.Select
+                ReferenceB.Range.Select
+                m_LDSheet.Unprotect()
                 ReferenceB.Range.Locked = ThisWorkbook.m_SecureData.bSecureData
                 m_LDSheet.Protect(DrawingObjects:=True, Contents:=True, Scenarios:=True)
             End If
             If PowerA.Range Is Nothing = False Then
-                ReferenceA.Range.Select
+                PowerA.Range.Select
+                m_LDSheet.Unprotect()
                 PowerA.Range.Locked = ThisWorkbook.m_SecureData.bSecureData
                 m_LDSheet.Protect(DrawingObjects:=True, Contents:=True, Scenarios:=True)
             End If
             If PowerB.Range Is Nothing = False Then
-                ReferenceA.Range.Select
+                PowerB.Range.Select
+                m_LDSheet.Unprotect()
                 PowerB.Range.Locked = ThisWorkbook.m_SecureData.bSecureData
                 m_LDSheet.Protect(DrawingObjects:=True, Contents:=True, Scenarios:=True)
             End If
             If ReturnLossA.Range Is Nothing = False Then
-                ReferenceA.Range.Select
+                ReturnLossA.Range.Select
+                m_LDSheet.Unprotect()
                 ReturnLossA.Range.Locked = ThisWorkbook.m_SecureData.bSecureData
                 m_LDSheet.Protect(DrawingObjects:=True, Contents:=True, Scenarios:=True)
             End If
             If ReturnLossB.Range Is Nothing = False Then
-                ReferenceA.Range.Select
+                ReturnLossB.Range.Select
+                m_LDSheet.Unprotect()
                 ReturnLossB.Range.Locked = ThisWorkbook.m_SecureData.bSecureData
                 m_LDSheet.Protect(DrawingObjects:=True, Contents:=True, Scenarios:=True)
             End If
