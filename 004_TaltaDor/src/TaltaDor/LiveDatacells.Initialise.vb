@@ -79,6 +79,13 @@ Partial Public Class LiveDatacells
                 JobDetailCells.ChannLink = m_LDSheet.XmlMapQuery( _
                                     xmlString & "Chann_x0020_Link")
 
+                If JobDetailCells.JobNo Is Nothing OrElse JobDetailCells.Project Is Nothing OrElse _
+                        JobDetailCells.Operator1 Is Nothing OrElse JobDetailCells.Operator2 Is Nothing OrElse _
+                        JobDetailCells.TestDate Is Nothing OrElse JobDetailCells.ReportNo Is Nothing OrElse _
+                        JobDetailCells.ChannLink Is Nothing Then
+                    errpart = errpart + "Project Data, "
+                End If
+
             Catch ex As NullReferenceException
                 errpart = errpart + "Project Data, "
             End Try
@@ -99,6 +106,11 @@ Partial Public Class LiveDatacells
                                     xmlString & "Meter_x0020_SN")
                 JobDetailCells.TerminalA1.CalYN = m_LDSheet.XmlMapQuery( _
                                     xmlString & "Cal_x0020_YN")
+                If JobDetailCells.TerminalA1.TerminalName Is Nothing OrElse JobDetailCells.TerminalA1.SourceType Is Nothing OrElse _
+                        JobDetailCells.TerminalA1.SourceSN Is Nothing OrElse JobDetailCells.TerminalA1.MeterType Is Nothing OrElse _
+                        JobDetailCells.TerminalA1.MeterSN Is Nothing OrElse JobDetailCells.TerminalA1.CalYN Is Nothing Then
+                    errpart = errpart + "A Terminal, "
+                End If
 
             Catch ex As NullReferenceException
                 errpart = errpart + "A Terminal, "
@@ -117,6 +129,11 @@ Partial Public Class LiveDatacells
                                     xmlString & "Meter_x0020_SN")
                 JobDetailCells.TerminalB1.CalYN = m_LDSheet.XmlMapQuery( _
                                     xmlString & "Cal_x0020_YN")
+                If JobDetailCells.TerminalB1.TerminalName Is Nothing OrElse JobDetailCells.TerminalB1.SourceType Is Nothing OrElse _
+                        JobDetailCells.TerminalB1.SourceSN Is Nothing OrElse JobDetailCells.TerminalB1.MeterType Is Nothing OrElse _
+                        JobDetailCells.TerminalB1.MeterSN Is Nothing OrElse JobDetailCells.TerminalB1.CalYN Is Nothing Then
+                    errpart = errpart + "B Terminal, "
+                End If
             Catch ex As NullReferenceException
                 errpart = errpart + "B Terminal, "
             End Try
@@ -136,6 +153,12 @@ Partial Public Class LiveDatacells
                 NumConnectorsPara = m_LDSheet.XmlMapQuery(xmlString & "Number_x0020_Of_x0020_Connectors")
                 NumDevices = m_LDSheet.XmlMapQuery(xmlString & "Number_x0020_Of_x0020_Devices")
                 TestDirection = m_LDSheet.XmlMapQuery(xmlString & "Test_x0020_Direction")
+                If FibreCount Is Nothing OrElse FibreType Is Nothing OrElse ConnectorTypeA Is Nothing OrElse _
+                        ConnectorTypeB Is Nothing OrElse ReferenceCords Is Nothing OrElse ReferenceEnd Is Nothing OrElse _
+                        FibreLengthPara Is Nothing OrElse TotalSplicesPara Is Nothing OrElse _
+                        NumConnectorsPara Is Nothing OrElse NumDevices Is Nothing OrElse TestDirection Is Nothing Then
+                    errpart = errpart + "Cable Details, "
+                End If
             Catch ex As Exception
                 errpart = errpart + "Cable Details, "
             End Try
