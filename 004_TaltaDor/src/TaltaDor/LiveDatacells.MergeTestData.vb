@@ -122,6 +122,8 @@ Partial Public Class LiveDatacells
         Dim iCount As Integer
         Dim LocalPowerMerge As LiveDataDataColumn
         Dim RemotePowerMerge As LiveDataDataColumn
+        Dim LocalPowerMergeB As LiveDataDataColumn
+        Dim RemotePowerMergeB As LiveDataDataColumn
 
         Try
             If (i < 0) Then Exit Sub
@@ -152,17 +154,23 @@ Partial Public Class LiveDatacells
             With ThisWorkbook.m_Settings
                 If (.ConnectedMeter = 1) Then
                     LocalPowerMerge = PowerA
+                    LocalPowerMergeB = PowerB
                     If (.RefLocation = 2) Then
                         RemotePowerMerge = ReferenceA
+                        RemotePowerMergeB = ReferenceB
                     Else
                         RemotePowerMerge = ReferenceB
+                        RemotePowerMergeB = ReferenceA
                     End If
                 Else
                     LocalPowerMerge = PowerB
+                    LocalPowerMergeB = PowerA
                     If (.RefLocation = 2) Then
                         RemotePowerMerge = ReferenceB
+                        RemotePowerMergeB = ReferenceA
                     Else
                         RemotePowerMerge = ReferenceA
+                        RemotePowerMergeB = ReferenceB
                     End If
                 End If
             End With
@@ -181,11 +189,11 @@ Partial Public Class LiveDatacells
             'REF in B and power in A, or POWER in B and REF in A
             If MergeDataSelection = 0 Or MergeDataSelection = 2 Then
                 If MergeMappingDirect Then
-                    FillOrOverwriteValueStr(RemotePowerMerge.Range(iCount, 1), CsvDataRow(N).Wl(i).RefB.ToString, MergeOverwrite)
-                    FillOrOverwriteValueStr(LocalPowerMerge.Range(iCount, 1), CsvDataRow(N).Wl(i).PwrB.ToString, MergeOverwrite)
+                    FillOrOverwriteValueStr(RemotePowerMergeB.Range(iCount, 1), CsvDataRow(N).Wl(i).RefB.ToString, MergeOverwrite)
+                    FillOrOverwriteValueStr(LocalPowerMergeB.Range(iCount, 1), CsvDataRow(N).Wl(i).PwrB.ToString, MergeOverwrite)
                 Else
-                    FillOrOverwriteValueStr(RemotePowerMerge.Range(iCount, 1), CsvDataRow(N).Wl(i).RefA.ToString, MergeOverwrite)
-                    FillOrOverwriteValueStr(LocalPowerMerge.Range(iCount, 1), CsvDataRow(N).Wl(i).PwrA.ToString, MergeOverwrite)
+                    FillOrOverwriteValueStr(RemotePowerMergeB.Range(iCount, 1), CsvDataRow(N).Wl(i).RefA.ToString, MergeOverwrite)
+                    FillOrOverwriteValueStr(LocalPowerMergeB.Range(iCount, 1), CsvDataRow(N).Wl(i).PwrA.ToString, MergeOverwrite)
                 End If
             End If
 
