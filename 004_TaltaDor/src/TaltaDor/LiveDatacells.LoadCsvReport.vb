@@ -98,7 +98,7 @@ Partial Public Class LiveDatacells
                         PowerDest = PowerB
                         'This is from Terminal B's perspective with connected SN = A, complete with specific 
                         'Ref for B in A
-                        If s.RefLocation = TerminalSel.TerB Then
+                        If s.RefLocation = TerminalSel.TerA Then
                             ReferenceDest = ReferenceB
                         Else
                             ReferenceDest = ReferenceA
@@ -134,10 +134,10 @@ Partial Public Class LiveDatacells
                                     Exit For
                                 End If
                             Next iData
-                            ' The first slot whose wavelength is not selected ends the slot loop
-                            ' for this sample, so the later slots of that row are not written.
+                            ' A slot whose wavelength is not selected is skipped, and the later
+                            ' slots of that row are still checked.
                             If iWavelengthIdx = -1 Then
-                                Exit For
+                                Continue For
                             Else
                                 ' Only the PwrA and RefA fields are read, whichever terminal is
                                 ' connected. A value of -99 clears the cell instead of writing a
@@ -266,7 +266,7 @@ Partial Public Class LiveDatacells
                 End If
             Next idx
             If (iFirstRemSNIdx = -1) Then
-                CheckKITSCsvParas = (m_LDctlToolbar.GetString("LiveDataMsg41.Text") & ": no matching Remote S/N")
+                msg = (m_LDctlToolbar.GetString("LiveDataMsg41.Text") & ": no matching Remote S/N")
                 Exit Function
             End If
 
@@ -301,7 +301,7 @@ Partial Public Class LiveDatacells
 
             ' failed if no match was found
             If bTestPass = False Then
-                CheckKITSCsvParas = (m_LDctlToolbar.GetString("LiveDataMsg41.Text") & ": wavelength not in Test Setup")
+                msg = (m_LDctlToolbar.GetString("LiveDataMsg41.Text") & ": wavelength not in Test Setup")
                 Exit Function
             End If
 
