@@ -155,6 +155,7 @@ Partial Public Class LiveDatacells
             TestWavelength.Range = General.KitsApplication.Range(LDRange.Offset(1, 0), LDRange.Offset(FibreCountNoXML, 0))
             LDRange = LDRange.Offset(0, 1)
             FibreMaxLoss.Range = General.KitsApplication.Range(LDRange.Offset(1, 0), LDRange.Offset(FibreCountNoXML, 0))
+            FibreMaxLoss.Range.NumberFormat = ThisWorkbook.f.Num(0, 2)
             LDRange = LDRange.Offset(0, 1)
             ReferenceA.Range = General.KitsApplication.Range(LDRange.Offset(1, 0), LDRange.Offset(FibreCountNoXML, 0))
             ReferenceA.Range.NumberFormat = ThisWorkbook.f.Num(0, 2)
@@ -192,6 +193,7 @@ Partial Public Class LiveDatacells
             PassFailTest.Range = General.KitsApplication.Range(LDRange.Offset(1, 0), LDRange.Offset(FibreCountNoXML, 0))
             LDRange = LDRange.Offset(0, 1)
             TestTime.Range = General.KitsApplication.Range(LDRange.Offset(1, 0), LDRange.Offset(FibreCountNoXML, 0))
+            LDRange = LDRange.Offset(0, 1)
             MemLocationA.Range = General.KitsApplication.Range(LDRange.Offset(1, 0), LDRange.Offset(FibreCountNoXML, 0))
             LDRange = LDRange.Offset(0, 1)
             MemLocationB.Range = General.KitsApplication.Range(LDRange.Offset(1, 0), LDRange.Offset(FibreCountNoXML, 0))
@@ -199,9 +201,8 @@ Partial Public Class LiveDatacells
             ID_TagA.Range = General.KitsApplication.Range(LDRange.Offset(1, 0), LDRange.Offset(FibreCountNoXML, 0))
             LDRange = LDRange.Offset(0, 1)
             ID_TagB.Range = General.KitsApplication.Range(LDRange.Offset(1, 0), LDRange.Offset(FibreCountNoXML, 0))
-            LDRange = LDRange.Offset(0, 1)
-            ' LDRange has already moved one column past ID_TagB, so Offset(1,1) places the formula
-            ' column two columns right of ID_TagB.
+            ' The formula column sits one column right of ID_TagB and spans the same rows, as in
+            ' the XML path.
             FormulaPart.Range = General.KitsApplication.Range(LDRange.Offset(1, 1), LDRange.Offset(FibreCountNoXML, 1))
             ' A zero width hides the formula column while its cells stay live.
             FormulaPart.Range.ColumnWidth = 0.0
