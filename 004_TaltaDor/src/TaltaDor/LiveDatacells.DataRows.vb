@@ -48,7 +48,10 @@ Partial Public Class LiveDatacells
             '*** Move data rows.  This procedure is only done on the start of a cable run or when drop
             '*** wavelength data is being rebuilt for landscape figure mode with summary screen turned on
 
-            If StartFibre = 1 And NumFibre = 1 Then GoTo EndOfMove
+            If StartFibre = 1 And NumFibre = 1 Then
+                j = ThisWorkbook.m_Settings.NumOfWavelength
+                GoTo EndOfMove
+            End If
 
             '*** This code actually moves the rows and puts them back in correct order ascending from
             '*** Index.  I use cut and paste for the data rows because using assignment statement drops a
@@ -462,6 +465,7 @@ EndOfMove:
             Result = True
 
         Catch ex As Exception
+            KitsApplication.EnableEvents = True
             If bFirstError Then GerrorMessenger(ModNum, 10, ex.Message)
 
         Finally
