@@ -99,6 +99,7 @@ Partial Public Class LiveDatacells
             End If
         Catch ex As Exception
             GerrorMessenger(ModNum, 84, ex.Message)
+            Exit Function
         End Try
 
         Try
@@ -178,12 +179,11 @@ Partial Public Class LiveDatacells
                             Case CsvType.cIndividual, CsvType.cRem4
                                 ' 2. Checking for Reference and Power(A) or Power(B) if selected,
                                 If LoadDataSelection = 0 Or LoadDataSelection = 1 Then
-                                    If Not (AskDataExists(Reference2.Range(FibreRowNum, 1).Value) Or AskDataExists(Power2.Range(FibreRowNum, 1).Value)) Then ' Wl(1) Ref(2), Power(2)
-                                        GoTo CheckORL
+                                    If AskDataExists(Reference2.Range(FibreRowNum, 1).Value) Or AskDataExists(Power2.Range(FibreRowNum, 1).Value) Then ' Wl(1) Ref(2), Power(2)
+                                        ConfirmWork = True
+                                        TestDataToLoad = 1
+                                        Exit Function
                                     End If
-                                    ConfirmWork = True
-                                    TestDataToLoad = 1
-                                    Exit Function
                                 End If
                                 If LoadDataSelection = 0 Or LoadDataSelection = 2 Then
                                     If AskDataExists(Reference1.Range(FibreRowNum, 1).Value) Or AskDataExists(Power1.Range(FibreRowNum, 1).Value) Then ' Wl(1) Ref(1), Power(1)
@@ -195,14 +195,13 @@ Partial Public Class LiveDatacells
 CheckORL:
                                 ' 3. Checking for ORL(A) or ORL(B) if selected
                                 If LoadORLSelection = 3 Or LoadORLSelection = 1 Then
-                                    If Not AskDataExists(ReturnLoss1.Range(FibreRowNum, 1).Value) Then ' Wl(1) ORL(1)
-                                        GoTo ContinueCheck
+                                    If AskDataExists(ReturnLoss1.Range(FibreRowNum, 1).Value) Then ' Wl(1) ORL(1)
+                                        ConfirmWork = True
+                                        TestDataToLoad = 1
+                                        Exit Function
                                     End If
-                                    ConfirmWork = True
-                                    TestDataToLoad = 1
-                                    Exit Function
                                 End If
-                                If (LoadORLSelection = 2) Or (LoadORLSelection = 2) Then
+                                If (LoadORLSelection = 3) Or (LoadORLSelection = 2) Then
                                     If AskDataExists(ReturnLoss2.Range(FibreRowNum, 1).Value) Then ' Wl(1) ORL(2)
                                         ConfirmWork = True
                                         TestDataToLoad = 1
