@@ -15,8 +15,7 @@ Partial Public Class LiveDatacells
 #Region "Downloading data"
     ''' <summary>
     ''' Returns True when AskDataExists reports True for any cell that memory cell m would fill for
-    ''' fibre k. Any exception is swallowed and returns False, because True is only ever set right
-    ''' before Exit Function.
+    ''' fibre k. Any exception is swallowed and returns True, so existing data is not overwritten.
     ''' </summary>
     Public Function CheckDataExist(ByVal m As Integer, ByVal k As Integer, ByVal D As Integer, ByVal dl As WelsaNix.DownloadSettings) As Boolean
         ' Work through Data Downloaded
@@ -57,6 +56,7 @@ Partial Public Class LiveDatacells
             'Get the sort of data in this cell - NOTE: Will be the same as that stored for the file that was read in - Yea, right ... !
             n = MemCell.GetMemType
             Dim numWavl As Byte = MemCell.GetCount
+            If numWavl = 0 Then Exit Function
 
             'Check each wavelength data downloaded
             For y = 0 To numWavl - 1
@@ -206,8 +206,10 @@ Partial Public Class LiveDatacells
             Next y
 
         Catch ex As Exception
-            ' Don't do anything, just carry on
+            ' Treat the cells as holding data, so nothing is overwritten
+            CheckDataExist = True
         Finally
+            General.KitsApplication.EnableEvents = True
             MemCell = Nothing
         End Try
 
