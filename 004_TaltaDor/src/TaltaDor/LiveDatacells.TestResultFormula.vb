@@ -25,7 +25,7 @@ Partial Public Class LiveDatacells
             Dim dKFac As Double = BuildKFactor(bKnoKn, bConn)
             ' A zero or negative factor is left out of the formula.
             If dKFac > 0 Then
-                Formula &= dKFac & "+"
+                Formula &= ThisWorkbook.f.Num(dKFac) & "+"
             End If
             Formula &= ThisWorkbook.f.Num(ThisWorkbook.m_Settings.PassFail.WL(i).FA)
             Formula &= ThisWorkbook.f.UnitConvert
