@@ -518,7 +518,7 @@ Partial Public Class LiveDatacells
             ' K is added only when positive. Zero or a negative IEC result leaves it out of the
             ' formula entirely.
             If kFactor > 0 Then
-                strRes = strRes & kFactor & "+"
+                strRes = strRes & ThisWorkbook.f.Num(kFactor) & "+"
             End If
 
             'Fibre Attenuation x Cable Length
