@@ -365,6 +365,9 @@ Public Class LossTestingCells
             End If
             KitsApplication.EnableEvents = True
         End Try
+        ' The ranges follow the rows now on the sheet, which stay as they were when the count is
+        ' zero or less.
+        NumFibrePairs = m_NumDataRows
         Dim CellI As Excel.Range
         Try
             ' Min and max sit one above the other: R26 and R27 for wavelength 1, AB26 and AB27 for
