@@ -191,6 +191,8 @@ Public Class MeterReading
             Exit Sub
         End If
 
+        m_tester.netMeter.TimerOn(False) 'Disable the timer
+
         WelsaNix.General.SetWaitCursor()
 
         Try
@@ -881,7 +883,7 @@ Public Class MeterReading
 
             WelsaNix.General.GerrorMessenger(ModNum, 20, ex.Message())
         Finally
-            mysheet.Protect(, , True)
+            mysheet.Protect(, , True, True, True)
 
         End Try
 
