@@ -1405,20 +1405,21 @@ Public Class NewReport
         End If
 
         ' A changed XSD path replaces this report's map. Deleting the old map ignores errors, so a
-        ' map that is already gone does not block adding the new one.
+        ' map that is already gone does not stop the new one being recorded.
         If sXSDPath <> NRParas.sXSDPath Then
-            Try
-                KitsWorkbook.XmlMaps(NRParas.sXMLMap).Delete()
-            Catch ex As Exception
-            End Try
-
             xmlmap = ThisWorkbook.AddKitsXsd(NRParas.sXSDPath)
             If xmlmap Is Nothing Then
                 ' If the new schema cannot be added, the stored map name, sheet name and layout
                 ' settings are left as they were.
                 MsgBox(WelsaNix.General.KITSMsg.GetString("UIManagerMsg9.Text") & " " & NRParas.sXSDPath, MsgBoxStyle.Critical)
+                NRParas.sXSDPath = sXSDPath
                 Exit Sub
             End If
+
+            Try
+                KitsWorkbook.XmlMaps(NRParas.sXMLMap).Delete()
+            Catch ex As Exception
+            End Try
 
             NRParas.sXMLMap = xmlmap.Name
             ' Hidden-store keys are numbered from 1, for example NRid 0 gives "New Report XML 1".
