@@ -67,7 +67,9 @@ Public Class OutputDiag
     End Sub
 
     Public Overridable Sub Dispose()
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(varFile)
+        If varFile IsNot Nothing Then
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(varFile)
+        End If
         System.GC.Collect()
     End Sub
 End Class
