@@ -261,7 +261,7 @@ Bad:
                                 ' Power readings below -70 are stored as -70, e.g. -82.3 becomes
                                 ' -70.0.
                                 .PowerReading = IIf(newdata(i).PowerReading < -70, -70.0, newdata(i).PowerReading)
-                                .SourcePower = IIf(newdata2(i).SourcePower < 70, 70.0, newdata2(i).SourcePower)
+                                .SourcePower = IIf(newdata2(i).SourcePower < -70, -70.0, newdata2(i).SourcePower)
                                 .LocalRef = newdata2(i).Reference
                                 ' Return loss readings below -75 are stored as -75.
                                 .ReturnLoss = IIf(newdata(i).LocalReturnLoss < -75, -75.0, newdata(i).LocalReturnLoss)
@@ -312,6 +312,7 @@ Bad:
             Dim cnt, i, now1 As Integer
             Dim dlg As frmProgress = Nothing
             Dim retMsg As String = ""
+            Dim startDay As Date
 
             Autotest1WayReceive = Nothing
 
@@ -327,6 +328,7 @@ Bad:
                 System.Windows.Forms.Application.DoEvents()
                 cnt = 0
                 curTime = Now
+                startDay = curTime.Date
                 ' Deadline is seconds since midnight plus AutotestWait, e.g. 14:05:30 with a wait
                 ' of 20 gives 50730 + 20 = 50750.
                 now1 = System.Math.Round((CDbl(Format(curTime, "HH")) * 60 + CDbl(Format(curTime, "mm"))) * 60 + CDbl(Format(curTime, "ss")) + ThisWorkbook.m_Prefs.AutotestWait)
@@ -356,13 +358,13 @@ Bad:
                             End If
                         Next
                     Else
-                        retMsg &= "No valid one way autotest data for wavelength " & ThisWorkbook.m_Settings.Wavelength(i) & "." & vbLf
+                        If InStr(retMsg, "No valid one way autotest data.") = 0 Then retMsg &= "No valid one way autotest data." & vbLf
                     End If
                     ' Stops as soon as every configured wavelength has a fresh reading; otherwise
                     ' polls until the deadline.
                     If cnt = ThisWorkbook.m_Settings.NumOfWavelength Then Exit Do
                     curTime = Now
-                    If (CDbl(Format(curTime, "HH")) * 60 + CDbl(Format(curTime, "mm"))) * 60 + CDbl(Format(curTime, "ss")) > now1 Then Exit Do
+                    If (CDbl(Format(curTime, "HH")) * 60 + CDbl(Format(curTime, "mm"))) * 60 + CDbl(Format(curTime, "ss")) + (curTime.Date - startDay).TotalSeconds > now1 Then Exit Do
                     ' The deadline is checked before sleeping, so the last wait can run up to 2
                     ' seconds past it.
                     System.Threading.Thread.Sleep(2000)
@@ -390,8 +392,8 @@ Bad:
         Private Function FindMeter(Optional ByVal Port As Short = 0, Optional ByVal Baud As Integer = 9600) As Short
             Try
                 'find destination port
-                netMeter.Unlink() ' make sure it is close
                 If netMeter Is Nothing Then netMeter = New netMeter
+                netMeter.Unlink() ' make sure it is close
                 FindMeter = netMeter.FindMeter()
             Catch ex As Exception
                 FindMeter = 0
