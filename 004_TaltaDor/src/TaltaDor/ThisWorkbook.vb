@@ -145,7 +145,14 @@ Module ThisWorkbook
     Friend Sub Workbook_BeforeSave(ByVal SaveAsUI As Boolean, ByVal Cancel As Boolean)
 
         ' Sheet names are synced into the hidden variables before the parameters are saved there.
-        UpdateSheetName(m_sheets.SheetName(m_sheets.CurrentSheetId, m_currentreport), m_sheets.CurrentSheetId)
+        ' A Kits sheet renamed while active no longer has its stored name; it is the active sheet.
+        Dim sName As String = m_sheets.SheetName(m_sheets.CurrentSheetId, m_currentreport)
+        Try
+            sName = General.KitsWorkbook.Worksheets(sName).Name
+        Catch iex As Runtime.InteropServices.COMException
+            sName = General.KitsWorkbook.ActiveSheet.Name
+        End Try
+        UpdateSheetName(sName, m_sheets.CurrentSheetId)
 
         m_hidden.SaveParametersInHidden()
 
@@ -154,7 +161,9 @@ Module ThisWorkbook
         RemoveOnSheetControls()
 
 
-        m_livedata.SaveSecureChecksum()
+        If Not m_livedata Is Nothing Then
+            m_livedata.SaveSecureChecksum()
+        End If
 
 
         ' Change flags are cleared only after the save steps above.
@@ -253,7 +262,9 @@ Module ThisWorkbook
 
         Else
 
-            m_livedata.LoadSecureStatus()
+            If Not m_livedata Is Nothing Then
+                m_livedata.LoadSecureStatus()
+            End If
 
             ' For a saved workbook, return to the sheet that was active when it opened.
             bDoActivateIsDone = ActivateCurrentSheet(sName)
@@ -852,6 +863,7 @@ Module ThisWorkbook
                     WSTemp = Nothing
                     WbTemp = Nothing
                     bOpenKitsTemplate = False
+                    bIsKITSSupport = False
                 End Try
 
                 'Rename New Worksheet
@@ -1087,6 +1099,7 @@ Module ThisWorkbook
             If Not wbTemp Is Nothing Then wbTemp.Close(False)
             wbTemp = Nothing
             bOpenKitsTemplate = False
+            bIsKITSSupport = False
             bSheetExclusive = False
         End Try
 
@@ -1140,7 +1153,7 @@ Module ThisWorkbook
     ''' RecordCurrentSheet drops the entry of a current sheet that no longer exists.
     ''' </summary>
     Public Sub RemoveKitsSheet_(ByVal sName As String)
-        Dim currentAlert As Boolean
+        Dim currentAlert As Boolean = General.KitsApplication.DisplayAlerts
         Try
 
             Dim sheetdelete As Excel.Worksheet = General.KitsWorkbook.Worksheets(m_hidden.GetVariable(sName))
@@ -1224,7 +1237,7 @@ Module ThisWorkbook
                             m_hidden.DeleteVariable("New Report XSD " & CStr(m_currentreport + 1))
                             m_hidden.DeleteVariable("NR Data Layout " & CStr(m_currentreport + 1))
                             m_hidden.DeleteVariable("NR Stats Layout " & CStr(m_currentreport + 1))
-                            For iLoop = 1 To 4
+                            For iLoop = 1 To 5
                                 m_hidden.DeleteVariable("NR WL Select(" & CStr(iLoop) & ") " & CStr(m_currentreport + 1))
                             Next
                             bNewReport(m_currentreport) = False
