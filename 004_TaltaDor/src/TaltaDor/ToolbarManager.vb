@@ -551,7 +551,7 @@ Public Class ToolbarManager
 
             ' Deletes downwards and stops at position 2, so control 1 stays. Each failure is
             ' reported and the loop goes on.
-            For i = bar.accChildCount - 1 To 2 Step -1
+            For i = bar.Controls.Count To 2 Step -1
                 Try
                     bar.Controls(i).Delete()
                 Catch ex As Exception
