@@ -45,6 +45,7 @@ Public Class UIManager
         If ThisWorkbook.m_tester.m_MeterPort <= 0 And bInstallKI2000 Then
             'Install meter driver automatically
             If General.GetKITSEnvTag("KI2000 Driver Installed") = "TRUE" Then
+                dlgnew.iMeterPort = ThisWorkbook.m_tester.m_MeterPort
                 Exit Sub
             End If
             Try
@@ -58,10 +59,13 @@ Public Class UIManager
                     sFileName = "ki2000 USB x64 Driver installer.exe"
                 End If
                 System.IO.Directory.SetCurrentDirectory(WelsaNix.General.KITSAppKI2000Path)
-                ' The file name is appended without a separator, so KITSAppKI2000Path must end
-                ' with one.
-                System.Diagnostics.Process.Start(WelsaNix.General.KITSAppKI2000Path + sFileName)
-                System.IO.Directory.SetCurrentDirectory(sTemp)  'restore current directory
+                Try
+                    ' The file name is appended without a separator, so KITSAppKI2000Path must end
+                    ' with one.
+                    System.Diagnostics.Process.Start(WelsaNix.General.KITSAppKI2000Path + sFileName)
+                Finally
+                    System.IO.Directory.SetCurrentDirectory(sTemp)  'restore current directory
+                End Try
                 General.SaveKITSEnvKey("KI2000 Driver Installed", "TRUE")
                 ' Process.Start returns without waiting for the installer, so this scan may run
                 ' before the driver is in place.
@@ -740,8 +744,8 @@ Public Class UIManager
     Public Function DoNewReport(ByRef NRParas As NRConfigData, ByVal iWhere As Integer) As DialogResult
         Dim tidTheming As EnableThemingInScope = Nothing
         Dim sh As Excel.Worksheet
-        ' Has room for 31 sheet names.
-        Dim shName(30) As String
+        ' Sized below with room for at least 31 sheet names.
+        Dim shName() As String
         Dim Scnt As Integer = 0
         'display setup dialog
         Try
@@ -751,6 +755,7 @@ Public Class UIManager
                 NRParas.sXSDPath = KITSAppDocPath & "KitsXml40.xsd"
             End If
             objNewReport.SetParas(NRParas, ThisWorkbook.m_Settings.NumOfWavelength, ThisWorkbook.m_Settings.Wavelength)
+            ReDim shName(Math.Max(30, General.KitsWorkbook.Worksheets.Count - 1))
             For Each sh In General.KitsWorkbook.Worksheets
                 ' When iWhere is 2, the sheet named in NRParas.sShtName is left out of the list.
                 If Not (sh.Name = NRParas.sShtName And iWhere = 2) Then
@@ -758,7 +763,7 @@ Public Class UIManager
                     Scnt += 1
                 End If
             Next
-            objNewReport.SetShtNames(shName, General.KitsWorkbook.Worksheets.Count)
+            objNewReport.SetShtNames(shName, Scnt)
             objNewReport.Show()
             Application.DoEvents()
             If objNewReport.DialogResult = DialogResult.OK Then
