@@ -74,6 +74,7 @@ Public Class frmMemorySetup
     Private Label35 As Interop.MSForms.Label
     Private Label5 As Interop.MSForms.Label
     Private Label9 As Interop.MSForms.Label
+    Private m_PrepareOK As Boolean
 
 #Region " Form Authored Methods "
 
@@ -102,6 +103,7 @@ Public Class frmMemorySetup
     Private Sub cmdOK_Click()
         '---------------------------------------------------
         PrepareDownload()
+        If Not m_PrepareOK Then Exit Sub
         Canceled = False
         DownloadNow = True
         ' Same order as Cancel and Dispose: drop the reference, then destroy the form.
@@ -115,10 +117,11 @@ Public Class frmMemorySetup
         '---------------------------------------------------
         Dim LC As Integer                                   'Local count
         ' Checks that a wavelength is ticked and that the register range fits memory; on failure
-        ' it shows a message and returns without setting any status.
+        ' it shows a message and returns with m_PrepareOK left False.
         Dim LastIndex As Integer
         Dim N As Integer
         '---------------------------------
+        m_PrepareOK = False
         Try
             '---------------------------------------------------
             LC = 0                                          'Look for number of selected wavelengths
@@ -149,6 +152,7 @@ Public Class frmMemorySetup
                 Call WelsaNix.General.GerrorMessenger(8, 5, m_tester.LegacyError(1028051, 2))
                 Exit Sub
             End If
+            m_PrepareOK = True
             '--------------------------------------------------- 
         Catch ex As Exception
 
