@@ -142,6 +142,8 @@ Public Class CAutoTest2WayData
                 End If
             End If
 
+            If Spaces(1) <> 4 Then Return False
+
             m_TwoWayMaster = (Spaces(0) = 1)
             ' Remembered so the next new-reading request waits for a later block.
             m_SequenceNumber = Spaces(2)
