@@ -529,7 +529,7 @@ Public Class frmPassFailSetup
     End Sub
 
     Private Sub txtFibreAttenuation3_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtFibreAttenuation3.LostFocus
-        If Me.wlCnt < 3 Then
+        If Me.TempwlCnt < 3 Then
             Me.txtFibreAttenuation3.Text = ""
             Exit Sub
         End If
@@ -547,7 +547,7 @@ Public Class frmPassFailSetup
     End Sub
 
     Private Sub txtFibreAttenuation4_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtFibreAttenuation4.LostFocus
-        If Me.wlCnt < 4 Then
+        If Me.TempwlCnt < 4 Then
             Me.txtFibreAttenuation4.Text = ""
             Exit Sub
         End If
@@ -578,7 +578,7 @@ Public Class frmPassFailSetup
     End Sub
 
     Private Sub txtLimitValue2_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtLimitValue2.LostFocus
-        If Me.wlCnt < 2 Then
+        If Me.TempwlCnt < 2 Then
             Me.txtLimitValue2.Text = ""
             Exit Sub
         End If
@@ -591,7 +591,7 @@ Public Class frmPassFailSetup
     End Sub
 
     Private Sub txtLimitValue3_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtLimitValue3.LostFocus
-        If Me.wlCnt < 3 Then
+        If Me.TempwlCnt < 3 Then
             Me.txtLimitValue3.Text = ""
             Exit Sub
         End If
@@ -604,7 +604,7 @@ Public Class frmPassFailSetup
     End Sub
 
     Private Sub txtLimitValue4_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtLimitValue4.LostFocus
-        If Me.wlCnt < 4 Then
+        If Me.TempwlCnt < 4 Then
             Me.txtLimitValue4.Text = ""
             Exit Sub
         End If
@@ -635,7 +635,7 @@ Public Class frmPassFailSetup
     End Sub
 
     Private Sub txtORLLoss2_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtORLLoss2.LostFocus
-        If Me.wlCnt < 2 Then
+        If Me.TempwlCnt < 2 Then
             Me.txtORLLoss2.Text = ""
             Exit Sub
         End If
@@ -653,7 +653,7 @@ Public Class frmPassFailSetup
     End Sub
 
     Private Sub txtORLLoss3_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtORLLoss3.LostFocus
-        If Me.wlCnt < 3 Then
+        If Me.TempwlCnt < 3 Then
             Me.txtORLLoss3.Text = ""
             Exit Sub
         End If
@@ -671,7 +671,7 @@ Public Class frmPassFailSetup
     End Sub
 
     Private Sub txtORLLoss4_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtORLLoss4.LostFocus
-        If Me.wlCnt < 4 Then
+        If Me.TempwlCnt < 4 Then
             Me.txtORLLoss4.Text = ""
             Exit Sub
         End If
