@@ -117,9 +117,9 @@ Public Class frmCsvLoad
         bValueAssign = True
         If Not IsNumeric(txtCsvStart.Text) Then
             txtCsvStart.Text = "1"
-        ElseIf CInt(txtCsvStart.Text) > CsvDataCount Then
+        ElseIf CDbl(txtCsvStart.Text) > CsvDataCount Then
             txtCsvStart.Text = CsvDataCount
-        ElseIf CInt(txtCsvStart.Text) < 1 Then
+        ElseIf CDbl(txtCsvStart.Text) < 1 Then
             txtCsvStart.Text = "1"
         End If
         CsvStartIndex = CInt(txtCsvStart.Text)
