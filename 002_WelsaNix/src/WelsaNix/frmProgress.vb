@@ -29,7 +29,7 @@ Public Class frmProgress
     Private Sub frmProgress_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' This centres the form on its screen. A 1920-wide screen and a 400-wide form give x =
         ' 760.
-        Me.SetBounds(CInt((System.Windows.Forms.Screen.GetBounds(Me).Width - Me.Width) / 2), CInt((System.Windows.Forms.Screen.GetBounds(Me).Height - Me.Height) / 2), Me.Width, Me.Height, System.Windows.Forms.BoundsSpecified.Location)
+        Me.SetBounds(System.Windows.Forms.Screen.GetBounds(Me).X + CInt((System.Windows.Forms.Screen.GetBounds(Me).Width - Me.Width) / 2), System.Windows.Forms.Screen.GetBounds(Me).Y + CInt((System.Windows.Forms.Screen.GetBounds(Me).Height - Me.Height) / 2), Me.Width, Me.Height, System.Windows.Forms.BoundsSpecified.Location)
     End Sub
 End Class
 End Namespace
