@@ -38,6 +38,7 @@ Public Class frmSelectWL
     Private Sub cboWavelength2_SelectedValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboWavelength2.SelectedValueChanged
         Dim WaveInd As Integer
         WaveInd = Me.cboWavelength2.SelectedIndex
+        If WaveInd < 0 Then Exit Sub
         If (WaveInd >= wlCnt) And (Wavelength1 >= wlCnt) Then
             Me.cboWavelength2.SelectedIndex = -1
             Me.cmdOK.Enabled = False
