@@ -424,7 +424,7 @@ Public Class frmLabelSetup
             WordString = LayoutName & ";"
             WorkString = VarStringUpdate
 
-            Index = InStr(1, WorkString, WordString, CompareMethod.Text)
+            Index = InStr(1, ";" & WorkString, ";" & WordString, CompareMethod.Text)
             If Index > 0 Then
                 WorkString = Strings.Left(WorkString, Index - 1) & Mid(WorkString, Index + Len(WordString))
                 RaiseEvent SetVarHidden("Label Layout Names", WorkString)

@@ -191,7 +191,7 @@ Public Class frmLabelSetup
             Names = m_Hidden.GetVariable("Label Layout Names")
             ' vbTextCompare makes this match ignore case, while the combo loop below compares with
             ' "=".
-            iPos = InStr(1, Names, Entry, vbTextCompare)
+            iPos = InStr(1, ";" & Names, ";" & Entry, vbTextCompare)
             If iPos > 0 Then 'remove this item from the file and combo 
                 ' Cuts exactly one entry together with its trailing ";". For example, with Names =
                 ' "A4;Letter;" and Paper = "A4", Entry is "A4;", iPos is 1, and the result is "" &
