@@ -70,7 +70,7 @@ Public Class GlobalRunOnce
             Case "CHS"
                 MsgBox("请选择一个 工具, Addins - Kiforms 要求")
             Case "CHT"
-                MsgBox("請選擇一個 Tools, Addins 需要")
+                MsgBox("請選擇一個 Tools, Addins - Kiforms 需要")
             Case "ELL"
                 MsgBox("Επιλέξτε έναν Tools, Addins - Kiforms Απαιτούμενος")
             Case "JPN"
