@@ -168,8 +168,10 @@ Partial Public Class LiveData
 
   Public Sub Dispatch(ByVal CtrlName As String)
     Dim MeasCell As String = ""
-    ' This stays set while a menu command writes to the sheet and is cleared after the Select.
+    ' This stays set while a menu command writes to the sheet and is cleared after the Select,
+    ' also when the command throws.
     DoNotRespond = True
+    Try
     Select Case CtrlName
       ' This is a fixed command name, while the other cases match localized menu text from the
       ' resource manager.
@@ -218,7 +220,9 @@ Partial Public Class LiveData
       Case ctlToolbar.GetString("ClearMenuItem5.Text")
         m_LiveDataCells.Dispatch(LDcmd.BtoAData)
     End Select
+    Finally
     DoNotRespond = False
+    End Try
   End Sub
 
   Private Sub SetTerminalIdNames()
