@@ -195,8 +195,8 @@ Partial Public Class LiveDatacells
 
             Catch ex As Exception
                 ' ColCount is zero-based here, so a failure while reading PassFail_x0020_Formula3
-                ' is reported with the number 2.
-                errpart = errpart & "Pass Fail Formila" & ColCount & _
+                ' is reported with ColCount + 1, which is 3.
+                errpart = errpart & "Pass Fail Formila" & (ColCount + 1) & _
                                                 ", "
             End Try
 
@@ -448,8 +448,8 @@ Partial Public Class LiveDatacells
                 Next
 
             Catch ex As Exception
-                ' ColCount is zero-based, the same as in the XML mode message.
-                errpart = errpart & "Pass Fail Formila" & ColCount & _
+                ' ColCount is zero-based and reported from 1, the same as in the XML mode message.
+                errpart = errpart & "Pass Fail Formila" & (ColCount + 1) & _
                                                 ", "
             End Try
 
