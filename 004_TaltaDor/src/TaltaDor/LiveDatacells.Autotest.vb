@@ -183,8 +183,8 @@ Partial Public Class LiveDatacells
             End If
         Catch Exp As Exception
             GerrorMessenger(ModNum, 36, Exp.Message)
+            Exit Sub
         End Try
-        ' Checked after the Catch, so a cancel given before a meter error still stops the write.
         If OverWrite = 2 Then Exit Sub
         ' Events are off while cells are written so these writes do not set off change handling.
         ' Finally turns them back on even after an error.
