@@ -275,7 +275,7 @@ Partial Public Class LiveDatacells
         End Try
 
         'Recalc ORL - Third column
-        Select Case iFNum
+        Select Case m_Settings.TestDirections \ 10
             Case 1
                 LLAorB = Me.ReturnLossA
             Case 2
