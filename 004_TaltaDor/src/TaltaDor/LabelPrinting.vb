@@ -232,6 +232,8 @@ Public Class LabelPrinting
                 PrintOneLabel(TheForm.ActiveLabel)
                 ' The chosen label becomes the count, so the next run proposes the one after it.
                 m_Index = TheForm.ActiveLabel
+            Else
+                m_Index = j
             End If
 
 
@@ -868,9 +870,9 @@ Public Class LabelPrinting
         ' After the two header lines, the file holds alternating name and value lines.
         While Not EOF(FileNum)
             'UPGRADE_WARNING: Couldn't resolve default property of object FileNum. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-            Input(FileNum, Variable)
+            Variable = LineInput(FileNum)
             'UPGRADE_WARNING: Couldn't resolve default property of object FileNum. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-            Input(FileNum, Value)
+            Value = LineInput(FileNum)
             ' Each pair overwrites the stored variable of the same name.
             ThisWorkbook.m_hidden.SetVariable(Variable, Value)
         End While
