@@ -18,6 +18,11 @@ Namespace Microsoft.Office.Interop.Word
                 If value AndAlso ActiveDocument IsNot Nothing Then Global.Microsoft.Office.Interop.Excel.OpenOnDesktop(ActiveDocument.FullName)
             End Set
         End Property
+
+        ''' <summary>Quitting Word closes its document.</summary>
+        Public Sub Quit(Optional SaveChanges As Object = Nothing)
+            ActiveDocument = Nothing
+        End Sub
     End Class
 
     Public Class Documents

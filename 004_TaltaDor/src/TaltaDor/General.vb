@@ -585,9 +585,14 @@ Module General
         ' Word is late bound through COM, so this needs Word installed and works without a
         ' reference to its interop assembly.
         wdapp = CreateObject("word.application")
-        wdapp.documents.Open(WelsaNix.General.KITSAppDocPath & m_HelpFile & ".docx")
-        wdapp.activedocument.showrevisions = False
-        wdapp.Visible = True
+        Try
+            wdapp.documents.Open(WelsaNix.General.KITSAppDocPath & m_HelpFile & ".docx")
+            wdapp.activedocument.showrevisions = False
+            wdapp.Visible = True
+        Catch
+            wdapp.Quit(False)
+            Throw
+        End Try
     End Sub
 
     Public Sub OnHtmlManual()
@@ -670,6 +675,7 @@ Module General
             stdWorksheet = Nothing
             wbFile = Nothing
             ThisWorkbook.bOpenKitsTemplate = False
+            ThisWorkbook.bIsKITSSupport = False
         End Try
 
 
@@ -719,6 +725,7 @@ Module General
             stdWorksheet = Nothing
             wbFile = Nothing
             ThisWorkbook.bOpenKitsTemplate = False
+            ThisWorkbook.bIsKITSSupport = False
         End Try
 
 
