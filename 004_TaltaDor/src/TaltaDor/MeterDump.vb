@@ -162,7 +162,7 @@ Public Class MeterDump
             ThisWorkbook.m_tester.netMeter.LocalSerialNo(True) & ", " & _
             ctlToolbar.GetString("MeterDumpHeading2.Text") & " " & _
             Format(Now, "yyMMdd") & "/" & _
-            Format(Now, "hh:mm:ss")
+            Format(Now, "HH:mm:ss")
         'Format title cells
         For i = 1 To 9
             cell = mysheet.Cells(2, i)
@@ -366,7 +366,7 @@ Public Class MeterDump
            ThisWorkbook.m_tester.netMeter.LocalSerialNo(True) & ", " & _
            ctlToolbar.GetString("MeterDumpHeading2.Text") & " " & _
            Format(Now, "yyMMdd") & "/" & _
-           Format(Now, "hh:mm:ss")
+           Format(Now, "HH:mm:ss")
 
         FillHeaderforKI2000()
 
