@@ -190,6 +190,30 @@ Public Class AddInStart
         End Using
     End Sub
 
+    ' A sheet renamed while active is saved under its new name; a sheet of the user's own, active at a save, renames nothing.
+    <Fact>
+    Public Sub ASheetRenamedWhileActiveLoadsAgainUnderItsNewName()
+        Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
+        Using New MeterStandIn(MeterJson)
+            WithAddIn(Sub(app)
+                          Dim report As Excel.Workbook = NewReport(app)
+                          CType(app.ActiveSheet, Excel.Worksheet).Name = "MR2"
+                          report.SaveAs(file)
+                          report.Close()
+                          report = app.Workbooks.Open(file)
+                          Assert.NotEqual(0, CType(report.Worksheets("MR2"), Excel.Worksheet).OLEObjects.Count)
+                          Dim notes As Excel.Worksheet = report.Worksheets.Add()
+                          notes.Name = "Notes"
+                          notes.Activate()
+                          report.SaveAs(file)
+                          report.Close()
+                          report = app.Workbooks.Open(file)
+                          Assert.NotEqual(0, CType(report.Worksheets("MR2"), Excel.Worksheet).OLEObjects.Count)
+                          Assert.Equal(0, CType(report.Worksheets("Notes"), Excel.Worksheet).OLEObjects.Count)
+                      End Sub)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub AnotherVersionIsRefusedAndAPlainWorkbookLeftAlone()
         Dim app As New Excel.Application

@@ -148,6 +148,28 @@ Public Class WelsaNixForms
         Assert.False(dl.Download(1))
     End Sub
 
+    ' A start raised after the count was taken cuts the count to the cells left.
+    <Fact>
+    Public Sub MemoryDownloadKeepsTheRangeWithinMemoryWhenTheStartRises()
+        Dim f As New frmMemoryDownload
+        Dim lt As New LossTestingSettings
+        lt.NumOfWavelength = 1 : lt.Wavelength(0) = 1310
+        f.MemoryCount = 50 : f.DefaultFibreCount = 80 : f.FibreStartIndex = 1
+        AddHandler f.MemConvertToNo, Sub(i As Long) f.MemoryStartText = "Cell " & (i + 1)
+        f.SetWavelengthSet(lt)
+        OnShown(f, Sub()
+                       Dim start = Ctl(Of TextBox)(f, "txtMemoryStart")
+                       start.Focus()
+                       start.Text = "40"
+                       Ctl(Of TextBox)(f, "txtFibreStart").Focus()
+                       Application.DoEvents()
+                       Ctl(Of Button)(f, "cmdOK").PerformClick()
+                   End Sub)
+        f.Show()
+        Assert.Equal(39, f.MemoryStartIndex)
+        Assert.Equal(11, f.FibreCount)
+    End Sub
+
     <Fact>
     Public Sub ReferenceHandsBackTypedValueForChosenWavelength()
         Dim f As New frmReference
@@ -428,6 +450,21 @@ Public Class WelsaNixForms
         Assert.Equal(125D, topMargin)
         Assert.Equal("Letter", vars("Label Paper Format"))
         Assert.Equal("Default=Acme;", vars("Label Format User Item 1"))
+    End Sub
+
+    ' Deleting a layout whose name ends another layout's name removes that layout only.
+    <Fact>
+    Public Sub LabelSetupDeletesOnlyTheChosenLayout()
+        Dim vars As New Dictionary(Of String, String) From {{"Label Layout Names", "BigA4;Letter;A4;"}}
+        Dim f As New frmLabelSetup With {.LayoutNames = "BigA4;Letter;A4;", .LabelPaperFormat = "A4"}
+        AddHandler f.LabelGetVarHidden, Sub(name As String, i As Integer)
+                                            f.VarStringUpdate = If(vars.ContainsKey(name), vars(name), "")
+                                            If i = 11 Then f.cmdDelete_Rest()
+                                        End Sub
+        AddHandler f.SetVarHidden, Sub(name As String, value As String) vars(name) = value
+        OnShown(f, Sub() Ctl(Of Button)(f, "cmdDelete").PerformClick())
+        f.Show()
+        Assert.Equal("BigA4;Letter;", vars("Label Layout Names"))
     End Sub
 
     <Fact>
