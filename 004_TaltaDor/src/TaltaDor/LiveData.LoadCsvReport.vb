@@ -11,18 +11,18 @@ Partial Public Class LiveData
 
     Public Sub SetLoadCsvReport(bLoadNotMerge As Boolean)
         Dim stmpString As String = ""
-        Dim MeterSN As Integer
-        Dim LoadDataSelection As Integer
-        Dim Tmp As Integer
+        Dim FibreCount As Integer
+        Dim CsvStartIndex As Integer
+        Dim FibreStartIndex As Integer
         Dim iFileNum As Integer
-        Dim ConnectedMeterID As Integer
-        Dim bLoadSrcA As Boolean
-        Dim RemoteSensor As Integer
+        Dim LoadORLSelection As Integer
+        Dim LoadMappingSwap As Boolean
+        Dim LoadDataSelection As Integer
         Dim MeterInfoChkResult As Integer
         Dim SaveFileName As String
         Dim CsvSettings As New WelsaNix.DownloadSettings  'get mapping info
         Dim ChkResult As Integer
-        Dim LoadNotMerge As Boolean
+        Dim FieldOverwrite As Boolean
 
         Try
             Dim input = KitsApplication.GetOpenFilename("Report- (*.csv),*.csv", Missing.Value, Missing.Value, Missing.Value, Missing.Value)
@@ -77,15 +77,15 @@ Partial Public Class LiveData
                 End If
 
                 'Determine meter selection to load
-                If DoCsvLoad(LoadDataSelection, MeterSN, Tmp, RemoteSensor, ConnectedMeterID, bLoadSrcA, CsvSettings, LoadNotMerge) <> System.Windows.Forms.DialogResult.OK Then
+                If DoCsvLoad(CsvStartIndex, FibreCount, FibreStartIndex, LoadDataSelection, LoadORLSelection, LoadMappingSwap, CsvSettings, FieldOverwrite) <> System.Windows.Forms.DialogResult.OK Then
                     Exit Sub
                 End If
 
                 'Check report settings
-                If Not CheckCsvParas(LoadDataSelection, MeterSN, RemoteSensor, ConnectedMeterID, bLoadSrcA, stmpString, CsvSettings) Then Exit Sub
+                If Not CheckCsvParas(CsvStartIndex, FibreCount, LoadDataSelection, LoadORLSelection, LoadMappingSwap, stmpString, CsvSettings) Then Exit Sub
 
                 'Check if memory is available
-                MeterInfoChkResult = m_LiveDataCells.TestDataToLoad(LoadDataSelection, MeterSN, Tmp, RemoteSensor, ConnectedMeterID, bLoadSrcA, CsvSettings, LoadNotMerge)
+                MeterInfoChkResult = m_LiveDataCells.TestDataToLoad(CsvStartIndex, FibreCount, FibreStartIndex, LoadDataSelection, LoadORLSelection, LoadMappingSwap, CsvSettings, FieldOverwrite)
 
                 ' Zero is the only result that lets the load go on. Results 1 and 2 each show a
                 ' message; any other nonzero result exits without one.
@@ -99,8 +99,8 @@ Partial Public Class LiveData
                 End If
 
                 'load csv data to LiveData sheet
-                If Not m_LiveDataCells.FillCsvData(LoadDataSelection, MeterSN, Tmp, RemoteSensor, ConnectedMeterID, bLoadSrcA, stmpString, CsvSettings, LoadNotMerge) Then Exit Sub
-                updateMeterSource(RemoteSensor, stmpString, bLoadSrcA)
+                If Not m_LiveDataCells.FillCsvData(CsvStartIndex, FibreCount, FibreStartIndex, LoadDataSelection, LoadORLSelection, LoadMappingSwap, stmpString, CsvSettings, FieldOverwrite) Then Exit Sub
+                updateMeterSource(LoadDataSelection, stmpString, LoadMappingSwap)
                 ' This is set only after FillCsvData reports success and the serial numbers are
                 ' recorded.
                 ThisWorkbook.bFL_NS_NC_Check = True
