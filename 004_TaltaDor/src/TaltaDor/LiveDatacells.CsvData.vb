@@ -192,7 +192,6 @@ Partial Public Class LiveDatacells
                                         Exit Function
                                     End If
                                 End If
-CheckORL:
                                 ' 3. Checking for ORL(A) or ORL(B) if selected
                                 If LoadORLSelection = 3 Or LoadORLSelection = 1 Then
                                     If AskDataExists(ReturnLoss1.Range(FibreRowNum, 1).Value) Then ' Wl(1) ORL(1)
@@ -209,7 +208,6 @@ CheckORL:
                                     End If
                                 End If
                         End Select
-ContinueCheck:
                     End If
                 Next
                 ' Move on to the next fibre's block of NumOfWavelength rows.
