@@ -339,7 +339,6 @@ Public Class Tester
         Dim i As Integer
         Dim NumRead As Integer
         Dim Start As Date
-        Dim StartSeconds As Integer
         Dim Deadline As Date
         Dim ProgressFrm As LorraTra.frmProgress = Nothing
         Dim strMsg As String
@@ -358,9 +357,6 @@ Public Class Tester
             System.Windows.Forms.Application.DoEvents()
             NumRead = 0
             Start = Now()
-            ' StartSeconds is the deadline as seconds since midnight plus AutotestWait. For
-            ' example, a start at 10:15:30 with a wait of 20 gives (10*60+15)*60+30+20 = 36950.
-            StartSeconds = CInt(((CDbl(Format(Start, "HH")) * 60) + CDbl(Format(Start, "mm"))) * 60 + CDbl(Format(Start, "ss")) + ThisWorkbook.m_Prefs.AutotestWait)
             Deadline = Start.AddSeconds(CDbl(ThisWorkbook.m_Prefs.AutotestWait))
 
             Do
