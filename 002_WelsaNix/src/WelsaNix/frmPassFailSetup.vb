@@ -509,7 +509,7 @@ Public Class frmPassFailSetup
     End Sub
 
     Private Sub txtFibreAttenuation2_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtFibreAttenuation2.LostFocus
-        ' Slots beyond the configured wavelength count are kept empty. The same rule applies to
+        ' Slots beyond the shown wavelength count are kept empty. The same rule applies to
         ' the other slot 2 to 4 handlers.
         If Me.TempwlCnt < 2 Then
             Me.txtFibreAttenuation2.Text = ""
