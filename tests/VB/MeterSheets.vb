@@ -116,6 +116,7 @@ Public Class MeterSheets
 
     <Fact>
     Public Sub MeterDumpReadsBothMemoryLayoutsAndClears()
+        Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
         Try
             AddInStart.WithAddIn(
                 Sub(app)
@@ -126,8 +127,12 @@ Public Class MeterSheets
                         Assert.Equal({"Nom", "ODF 1", "-20.61"}, Cells(ws, "J2", "E3", "H3"))
                         AddInStart.Click(app, "Disconnect")
                     End Using
+                    ' The report is saved in the 2000 layout and opened again.
+                    app.ActiveWorkbook.SaveAs(file)
+                    app.ActiveWorkbook.Close()
                     Using New MeterStandIn(Meter7000)
-                        AddInStart.Click(app, "Connect")
+                        ws = app.Workbooks.Open(file).Worksheets("Meter Dump")
+                        ws.Activate()
                         AddInStart.Click(app, "Read Memory")
                         ' The 7000-series header row comes back, and the 2000 layout's column goes.
                         Assert.Equal({"Wavelength", "", "-14.06", "39.4"}, Cells(ws, "B2", "J2", "C3", "E4"))
@@ -137,6 +142,7 @@ Public Class MeterSheets
                 End Sub)
         Finally
             AddInStart.Modes = {"chkMeterReading"}
+            IO.File.Delete(file)
         End Try
     End Sub
 End Class

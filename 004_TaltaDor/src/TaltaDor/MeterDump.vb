@@ -21,10 +21,6 @@ Public Class MeterDump
     Private WithEvents mysheet As Excel.Worksheet
 
     ''' <summary>
-    ''' Only indices 1 to 9 are used, one for each standard header column.
-    ''' </summary>
-    Dim SheetHeader(12) As String
-    ''' <summary>
     ''' Column J. Header text there marks the firmware 2000 layout.
     ''' </summary>
     Dim HeaderDiffTag As Integer = 10
@@ -149,9 +145,9 @@ Public Class MeterDump
                 mysheet.Range("J1:J2").PasteSpecial(Excel.XlPasteType.xlPasteAll, Excel.XlPasteSpecialOperation.xlPasteSpecialOperationNone)
                 mysheet.Range("A3").Select()
                 For i = 1 To (HeaderDiffTag - 1)
-                    ' SheetHeader only holds names if MemFillCells2000 saved them earlier in this
-                    ' instance.
-                    mysheet.Cells(2, i).Value = SheetHeader(i)
+                    ' The names MemFillCells2000 saved in the Hidden sheet, so they outlast a
+                    ' reopened workbook.
+                    mysheet.Cells(2, i).Value = ThisWorkbook.m_hidden.GetVariable("Meter Dump Header " & i)
                 Next
             End If
         Catch ex As Exception
@@ -353,7 +349,7 @@ Public Class MeterDump
             If cell.Value = "" Then
                 mysheet.Range("A1:I1").UnMerge()
                 For i = 1 To (HeaderDiffTag - 1)
-                    SheetHeader(i) = mysheet.Cells(2, i).text.ToString
+                    ThisWorkbook.m_hidden.SetVariable("Meter Dump Header " & i, mysheet.Cells(2, i).text.ToString)
                 Next
             End If
         Catch ex As Exception
