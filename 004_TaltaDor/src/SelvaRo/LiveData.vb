@@ -1558,7 +1558,7 @@ Public Class LiveData
         FileOpen(iFile, TaggedFile, OpenMode.Output, OpenAccess.Write)
         WriteLine(iFile, "KITS Memory Download Time Tag Log 4.10")
         For x = 0 To iTimeTagCnt - 1
-            WriteLine(iFile, Format(sTimeTag(x), "hh:mm:ss") & "    " & sTimeComment(x))
+            WriteLine(iFile, Format(sTimeTag(x), "HH:mm:ss") & "    " & sTimeComment(x))
         Next
 
         Try

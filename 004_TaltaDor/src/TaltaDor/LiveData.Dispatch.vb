@@ -364,7 +364,7 @@ Partial Public Class LiveData
     FileOpen(fileNum, FileName, OpenMode.Output, OpenAccess.Write)
     WriteLine(fileNum, "KITS Memory Download Time Tag Log V4.15")
     For iCtr = 0 To iTimeTagCnt - 1
-      WriteLine(fileNum, Format(sTimeTag(iCtr), "hh:mm:ss") & "    " & sTimeComment(iCtr))
+      WriteLine(fileNum, Format(sTimeTag(iCtr), "HH:mm:ss") & "    " & sTimeComment(iCtr))
     Next
     Try
       ' The average is taken over iCnt fibres between two tags counted back from the end. For

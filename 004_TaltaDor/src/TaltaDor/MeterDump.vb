@@ -446,7 +446,7 @@ Public Class MeterDump
         WriteLine(FileNum, "KITS Meter Dump Time Tag Log V4.15")
 
         For i = 0 To iTimeTagCnt - 1
-            WriteLine(FileNum, Format(sTimeTag(i), "hh:mm:ss.fff") & "    " & sTimeComment(i))
+            WriteLine(FileNum, Format(sTimeTag(i), "HH:mm:ss.fff") & "    " & sTimeComment(i))
 
         Next i
 
