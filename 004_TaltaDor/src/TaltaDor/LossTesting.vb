@@ -143,6 +143,8 @@ Public Class LossTesting
     End Sub
 
     Private Sub mysheet_BeforeDoubleClick(ByVal Target As Microsoft.Office.Interop.Excel.Range, ByRef Cancel As Boolean) Handles mysheet.BeforeDoubleClick
+        If DoNotRespond Then Return
+        If Not m_Initialised Then Return
         If Not ThisWorkbook.m_hidden.CheckWorkbookVersion Then Return
 
         ' As in SelectionChange: the cells Dispatch writes raise no further dispatch.
