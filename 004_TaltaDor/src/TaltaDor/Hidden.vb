@@ -187,7 +187,7 @@ Public Class Hidden
                 ' E2 is the sample from which GetSpellings reads the argument delimiter and
                 ' decimal symbol.
                 mysheet.Range("D2").Value = "=1.5"
-                mysheet.Range("E2").Value = "=SUM(1.5,2)"
+                mysheet.Range("E2").Value = "=SUM(1,2.5)"
                 mysheet.Range("D3").Value = "IF"
                 mysheet.Range("E3").Value = "=IF($A$2=1,1,2)"
                 mysheet.Range("D4").Value = "AND"
