@@ -73,8 +73,8 @@ Partial Public Class LiveDatacells
                         ' Ref for A in B
                         If s.RefLocation = TerminalSel.TerB Then
                             ' When the reference is stored at B, the connected A meter's reference
-                            ' goes to ReferenceA, otherwise to ReferenceB. The B branch mirrors
-                            ' this.
+                            ' goes to ReferenceA, otherwise to ReferenceB. As in the memory download
+                            ' and the merge, RefLocation 2 puts it on the side of the meter's power.
                             ReferenceDest = ReferenceA
                         Else
                             ReferenceDest = ReferenceB
@@ -98,7 +98,7 @@ Partial Public Class LiveDatacells
                         PowerDest = PowerB
                         'This is from Terminal B's perspective with connected SN = A, complete with specific 
                         'Ref for B in A
-                        If s.RefLocation = TerminalSel.TerA Then
+                        If s.RefLocation = TerminalSel.TerB Then
                             ReferenceDest = ReferenceB
                         Else
                             ReferenceDest = ReferenceA
