@@ -133,6 +133,9 @@ Public Class MeterSheets
                     Using New MeterStandIn(Meter7000)
                         ws = app.Workbooks.Open(file).Worksheets("Meter Dump")
                         ws.Activate()
+                        ' The reopened report links the meter itself; the bar drops and takes it again.
+                        AddInStart.Click(app, "Disconnect")
+                        AddInStart.Click(app, "Connect")
                         AddInStart.Click(app, "Read Memory")
                         ' The 7000-series header row comes back, and the 2000 layout's column goes.
                         Assert.Equal({"Wavelength", "", "-14.06", "39.4"}, Cells(ws, "B2", "J2", "C3", "E4"))
