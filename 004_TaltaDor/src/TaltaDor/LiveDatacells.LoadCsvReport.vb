@@ -190,7 +190,7 @@ Partial Public Class LiveDatacells
                                 End If
                             Next iData
                             ' Unmatched slots are skipped and the remaining slots are still
-                            ' checked, unlike the KI2X00 case.
+                            ' checked, as in the KI2X00 case.
                             If iWavelengthIdx <> -1 Then
 
                                 ' Readings of -99 clear the cell here too.
