@@ -452,19 +452,24 @@ Public Class WelsaNixForms
         Assert.Equal("Default=Acme;", vars("Label Format User Item 1"))
     End Sub
 
-    ' Deleting a layout whose name ends another layout's name removes that layout only.
+    ' Deleting a layout whose name ends another layout's name removes that layout only, with its
+    ' stored layout.
     <Fact>
     Public Sub LabelSetupDeletesOnlyTheChosenLayout()
-        Dim vars As New Dictionary(Of String, String) From {{"Label Layout Names", "BigA4;Letter;A4;"}}
+        Dim vars As New Dictionary(Of String, String) From {{"Label Layout Names", "BigA4;Letter;A4;"},
+            {"Label Layout A4", "Numbers=2;"}, {"Label Layout BigA4", "Numbers=1;"}}
         Dim f As New frmLabelSetup With {.LayoutNames = "BigA4;Letter;A4;", .LabelPaperFormat = "A4"}
         AddHandler f.LabelGetVarHidden, Sub(name As String, i As Integer)
                                             f.VarStringUpdate = If(vars.ContainsKey(name), vars(name), "")
                                             If i = 11 Then f.cmdDelete_Rest()
                                         End Sub
         AddHandler f.SetVarHidden, Sub(name As String, value As String) vars(name) = value
+        AddHandler f.DeleteVariable, Sub(name As String) vars.Remove(name)
         OnShown(f, Sub() Ctl(Of Button)(f, "cmdDelete").PerformClick())
         f.Show()
         Assert.Equal("BigA4;Letter;", vars("Label Layout Names"))
+        Assert.False(vars.ContainsKey("Label Layout A4"))
+        Assert.True(vars.ContainsKey("Label Layout BigA4"))
     End Sub
 
     <Fact>

@@ -428,6 +428,7 @@ Public Class frmLabelSetup
             If Index > 0 Then
                 WorkString = Strings.Left(WorkString, Index - 1) & Mid(WorkString, Index + Len(WordString))
                 RaiseEvent SetVarHidden("Label Layout Names", WorkString)
+                RaiseEvent DeleteVariable("Label Layout " & LayoutName)
 
             Else
                 'Layout Name do not stand in the list of names
